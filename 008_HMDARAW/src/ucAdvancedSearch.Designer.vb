@@ -1,0 +1,56 @@
+Partial Class ucAdvancedSearch
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents btnClearApplicantRace1 As System.Windows.Forms.Button
+    Friend WithEvents cbxApplicantRace1 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearCoapplicantEthnicity As System.Windows.Forms.Button
+    Friend WithEvents cbxCoapplicantEthnicityOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCoapplicantEthnicity As System.Windows.Forms.Label
+    Friend WithEvents cbxCoapplicantEthnicity As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearApplicantEthnicity As System.Windows.Forms.Button
+    Friend WithEvents cbxApplicantEthnicityOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblApplicantEthnicity As System.Windows.Forms.Label
+    Friend WithEvents cbxApplicantEthnicity As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearTract As System.Windows.Forms.Button
+    Friend WithEvents cbxTractOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblTract As System.Windows.Forms.Label
+    Friend WithEvents btnClearPreapprovals As System.Windows.Forms.Button
+    Friend WithEvents cbxPreapprovalsOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblPreapprovals As System.Windows.Forms.Label
+    Friend WithEvents cbxPreapprovals As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearActionType As System.Windows.Forms.Button
+    Friend WithEvents cbxActionTypeOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblActionType As System.Windows.Forms.Label
+    Friend WithEvents cbxActionType As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearLoanAmount As System.Windows.Forms.Button
+    Friend WithEvents cbxLoanAmountOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblLoanAmount As System.Windows.Forms.Label
+    Friend WithEvents btnClearCoapplicantRace5 As System.Windows.Forms.Button
+    Friend WithEvents cbxCoapplicantRace5 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearCoapplicantRace4 As System.Windows.Forms.Button
+    Friend WithEvents cbxCoapplicantRace4 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearCoapplicantRace3 As System.Windows.Forms.Button
+    Friend WithEvents cbxCoapplicantRace3 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearCoapplicantRace2 As System.Windows.Forms.Button
+    Friend WithEvents cbxCoapplicantRace2 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearApplicantRace5 As System.Windows.Forms.Button
+    Friend WithEvents cbxApplicantRace5 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearApplicantRace4 As System.Windows.Forms.Button
+    Friend WithEvents cbxApplicantRace4 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearApplicantSex As System.Windows.Forms.Button
+    Friend WithEvents cbxApplicantSexOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblApplicantSex As System.Windows.Forms.Label
+    Friend WithEvents cbxApplicantSex As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearCoapplicantRace1 As System.Windows.Forms.Button
+    Friend WithEvents cbxCoapplicantRace1 As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearHOEPA As System.Windows.Forms.Button
+    Friend WithEvents cbxHOEPAOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblHOEPA As System.Windows.Forms.Label
+    Friend WithEvents cbxHOEPA As System.Windows.Forms.ComboBox
+    Friend WithEvents btnClearRateSpread As System.Windows.Forms.Button
+    Friend WithEvents cbxRateSpreadOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblRateSpread As System.Windows.Forms.Label
+    Friend WithEvents btnClearPurchaserType As System.Windows.Forms.Button
+    Friend WithEvents cbxPurchaserTypeOperator As System.Windows.Forms.ComboBox
+    Friend WithEvents lblPurchaserType As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,27 @@
+using System;
+
+namespace Sage.AOF
+{
+	/// <summary>
+	/// Describes the various scopes that are available using the WorkingSet IAPI
+	/// </summary>
+	public enum WorkingSetScope
+    {
+		/// <summary>
+		/// Types that are scoped within a working set will be associated with a given .NET app domain. If
+		/// the service is used remotely, the WorkingSet will be serialized up to the service and utilized.
+		/// </summary>
+		Local,
+
+		/// <summary>
+		/// Types that are scoped within a working set across a given .NET app domain.
+		/// </summary>
+		AppDomain,
+
+
+		/// <summary>
+		/// NOT SUPPORTED!  Reserved
+		/// </summary>
+		Machine,
+	}
+}

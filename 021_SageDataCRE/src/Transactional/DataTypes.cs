@@ -1,0 +1,62 @@
+using System;
+
+namespace Sage.Data.CRE.Transactional {
+	//-- Enumerations
+	#region ConnectState
+	public enum ConnectState	{
+		Open,
+		Closed,
+	}//public enum ConnectState
+	#endregion ConnectState
+
+	#region CursorMode
+	[Flags()]
+	public enum CursorMode	{
+		/// <summary>
+		/// ReadOnly and DenyNone are both 0, so they cannot be detected with a bitwise test. A mode
+		/// counts as read-only or deny-none when the other bits are clear. Example: ReadWrite |
+		/// DenyWrite = 0x0003.
+		/// </summary>
+		ReadOnly	= 0x0000,
+		ReadWrite	= 0x0001,
+		DenyNone	= 0x0000,
+		DenyWrite	= 0x0002,
+		DenyAll		= 0x0004,
+	}//public enum CursorMode
+	#endregion CursorMode
+
+	#region CursorState
+	public enum CursorState {
+		Open,
+		Broken,
+		Closed,
+	}//public enum CursorState
+	#endregion CursorState
+
+	#region FilterConnector
+	public enum FilterConnector {
+		/// <summary>
+		/// NONE is the default connector of a ValueFilter.
+		/// </summary>
+		NONE = 0,
+		AND  = 1,
+		OR   = 2
+	}//public enum FilterConnector
+	#endregion FilterConnector
+
+	#region FilterCompareOperator
+	public enum FilterCompareOperator {
+		/// <summary>
+		/// EQ is 0, the default operator of a ValueFilter.
+		/// </summary>
+		EQ		= 0,
+		NE		= 1,
+		GT		= 2,
+		GE		= 3,
+		LT		= 4,
+		LE		= 5,
+		LIKE	= 6,
+		NOTLIKE = 7
+	}//public enum FilterCompareOperator
+	#endregion FilterCompareOperator
+}//namespace Sage.Data.CRE.Transactional

@@ -1,0 +1,11 @@
+namespace Sage.Windows.Forms.Controls.WizardComponent
+{
+	using System;
+
+	/// <summary>
+	/// Defines an event to handle Frame controls buttons' Click.
+	/// </summary>
+	/// <param name="sender">Who invoked the event.</param>
+	/// <param name="e">Supplies arguments for generic events.</param>
+	public delegate void FrameControlsEventHandler(object sender, EventArgs e);
+}
