@@ -34,7 +34,7 @@ namespace Sage.Tools
 			get
 			{
 				return Path.Combine( Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), 
-									 "Sage" + Path.DirectorySeparatorChar + 
+									 "Larkspur" + Path.DirectorySeparatorChar + 
 									 "ProductManifest.xml" );
 			}
 		}
