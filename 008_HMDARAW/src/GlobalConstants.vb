@@ -700,9 +700,9 @@ Public Class classLARUtility
 
                 dsStates = classDBManager.RetrieveStateList(_classLARSearchParameters)
 
-                ' The LANVATIA build orders states by state code only and ignores disc
+                ' The PMIC build orders states by state code only and ignores disc
                 ' regions.
-                If strAppName = "LANVATIA" Then
+                If strAppName = "PMIC" Then
                     dvStates = New DataView(dsStates.Tables(0))
                     dvStates.Sort = "computed_state_code"
                 Else
@@ -827,7 +827,7 @@ Public Class classLARUtility
             ' On this path only the overall count is fetched. Per-state and per-disc totals
             ' stay at the zeros set above, and intStates and intUpperBound keep their values
             ' from the main-criteria pass.
-            If strAppName = "LANVATIA" And _classLARSearchParameters.blnLocation = False Then
+            If strAppName = "PMIC" And _classLARSearchParameters.blnLocation = False Then
                 intTotalCount = classDBManager.RetrieveCountForAdvancedCriteria(paramObject)
             Else
 
@@ -913,13 +913,13 @@ Public Class classLARUtility
         Dim intDiskCount As Integer
 
 
-        If strAppName = "LANVATIA" Then
+        If strAppName = "PMIC" Then
             Return 0
         End If
 
 
         ' The first disc number, from 1 to intCDCount, whose database file exists wins. A
-        ' return of 0 means no disc file was found, or that this is the LANVATIA build.
+        ' return of 0 means no disc file was found, or that this is the PMIC build.
         For intDiskCount = 1 To intCDCount
             If System.IO.File.Exists(strSDFFile(intDiskCount)) = True Then
                 Return intDiskCount

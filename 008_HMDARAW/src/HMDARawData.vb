@@ -160,7 +160,7 @@ Module HMDARawData
         Set(ByVal Value As String)
             _strCDDrive = Value
             WriteConfigSetting("CDDrive", _strCDDrive)
-            ConfigurationManager.AppSettings.Set("CDDrive", _strCDDrive)
+            ConfigurationManager.RefreshSection("appSettings")
         End Set
     End Property
 
@@ -171,7 +171,7 @@ Module HMDARawData
         Set(ByVal Value As String)
             _strCDDrive_Orig = Value
             WriteConfigSetting("CDDrive_orig", _strCDDrive_Orig)
-            ConfigurationManager.AppSettings.Set("CDDrive_orig", _strCDDrive_Orig)
+            ConfigurationManager.RefreshSection("appSettings")
         End Set
     End Property
 
@@ -192,7 +192,7 @@ Module HMDARawData
         Set(ByVal Value As String)
             _strAppDir = Value
             WriteConfigSetting("AppDir", _strAppDir)
-            ConfigurationManager.AppSettings.Set("AppDir", _strAppDir)
+            ConfigurationManager.RefreshSection("appSettings")
         End Set
     End Property
 

@@ -31,6 +31,9 @@ Public Class frmFrame
 
 
     Private Sub frmFrame_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Mono raises Load a second time when ShowInTaskbar below recreates the window.
+        Static blnLoaded As Boolean
+        If blnLoaded Then Return Else blnLoaded = True
 
         '*********************************************************
         'Display warnings if the flag is set at the time of opening
@@ -136,6 +139,9 @@ Public Class frmFrame
     End Sub
 
     Private Sub frmFrame_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ' Mono's Application.Exit below raises Closing on this form again.
+        Static blnClosing As Boolean
+        If blnClosing Then Return Else blnClosing = True
 
         'Close all MDI children forms, if any.
         Dim frmChild As Form

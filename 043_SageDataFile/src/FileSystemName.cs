@@ -98,6 +98,7 @@ namespace Sage.Data.File {
 						dir = dir + DIR_SEP;
 				}
 
+                if (System.IO.Path.GetPathRoot(nFullName) == "/") vol = DIR_SEP; // a "/" path: its root is its volume, as "C:" is
                 // Root volumes encode this way
                 if (isRoot)
                 {
@@ -158,7 +159,7 @@ namespace Sage.Data.File {
 					!dir.StartsWith(DIR_SEP) && !dir.StartsWith(ALT_DIR_SEP))
 					name.Append(DIR_SEP);
 				appendDirSep = false;
-				name.Append(dir);
+				name.Append(vol == "/" ? dir.TrimStart(SEPS) : dir); // the "/" volume already gives the root
 				if (!dir.EndsWith(DIR_SEP) && !dir.EndsWith(ALT_DIR_SEP))
 					appendExtSep = true;
 			}

@@ -19,7 +19,7 @@ namespace Sage.Data.File {
 		/// FixtureSetup
 		/// </summary>
 		[TestFixtureSetUp]
-		void FixtureSetup() {
+		public void FixtureSetup() {
 			// Mixed letter case in drives, shares and folders is deliberate and exercises
 			// case-insensitive merging; a trailing backslash marks a directory and its absence a
 			// file.
@@ -67,7 +67,7 @@ namespace Sage.Data.File {
 		/// Test case setup
 		/// </summary>
 		[SetUp]
-		void Setup() {
+		public void Setup() {
 			// A fresh set is built for each test, so tests that add paths cannot affect one
 			// another.
 			this._fileSet = new FileSet();

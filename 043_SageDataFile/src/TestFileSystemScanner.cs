@@ -63,7 +63,7 @@ namespace Sage.Data.File
             string fToolFolder = sandbox + @"\Core\Data\tsFileTools";
 
             FileSystemScanner scanner = new FileSystemScanner(
-                fToolFolder + @"\**\*.cs");
+                new string[] { fToolFolder + @"\**\*.cs" });
 
             FileSet fSet = new FileSet ();
             scanner.Execute(ref fSet);

@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using static tsdb.Exports;
 
 namespace Sage.Data.File {
 
@@ -17,8 +18,10 @@ namespace Sage.Data.File {
 		#endregion
 
 	    #region Imported functions
+#if NATIVE_TSDB // with the native tsdb.dll; otherwise the call goes to its stand-in, imported above
 		[DllImport("tsdb.dll", CharSet=CharSet.Ansi)]
 		private static extern short tsio_is_file_corrupt(string filename);
+#endif
 
 		[System.Runtime.InteropServices.DllImport("kernel32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
 		[return: MarshalAs(System.Runtime.InteropServices.UnmanagedType.Bool)]
@@ -76,7 +79,7 @@ namespace Sage.Data.File {
 			ulong total;
 			ulong totalFree;
 			// free is the space available to the calling user, which accounts for quotas.
-			if (GetDiskFreeSpaceEx(path, out free, out total, out totalFree))
+			if ((free = (ulong)new System.IO.DriveInfo(System.IO.Path.GetFullPath(path)).AvailableFreeSpace) >= 0) // the framework's DriveInfo for kernel32 GetDiskFreeSpaceEx, missing under Mono; it throws on failure
 			{
 				// round down to the nearest increment of 65536
 				ulong mod;

@@ -115,7 +115,7 @@ namespace Syncfusion.Windows.Forms.Tools
 
         private string Format(decimal value)
         {
-            value = Math.Round(Math.Min(Math.Max(value, _minValue), _maxValue), _decimalDigits);
+            value = Math.Round(Math.Min(Math.Max(value, _minValue), _maxValue), _decimalDigits, MidpointRounding.AwayFromZero);
             var format = (NumberFormatInfo)CultureInfo.CurrentCulture.NumberFormat.Clone();
             format.NumberGroupSeparator = _groupSeparator;
             format.NumberDecimalDigits = _decimalDigits;

@@ -4,6 +4,7 @@ using System.Collections;
 using System.Text;
 using System.Windows.Forms;
 using Sage.Data.File;
+using static CP5DLL32.Exports;
 
 namespace LandaTec.CompressionPlus {
 	/// <summary>
@@ -15,6 +16,7 @@ namespace LandaTec.CompressionPlus {
 		// DLL call
 		//
 
+#if NATIVE_CP5 // with the native CP5DLL32.DLL; otherwise these calls go to its stand-in, imported above
 		#region -- DLL Structure Anomalies --
 		[DllImport ("CP5DLL32.DLL")]
 		extern static private short Et5Init (ref IntPtr cp, int reserved);
@@ -113,6 +115,7 @@ namespace LandaTec.CompressionPlus {
 			[In] string excludeSpec,
 			[In] string switches);
 		#endregion
+#endif
 
 		//
 		// Nexted Classes, Structures, Enums & Delegates

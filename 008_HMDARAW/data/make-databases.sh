@@ -1,0 +1,22 @@
+#!/bin/bash
+# Makes the program's SQLite databases (.sdf) in folder $1 from the schema and data files here:
+# the master <AppName>RAW<yy>.sdf with the state rows, one disk database per region
+# <AppName>RAW<yy>_<n>/<AppName>RAW<yy>_<n>.sdf holding lar_data_<state> for each state of
+# region n, and the snapshot template temp_snapshot.sdf. Extra SQL files (rows of your own for
+# the master) may follow the folder; they run on the master before the disks are made.
+# Usage: make-databases.sh DIR [master-data.sql ...]   (AppName HMDA, year 2012)
+set -e
+here="$(cd "$(dirname "$0")" && pwd)"
+dir="$1"; shift
+name=HMDARAW12
+mkdir -p "$dir"
+rm -f "$dir/$name.sdf" "$dir/temp_snapshot.sdf"
+cat "$here/master.sql" "$here/states.sql" "$@" | sqlite3 "$dir/$name.sdf"
+sqlite3 "$dir/temp_snapshot.sdf" < "$here/lar_data.sql"
+for region in $(sqlite3 "$dir/$name.sdf" "SELECT DISTINCT region_code FROM raw_data_state WHERE region_code > 0"); do
+  disk="$dir/${name}_$region/${name}_$region.sdf"
+  mkdir -p "$(dirname "$disk")"; rm -f "$disk"
+  for state in $(sqlite3 "$dir/$name.sdf" "SELECT state_code FROM raw_data_state WHERE region_code = $region"); do
+    sed "s/CREATE TABLE lar_data /CREATE TABLE lar_data_$state /" "$here/lar_data.sql"
+  done | sqlite3 "$disk"
+done

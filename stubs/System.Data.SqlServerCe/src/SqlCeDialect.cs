@@ -1,0 +1,136 @@
+// Stand-in for SQL Server Compact's T-SQL dialect: rewrites the statements HMDARAW sends so that
+// SQLite runs them, and registers the T-SQL functions SQLite lacks.
+//
+// Rules (string literals are never touched):
+// - CONVERT(type, x) becomes CAST(x AS type). The type name keeps its length/precision; SQLite
+//   reads nchar/nvarchar as text, integer as integer and numeric(p,s) as a number.
+// - '+' after an operand (a name, a literal or ')') becomes '||'. The program uses '+' only to join
+//   strings (codes padded with REPLICATE/substring, export lines, respid+agycd), never for
+//   arithmetic; a '+' after an operator or '(' is a sign and stays.
+// - A number run straight into a word ("= 6GROUP BY", as one report query is built) gets a space.
+// - REPLICATE(s, n) and LEN(x) are SQLite functions registered below (LEN counts the text of x
+//   without trailing blanks). SUBSTRING, LTRIM, RTRIM, UPPER, COALESCE, CASE, IN, LIKE, UNION,
+//   JOIN, GROUP BY and IS NULL are the same in SQLite.
+using System.Collections.Generic;
+using System.Globalization;
+using System.Text;
+using Mono.Data.Sqlite;
+
+namespace System.Data.SqlServerCe
+{
+    static class SqlCeDialect
+    {
+        public static string ToSqlite(string sql)
+        {
+            var tokens = Tokenize(sql);
+            return Translate(tokens, 0, tokens.Count);
+        }
+
+        // Tokens: a quoted literal, a run of blanks, a number, a (dotted) name, or one other character.
+        static List<string> Tokenize(string sql)
+        {
+            var tokens = new List<string>();
+            int i = 0;
+            while (i < sql.Length)
+            {
+                int start = i;
+                char c = sql[i++];
+                if (c == '\'')
+                {
+                    // Up to the closing quote; '' inside the literal is an escaped quote.
+                    while (i < sql.Length)
+                    {
+                        if (sql[i++] != '\'') continue;
+                        if (i < sql.Length && sql[i] == '\'') i++; else break;
+                    }
+                }
+                else if (char.IsWhiteSpace(c)) while (i < sql.Length && char.IsWhiteSpace(sql[i])) i++;
+                else if (char.IsDigit(c)) while (i < sql.Length && (char.IsDigit(sql[i]) || sql[i] == '.')) i++;
+                else if (IsNameChar(c)) while (i < sql.Length && (IsNameChar(sql[i]) || char.IsDigit(sql[i]) || sql[i] == '.')) i++;
+                tokens.Add(sql.Substring(start, i - start));
+            }
+            return tokens;
+        }
+
+        static string Translate(List<string> t, int from, int to)
+        {
+            var sql = new StringBuilder();
+            for (int i = from; i < to; i++)
+            {
+                string token = t[i];
+                int open = Next(t, i, to);
+                if (token.Equals("convert", StringComparison.OrdinalIgnoreCase) && open < to && t[open] == "(")
+                {
+                    int close = Close(t, open), comma = open + 1;
+                    while (comma < close && t[comma] != ",") comma = t[comma] == "(" ? Close(t, comma) + 1 : comma + 1;
+                    string type = string.Concat(t.GetRange(open + 1, comma - open - 1)).Trim();
+                    sql.Append("CAST(").Append(Translate(t, comma + 1, close).Trim()).Append(" AS ").Append(type).Append(')');
+                    i = close;
+                    continue;
+                }
+                if (token == "+" && EndsOperand(Previous(t, i, from))) token = "||";
+                else if (IsNameChar(token[0]) && i > from && char.IsDigit(t[i - 1][0])) sql.Append(' ');
+                sql.Append(token);
+            }
+            return sql.ToString();
+        }
+
+        static bool IsNameChar(char c) => char.IsLetter(c) || c == '_';
+
+        static bool EndsOperand(string token) => token != null && (IsNameChar(token[0]) || char.IsDigit(token[0]) || token[0] == '\'' || token == ")");
+
+        static int Next(List<string> t, int i, int to)
+        {
+            do i++; while (i < to && char.IsWhiteSpace(t[i][0]));
+            return i;
+        }
+
+        static string Previous(List<string> t, int i, int from)
+        {
+            do i--; while (i >= from && char.IsWhiteSpace(t[i][0]));
+            return i >= from ? t[i] : null;
+        }
+
+        static int Close(List<string> t, int open)
+        {
+            int depth = 0;
+            for (int i = open; i < t.Count; i++)
+            {
+                if (t[i] == "(") depth++;
+                else if (t[i] == ")" && --depth == 0) return i;
+            }
+            throw new ArgumentException("Unbalanced parentheses in SQL: " + string.Concat(t));
+        }
+    }
+
+    // T-SQL functions that SQLite lacks; registered once, bound to every connection opened after.
+    static class SqlCeFunctions
+    {
+        internal static void Register()
+        {
+            SqliteFunction.RegisterFunction(typeof(Replicate));
+            SqliteFunction.RegisterFunction(typeof(Len));
+        }
+
+        static string Text(object value) => Convert.ToString(value, CultureInfo.InvariantCulture);
+
+        // REPLICATE(s, n): s repeated n times; NULL when an argument is NULL or n is negative.
+        [SqliteFunction(Name = "REPLICATE", Arguments = 2, FuncType = FunctionType.Scalar)]
+        class Replicate : SqliteFunction
+        {
+            public override object Invoke(object[] args)
+            {
+                if (args[0] is DBNull || args[1] is DBNull) return DBNull.Value;
+                int count = Convert.ToInt32(args[1], CultureInfo.InvariantCulture);
+                return count < 0 ? (object)DBNull.Value : new StringBuilder().Insert(0, Text(args[0]), count).ToString();
+            }
+        }
+
+        // LEN(x): length of x as text, trailing blanks not counted; NULL for NULL.
+        [SqliteFunction(Name = "LEN", Arguments = 1, FuncType = FunctionType.Scalar)]
+        class Len : SqliteFunction
+        {
+            public override object Invoke(object[] args) => args[0] is DBNull ? (object)DBNull.Value : (long)Text(args[0]).TrimEnd(' ').Length;
+        }
+    }
+}

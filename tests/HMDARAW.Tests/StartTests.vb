@@ -1,0 +1,63 @@
+''' <summary>The start job: Sub Main up to the frame with the LAR search screen.</summary>
+<TestFixture, Apartment(Threading.ApartmentState.STA)>
+Public Class StartTests
+
+    ''' <summary>Logs the frame and its LAR search child once Load has ended, then closes the frame.</summary>
+    Public Class WatchFrame
+        Implements IScript
+        Private _blnTipsClosed As Boolean
+        Public Sub Tick(ByVal tick As Integer, ByVal log As Text.StringBuilder) Implements IScript.Tick
+            If ProgramRunner.AnswerDialogs(log) Then Return
+            Dim tips As Form = ProgramRunner.FindForm("frmTips")
+            If tips IsNot Nothing Then
+                log.AppendLine("TIPS")
+                tips.Close()
+                _blnTipsClosed = True
+                Return
+            End If
+            For Each f As Form In Application.OpenForms
+                If f.Visible AndAlso f.Controls.Count = 1 AndAlso f.Controls(0).GetType.Name = "ucSplashScreen" Then
+                    log.AppendLine("SPLASH")
+                    f.Hide()
+                    Return
+                End If
+            Next
+            Dim frame As Form = ProgramRunner.FindForm("frmFrame")
+            ' The frame's Load ends with the tip of the day (TIPS=YES in these starts).
+            If frame IsNot Nothing AndAlso _blnTipsClosed Then
+                Dim search As HMDARAW.frmLarSearch = HMDARAW.classReferenceManager._frmLarSearch
+                log.AppendLine("FRAME " & frame.Text)
+                log.AppendLine("CHILD " & (search.MdiParent Is frame AndAlso search.Visible).ToString)
+                log.AppendLine("COUNT " & search.lblTotalCount.Text)
+                log.AppendLine("ROWS " & search.LarRowCollection.Count)
+                frame.BeginInvoke(New MethodInvoker(AddressOf frame.Close))
+            End If
+        End Sub
+    End Class
+
+    <Test>
+    Public Sub MainShowsFrameWithLarSearch()
+        Dim dir As String = ProgramRunner.MakeDatabases()
+        ProgramRunner.SetConfig("TIPS", "YES")
+        ProgramRunner.SetConfig("MaxDisplayCount", "50000")
+        Dim log As String = ProgramRunner.Run(dir, GetType(WatchFrame))
+        StringAssert.Contains("SPLASH", log)
+        StringAssert.Contains("TIPS", log)
+        StringAssert.Contains("FRAME 2012 HMDA RAW DATA", log)
+        StringAssert.Contains("CHILD True", log)
+        StringAssert.Contains("ROWS 0", log)
+        StringAssert.DoesNotContain("MESSAGE", log)
+        ' Every start writes the application folder into the .config.
+        Assert.AreEqual(dir, ProgramRunner.GetConfig("AppDir"))
+    End Sub
+
+    <Test>
+    Public Sub MaxDisplayCountOverLimitIsReportedAndReset()
+        Dim dir As String = ProgramRunner.MakeDatabases()
+        ProgramRunner.SetConfig("MaxDisplayCount", "60000")
+        Dim log As String = ProgramRunner.Run(dir, GetType(WatchFrame))
+        StringAssert.Contains("resetting the number to maximum 50000", log)
+        StringAssert.DoesNotContain("FRAME", log)
+        Assert.AreEqual("50000", ProgramRunner.GetConfig("MaxDisplayCount"))
+    End Sub
+End Class
