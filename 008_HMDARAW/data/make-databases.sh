@@ -11,7 +11,11 @@ dir="$1"; shift
 name=HMDARAW12
 mkdir -p "$dir"
 rm -f "$dir/$name.sdf" "$dir/temp_snapshot.sdf"
-cat "$here/master.sql" "$here/states.sql" "$@" | sqlite3 "$dir/$name.sdf"
+master=(); disks=()
+for f in "$@"; do
+  if [[ "$(basename "$f")" =~ disk[0-9]+ ]]; then disks+=("$f"); else master+=("$f"); fi
+done
+cat "$here/master.sql" "$here/states.sql" "${master[@]}" | sqlite3 "$dir/$name.sdf"
 sqlite3 "$dir/temp_snapshot.sdf" < "$here/lar_data.sql"
 for region in $(sqlite3 "$dir/$name.sdf" "SELECT DISTINCT region_code FROM raw_data_state WHERE region_code > 0"); do
   disk="$dir/${name}_$region/${name}_$region.sdf"
@@ -19,4 +23,7 @@ for region in $(sqlite3 "$dir/$name.sdf" "SELECT DISTINCT region_code FROM raw_d
   for state in $(sqlite3 "$dir/$name.sdf" "SELECT state_code FROM raw_data_state WHERE region_code = $region"); do
     sed "s/CREATE TABLE lar_data /CREATE TABLE lar_data_$state /" "$here/lar_data.sql"
   done | sqlite3 "$disk"
+  for f in "${disks[@]}"; do
+    if [[ "$(basename "$f")" =~ disk${region}[^0-9] ]]; then sqlite3 "$disk" < "$f"; fi
+  done
 done
