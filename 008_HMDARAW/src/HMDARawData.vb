@@ -416,10 +416,12 @@ Module HMDARawData
         strCDDrive_Orig = _strCDDrive_Orig
         'if the drive location is stored in the configuration file, then use it  
         'as overriding the default path
-        _strCDDrive = ConfigurationManager.AppSettings("CDDrive")
-        _strCDDrive_Orig = ConfigurationManager.AppSettings("CDDrive_orig")
+        ' These three are read from the file just written: Mono's RefreshSection does not
+        ' re-read it, and AppSettings would give the previous start's folders.
+        _strCDDrive = ReadConfigSetting("CDDrive")
+        _strCDDrive_Orig = ReadConfigSetting("CDDrive_orig")
         _strDBLocation = ConfigurationManager.AppSettings("DBLocation")
-        _strAppDir = ConfigurationManager.AppSettings("AppDir")
+        _strAppDir = ReadConfigSetting("AppDir")
         'to ensure that if entry were deleted from the configuration file then
         'it will be populated with the application directory path
         If _strAppDir Is Nothing Or _strAppDir = "" Then
@@ -556,6 +558,13 @@ Module HMDARawData
             Application.DoEvents()
         End While
     End Sub
+
+    ''' <summary>The value of an appSettings key as the .config file on disk holds it now.</summary>
+    Private Function ReadConfigSetting(ByVal strName As String) As String
+        Dim objConfigDoc As New XmlDocument
+        objConfigDoc.Load(System.Reflection.Assembly.GetExecutingAssembly.Location & ".config")
+        Return CType(objConfigDoc.SelectSingleNode("configuration/appSettings/add[@key='" & strName & "']"), XmlElement).GetAttribute("value")
+    End Function
 
     ''' <summary>
     ''' This edits only the .config file on disk. AppSettings values already loaded by

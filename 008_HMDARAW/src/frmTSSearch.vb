@@ -131,6 +131,9 @@ Partial Public Class frmTSSearch
 
             ' Detail labels and group boxes stay hidden until a row is current.
             ResetInstitutionDetail(False)
+            ' Windows clicks the checked option when the dialog focuses it, which loads its panel;
+            ' Mono does not, so the first panel is loaded here (a later click returns at once).
+            rbtnInstitutionName_Click(Nothing, Nothing)
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
             ' Any failure while preparing the lists shows a warning and closes the form.

@@ -2,7 +2,8 @@
 // uses it: a TextBox for one number that takes only digits (and one decimal separator when
 // CurrencyDecimalDigits > 0), and on validation puts its value back between MinValue and
 // MaxValue, written with CurrencyDecimalDigits decimals, CurrencyGroupSeparator and
-// CurrencySymbol. An empty box stays empty; DecimalValue reads it as 0.
+// CurrencySymbol. Empty text reads back as NullString (the callers set Text = "" or ResetText()
+// and then convert Text to a number); DecimalValue reads it as 0.
 using System;
 using System.ComponentModel;
 using System.Drawing;
@@ -62,6 +63,12 @@ namespace Syncfusion.Windows.Forms.Tools
         // The text the designer gives for "no value"; an empty box has DecimalValue 0 as well.
         public string NullString { get; set; } = "";
 
+        public override string Text
+        {
+            get { return base.Text; }
+            set { base.Text = string.IsNullOrEmpty(value) ? NullString : value; }
+        }
+
         public decimal DecimalValue
         {
             get { return Parse(Text); }
@@ -94,8 +101,8 @@ namespace Syncfusion.Windows.Forms.Tools
 
         protected override void OnValidating(CancelEventArgs e)
         {
-            if (!_initializing && Text.Length > 0)
-                Text = Format(Parse(Text));
+            if (!_initializing)
+                Text = Text.Length > 0 ? Format(Parse(Text)) : NullString;
             base.OnValidating(e);
         }
 

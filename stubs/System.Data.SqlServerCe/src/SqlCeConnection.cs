@@ -52,6 +52,11 @@ namespace System.Data.SqlServerCe
                 Pending.Commit();
                 Pending = null;
             }
+            // Commands and readers the program leaves to the garbage collector finalize their
+            // native statements on the finalizer thread; doing that before the native close keeps
+            // it from running at the same time (seen to abort the process in free()).
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
             Inner.Close();
         }
 

@@ -47,3 +47,6 @@ INSERT INTO raw_data_msa_office VALUES (2012, '1', '0000012345', '40060', 'RICHM
 INSERT INTO raw_data_msa_office VALUES (2012, '1', '0000012345', '12420', 'AUSTIN-ROUND ROCK-SAN MARCOS, TX');
 INSERT INTO raw_data_msa_office VALUES (2012, '3', '0000067890', '23420', 'FRESNO, CA');
 INSERT INTO raw_data_msa_office VALUES (2012, '2', '0000013579', '16974', 'CHICAGO-JOLIET-NAPERVILLE, IL');
+-- RSSD ids and top holders of two institutions (for the institution search by RSSD/top holder).
+UPDATE hmda_panel_ts SET respondent_rssdid = '480228', parent_rssdid = '1073757', topholder_rssdid = '1073757', topholder_name = 'FNB HOLDINGS INC', topholder_city = 'RICHMOND', topholder_state = 'VA', topholder_country = 'UNITED STATES', respondent_fips = '51' WHERE respid = '0000012345';
+UPDATE hmda_panel_ts SET respondent_rssdid = '210434', parent_rssdid = '1199611', topholder_rssdid = '1199611', topholder_name = 'LAKESIDE FINANCIAL', topholder_city = 'CHICAGO', topholder_state = 'IL', topholder_country = 'UNITED STATES', respondent_fips = '17' WHERE respid = '0000013579';

@@ -1,0 +1,142 @@
+Imports System.Reflection
+
+''' <summary>
+''' A stage-by-stage script on the running program's LAR search screen. Each tick, once the frame
+''' has loaded, first answers an open message box (logged; "Yes" when offered, else "OK") and then
+''' runs the next stage of Run; Run returns False to try the same stage again. Clicks that open a
+''' modal form or a message box go through Later, so the tick ends and later ticks run inside it.
+''' </summary>
+Public MustInherit Class LarScript
+    Implements IScript
+
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    Protected Stage As Integer
+    Protected Search As HMDARAW.frmLarSearch
+    Protected Frame As Form
+    Private _done As Boolean
+
+    Protected MustOverride Function Run(ByVal log As Text.StringBuilder) As Boolean
+
+    Public Sub Tick(ByVal tick As Integer, ByVal log As Text.StringBuilder) Implements IScript.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If Not f.Visible Then Continue For
+            If f.GetType.Name.Contains("MessageBox") Then
+                log.AppendLine("MESSAGE " & CStr(f.GetType.GetField("msgbox_text", Flags).GetValue(f)))
+                Dim b As Button = If(FindButton(f, "Yes"), FindButton(f, "OK"))
+                If b Is Nothing Then f.Close() Else b.PerformClick()
+                Return
+            End If
+            If f.Controls.Count = 1 AndAlso f.Controls(0).GetType.Name = "ucSplashScreen" Then
+                f.Hide()
+                Return
+            End If
+        Next
+        Frame = ProgramRunner.FindForm("frmFrame")
+        If _done OrElse Frame Is Nothing Then Return
+        Search = HMDARAW.classReferenceManager._frmLarSearch
+        If Search.Dock <> DockStyle.Fill Then Return
+        Try
+            If tick > 600 Then Throw New TimeoutException("stage " & Stage)
+            If Run(log) Then Stage += 1
+        Catch ex As Exception
+            log.AppendLine("ERROR " & ex.ToString)
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+                If f IsNot Frame AndAlso f.Visible AndAlso f.Modal Then f.Close()
+            Next
+            Finish()
+        End Try
+    End Sub
+
+    ''' <summary>Closes the frame, which ends Main.</summary>
+    Protected Function Finish() As Boolean
+        _done = True
+        Frame.BeginInvoke(New MethodInvoker(AddressOf Frame.Close))
+        Return True
+    End Function
+
+    ''' <summary>Runs an action from the message loop, after this tick.</summary>
+    Protected Function Later(ByVal action As MethodInvoker) As Boolean
+        Frame.BeginInvoke(action)
+        Return True
+    End Function
+
+    ''' <summary>Chooses an institution of the main criteria (value RID and agency), as the Name list does.</summary>
+    Protected Sub PickInstitution(ByVal ridAgency As String)
+        Search.btnReset.PerformClick()
+        Search._ucSearch.cbxInstName.SelectedValue = ridAgency
+    End Sub
+
+    ''' <summary>Chooses a value of a main-criteria list that is (re)loaded when it gets the focus.</summary>
+    Protected Shared Sub Pick(ByVal list As ComboBox, ByVal value As Object)
+        list.Focus()
+        list.SelectedValue = value
+    End Sub
+
+    ''' <summary>True once the last Display LAR has ended (its status label is set).</summary>
+    Protected Function Displayed() As Boolean
+        Return Search.lblStatus.Text <> "" AndAlso ProgramRunner.FindForm("frmProgress") Is Nothing
+    End Function
+
+    ''' <summary>True once the program has reported n completed LAR exports.</summary>
+    Protected Shared Function Exported(ByVal log As Text.StringBuilder, ByVal n As Integer) As Boolean
+        Return Text.RegularExpressions.Regex.Matches(log.ToString, "Export of LAR records completed!").Count >= n
+    End Function
+
+    Protected Function Sequences() As String
+        Return String.Join(" ", Search.LarRowCollection.Cast(Of HMDARAW.classLarRow).Select(Function(r) r.sequence).OrderBy(Function(s) s))
+    End Function
+
+    ''' <summary>Answers Mono's open file dialog (a form holding its FileDialog in "owner") with a file name.</summary>
+    Protected Shared Function AnswerFileDialog(ByVal fileName As String) As Boolean
+        For Each f As Form In Application.OpenForms
+            If f.Visible AndAlso f.GetType.Name = "DialogForm" Then
+                Dim dialog As Object = GetField(f, "owner")
+                CType(GetField(dialog, "fileNameComboBox"), ComboBox).Text = fileName
+                CType(GetField(dialog, "openSaveButton"), Button).PerformClick()
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    Private Shared Function GetField(ByVal o As Object, ByVal name As String) As Object
+        Dim t As Type = o.GetType
+        Do While t IsNot Nothing
+            Dim f As FieldInfo = t.GetField(name, Flags)
+            If f IsNot Nothing Then Return f.GetValue(o)
+            t = t.BaseType
+        Loop
+        Return Nothing
+    End Function
+
+    Protected Shared Function FindButton(ByVal parent As Control, ByVal text As String) As Button
+        For Each c As Control In parent.Controls
+            If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then Return CType(c, Button)
+            Dim b As Button = FindButton(c, text)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    Public Shared ReadOnly SampleData As String() = { _
+        Path.Combine(ProgramRunner.BinDir, "../../data/sample-master.sql"), _
+        Path.Combine(ProgramRunner.BinDir, "../../data/sample-disk1.sql"), _
+        Path.Combine(ProgramRunner.BinDir, "../../data/sample-disk3.sql")}
+
+    ''' <summary>
+    ''' Runs a script on fresh sample databases with the HMDA settings (tips off; warning and display
+    ''' limits as given); returns the log.
+    ''' </summary>
+    Public Shared Function RunOnSample(ByVal script As Type, ByRef dir As String, Optional ByVal warning As String = "5000", Optional ByVal maxDisplay As String = "50000") As String
+        dir = ProgramRunner.MakeDatabases(SampleData)
+        For Each setting As String() In New String()() {New String() {"AppName", "HMDA"}, New String() {"CDCount", "3"}, New String() {"TIPS", "NO"}, _
+                                                          New String() {"Warning", warning}, New String() {"MaxDisplayCount", maxDisplay}}
+            ProgramRunner.SetConfig(setting(0), setting(1))
+        Next
+        Dim log As String = ProgramRunner.Run(dir, script)
+        Console.WriteLine(log)
+        StringAssert.DoesNotContain("ERROR", log)
+        Return log
+    End Function
+End Class
