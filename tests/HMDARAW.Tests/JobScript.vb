@@ -85,7 +85,7 @@ Public MustInherit Class JobScript
         button.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))
     End Sub
 
-    Protected Shared Function FindButton(ByVal parent As Control, ByVal text As String) As Button
+    Friend Shared Function FindButton(ByVal parent As Control, ByVal text As String) As Button
         For Each c As Control In parent.Controls
             If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then Return CType(c, Button)
             Dim b As Button = FindButton(c, text)
@@ -99,7 +99,7 @@ Public MustInherit Class JobScript
     ''' Save/Open button; False when none is open.
     ''' (Mono's file dialog is a form that holds its CommonDialog in the field "owner".)
     ''' </summary>
-    Protected Shared Function AnswerFileDialog(ByVal fileName As String) As Boolean
+    Friend Shared Function AnswerFileDialog(ByVal fileName As String) As Boolean
         For Each f As Form In Application.OpenForms
             If f.Visible AndAlso f.GetType.Name = "DialogForm" Then
                 Dim dialog As Object = GetField(f, "owner")

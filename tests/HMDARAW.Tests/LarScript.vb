@@ -23,7 +23,7 @@ Public MustInherit Class LarScript
             If Not f.Visible Then Continue For
             If f.GetType.Name.Contains("MessageBox") Then
                 log.AppendLine("MESSAGE " & CStr(f.GetType.GetField("msgbox_text", Flags).GetValue(f)))
-                Dim b As Button = If(FindButton(f, "Yes"), FindButton(f, "OK"))
+                Dim b As Button = If(JobScript.FindButton(f, "Yes"), JobScript.FindButton(f, "OK"))
                 If b Is Nothing Then f.Close() Else b.PerformClick()
                 Return
             End If
@@ -85,38 +85,6 @@ Public MustInherit Class LarScript
 
     Protected Function Sequences() As String
         Return String.Join(" ", Search.LarRowCollection.Cast(Of HMDARAW.classLarRow).Select(Function(r) r.sequence).OrderBy(Function(s) s))
-    End Function
-
-    ''' <summary>Answers Mono's open file dialog (a form holding its FileDialog in "owner") with a file name.</summary>
-    Protected Shared Function AnswerFileDialog(ByVal fileName As String) As Boolean
-        For Each f As Form In Application.OpenForms
-            If f.Visible AndAlso f.GetType.Name = "DialogForm" Then
-                Dim dialog As Object = GetField(f, "owner")
-                CType(GetField(dialog, "fileNameComboBox"), ComboBox).Text = fileName
-                CType(GetField(dialog, "openSaveButton"), Button).PerformClick()
-                Return True
-            End If
-        Next
-        Return False
-    End Function
-
-    Private Shared Function GetField(ByVal o As Object, ByVal name As String) As Object
-        Dim t As Type = o.GetType
-        Do While t IsNot Nothing
-            Dim f As FieldInfo = t.GetField(name, Flags)
-            If f IsNot Nothing Then Return f.GetValue(o)
-            t = t.BaseType
-        Loop
-        Return Nothing
-    End Function
-
-    Protected Shared Function FindButton(ByVal parent As Control, ByVal text As String) As Button
-        For Each c As Control In parent.Controls
-            If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then Return CType(c, Button)
-            Dim b As Button = FindButton(c, text)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
     End Function
 
     Public Shared ReadOnly SampleData As String() = { _

@@ -206,7 +206,7 @@ Public Class LarSearchTests
                     ' No rows on screen: the export reads the disks.
                     Return Later(AddressOf Search.btnExport.PerformClick)
                 Case 1
-                    Return AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "disk.csv"))
+                    Return JobScript.AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "disk.csv"))
                 Case 2
                     If Not Exported(log, 1) Then Return False
                     Return Later(AddressOf Search.btnDisplayLAR.PerformClick)
@@ -214,7 +214,7 @@ Public Class LarSearchTests
                     If Not Displayed() Then Return False
                     Return Later(AddressOf Search.btnExport.PerformClick)
                 Case 4
-                    Return AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "grid.txt"))
+                    Return JobScript.AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "grid.txt"))
                 Case 5
                     If Not Exported(log, 2) Then Return False
                     Return Finish()
@@ -252,7 +252,7 @@ Public Class LarSearchTests
                     title.txtTitle.Text = "Hometown loans"
                     title.btnOK.PerformClick()
                 Case 2
-                    Return AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "hometown.sdf"))
+                    Return JobScript.AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "hometown.sdf"))
                 Case 3
                     If Not Search.lblSnapShot.Visible Then Return False
                     log.AppendLine("SAVED " & Search.lblTotalCount.Text)
@@ -271,7 +271,7 @@ Public Class LarSearchTests
                     If Search.GetDataGridRecordCount > 0 Then Return False
                     Return Later(AddressOf Search.btnExport.PerformClick)
                 Case 7
-                    Return AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "snapshot.dat"))
+                    Return JobScript.AnswerFileDialog(Path.Combine(Directory.GetCurrentDirectory, "snapshot.dat"))
                 Case 8
                     If Not Exported(log, 1) Then Return False
                     Return Later(AddressOf Search.btnLoadSnapshot.PerformClick)
