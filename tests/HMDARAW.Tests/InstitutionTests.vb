@@ -2,17 +2,12 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class InstitutionTests
 
-    Public Shared ReadOnly SampleData As String() = { _
-        Path.Combine(ProgramRunner.BinDir, "../../data/sample-master.sql"), _
-        Path.Combine(ProgramRunner.BinDir, "../../data/sample-disk1.sql"), _
-        Path.Combine(ProgramRunner.BinDir, "../../data/sample-disk3.sql")}
-
     ''' <summary>Runs the program on the sample databases made in a new folder, dir.</summary>
     Public Shared Function RunJob(ByVal script As Type, Optional ByRef dir As String = Nothing) As String
         ProgramRunner.SetConfig("TIPS", "NO")
         ProgramRunner.SetConfig("AppName", "HMDA")
         ProgramRunner.SetConfig("CDCount", "3")
-        dir = ProgramRunner.MakeDatabases(SampleData)
+        dir = ProgramRunner.MakeDatabases(ProgramRunner.SampleData)
         Return ProgramRunner.Run(dir, script)
     End Function
 

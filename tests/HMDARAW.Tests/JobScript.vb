@@ -21,22 +21,14 @@ Public MustInherit Class JobScript
     Protected MustOverride Function Run(ByVal frame As HMDARAW.frmFrame, ByVal log As Text.StringBuilder) As Boolean
 
     Public Sub Tick(ByVal tick As Integer, ByVal log As Text.StringBuilder) Implements IScript.Tick
-        For Each f As Form In Application.OpenForms
-            If Not f.Visible Then Continue For
-            If f.GetType.Name.Contains("MessageBox") Then
-                Dim text As FieldInfo = f.GetType.GetField("msgbox_text", Flags)
-                LastMessage = CStr(text.GetValue(f))
-                log.AppendLine("MESSAGE " & f.Text & ": " & LastMessage)
-                ' Yes (the disk space question) or OK.
-                Dim button As Button = If(FindButton(f, "Yes"), FindButton(f, "OK"))
-                If button Is Nothing Then f.Close() Else button.PerformClick()
-                Return
-            End If
-            If f.Controls.Count = 1 AndAlso f.Controls(0).GetType.Name = "ucSplashScreen" Then
-                f.Hide()
-                Return
-            End If
-        Next
+        ' Yes (the disk space question) or OK.
+        Dim caption As String = Nothing
+        Dim text As String = ProgramRunner.AnswerOpenDialog(caption)
+        If text <> "" Then
+            LastMessage = text
+            log.AppendLine("MESSAGE " & caption & ": " & LastMessage)
+        End If
+        If text IsNot Nothing Then Return
         Dim frame As HMDARAW.frmFrame = CType(ProgramRunner.FindForm("frmFrame"), HMDARAW.frmFrame)
         ' The frame's Load has ended once the LAR search screen is docked in it.
         If _done OrElse frame Is Nothing OrElse HMDARAW.classReferenceManager._frmLarSearch.Dock <> DockStyle.Fill Then Return

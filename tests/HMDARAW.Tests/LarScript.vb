@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' A stage-by-stage script on the running program's LAR search screen. Each tick, once the frame
 ''' has loaded, first answers an open message box (logged; "Yes" when offered, else "OK") and then
@@ -9,7 +7,6 @@ Imports System.Reflection
 Public MustInherit Class LarScript
     Implements IScript
 
-    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
     Protected Stage As Integer
     Protected Search As HMDARAW.frmLarSearch
@@ -19,19 +16,9 @@ Public MustInherit Class LarScript
     Protected MustOverride Function Run(ByVal log As Text.StringBuilder) As Boolean
 
     Public Sub Tick(ByVal tick As Integer, ByVal log As Text.StringBuilder) Implements IScript.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If Not f.Visible Then Continue For
-            If f.GetType.Name.Contains("MessageBox") Then
-                log.AppendLine("MESSAGE " & CStr(f.GetType.GetField("msgbox_text", Flags).GetValue(f)))
-                Dim b As Button = If(JobScript.FindButton(f, "Yes"), JobScript.FindButton(f, "OK"))
-                If b Is Nothing Then f.Close() Else b.PerformClick()
-                Return
-            End If
-            If f.Controls.Count = 1 AndAlso f.Controls(0).GetType.Name = "ucSplashScreen" Then
-                f.Hide()
-                Return
-            End If
-        Next
+        Dim text As String = ProgramRunner.AnswerOpenDialog(Nothing)
+        If text <> "" Then log.AppendLine("MESSAGE " & text)
+        If text IsNot Nothing Then Return
         Frame = ProgramRunner.FindForm("frmFrame")
         If _done OrElse Frame Is Nothing Then Return
         Search = HMDARAW.classReferenceManager._frmLarSearch
@@ -87,17 +74,12 @@ Public MustInherit Class LarScript
         Return String.Join(" ", Search.LarRowCollection.Cast(Of HMDARAW.classLarRow).Select(Function(r) r.sequence).OrderBy(Function(s) s))
     End Function
 
-    Public Shared ReadOnly SampleData As String() = { _
-        Path.Combine(ProgramRunner.BinDir, "../../data/sample-master.sql"), _
-        Path.Combine(ProgramRunner.BinDir, "../../data/sample-disk1.sql"), _
-        Path.Combine(ProgramRunner.BinDir, "../../data/sample-disk3.sql")}
-
     ''' <summary>
     ''' Runs a script on fresh sample databases with the HMDA settings (tips off; warning and display
     ''' limits as given); returns the log.
     ''' </summary>
     Public Shared Function RunOnSample(ByVal script As Type, ByRef dir As String, Optional ByVal warning As String = "5000", Optional ByVal maxDisplay As String = "50000") As String
-        dir = ProgramRunner.MakeDatabases(SampleData)
+        dir = ProgramRunner.MakeDatabases(ProgramRunner.SampleData)
         For Each setting As String() In New String()() {New String() {"AppName", "HMDA"}, New String() {"CDCount", "3"}, New String() {"TIPS", "NO"}, _
                                                           New String() {"Warning", warning}, New String() {"MaxDisplayCount", maxDisplay}}
             ProgramRunner.SetConfig(setting(0), setting(1))

@@ -45,7 +45,7 @@ Public Class PmicTests
         ProgramRunner.SetConfig("CDCount", "1")
         Environment.SetEnvironmentVariable("APPNAME", "PMIC")
         Try
-            dir = ProgramRunner.MakeDatabases(InstitutionTests.SampleData)
+            dir = ProgramRunner.MakeDatabases(ProgramRunner.SampleData)
             log = ProgramRunner.Run(dir, GetType(PmicRun))
         Finally
             Environment.SetEnvironmentVariable("APPNAME", Nothing)

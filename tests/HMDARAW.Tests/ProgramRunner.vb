@@ -9,6 +9,11 @@ Public Class ProgramRunner
 
     Public Shared ReadOnly BinDir As String = Path.GetDirectoryName(GetType(ProgramRunner).Assembly.Location)
     Public Shared ReadOnly ConfigFile As String = Path.Combine(BinDir, "HMDARAW.exe.config")
+    ''' <summary>The sample rows of the tests: the master's and those of disks 1 and 3.</summary>
+    Public Shared ReadOnly SampleData As String() = { _
+        Path.Combine(BinDir, "../../data/sample-master.sql"), _
+        Path.Combine(BinDir, "../../data/sample-disk1.sql"), _
+        Path.Combine(BinDir, "../../data/sample-disk3.sql")}
     Private Shared ReadOnly DataDir As String = Path.GetFullPath(Path.Combine(BinDir, "../../../../008_HMDARAW/data"))
 
     ''' <summary>Makes the master, disk and snapshot template databases in a new folder.</summary>
@@ -94,18 +99,28 @@ Public Class ProgramRunner
         Return Nothing
     End Function
 
-    ''' <summary>Closes a message box or splash that is open, logging its text.</summary>
-    Public Shared Function AnswerDialogs(ByVal log As Text.StringBuilder) As Boolean
-        For Each f As Form In Application.OpenForms
-            If f.Visible AndAlso f.GetType.Name.Contains("MessageBox") Then
+    ''' <summary>
+    ''' Answers an open message box with "Yes" when it offers it, else "OK" (closing it when it
+    ''' has neither), or hides an open splash. Returns the message box's text (its caption in
+    ''' caption), "" for the splash, Nothing when neither is open.
+    ''' </summary>
+    Public Shared Function AnswerOpenDialog(ByRef caption As String) As String
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If Not f.Visible Then Continue For
+            If f.GetType.Name.Contains("MessageBox") Then
                 ' Mono's message box draws its text; it keeps it in the field msgbox_text.
-                Dim text As Reflection.FieldInfo = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                log.AppendLine("MESSAGE " & f.Text & ": " & If(text Is Nothing, "", CStr(text.GetValue(f))))
-                f.Close()
-                Return True
+                Dim text As String = CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                caption = f.Text
+                Dim button As Button = If(JobScript.FindButton(f, "Yes"), JobScript.FindButton(f, "OK"))
+                If button Is Nothing Then f.Close() Else button.PerformClick()
+                Return text
+            End If
+            If f.Controls.Count = 1 AndAlso f.Controls(0).GetType.Name = "ucSplashScreen" Then
+                f.Hide()
+                Return ""
             End If
         Next
-        Return False
+        Return Nothing
     End Function
 
     Public Shared Function AllText(ByVal c As Control) As String

@@ -7,7 +7,10 @@ Public Class StartTests
         Implements IScript
         Private _blnTipsClosed As Boolean
         Public Sub Tick(ByVal tick As Integer, ByVal log As Text.StringBuilder) Implements IScript.Tick
-            If ProgramRunner.AnswerDialogs(log) Then Return
+            Dim caption As String = Nothing
+            Dim text As String = ProgramRunner.AnswerOpenDialog(caption)
+            If text = "" AndAlso text IsNot Nothing Then log.AppendLine("SPLASH") : Return
+            If text IsNot Nothing Then log.AppendLine("MESSAGE " & caption & ": " & text) : Return
             Dim tips As Form = ProgramRunner.FindForm("frmTips")
             If tips IsNot Nothing Then
                 log.AppendLine("TIPS")
@@ -15,13 +18,6 @@ Public Class StartTests
                 _blnTipsClosed = True
                 Return
             End If
-            For Each f As Form In Application.OpenForms
-                If f.Visible AndAlso f.Controls.Count = 1 AndAlso f.Controls(0).GetType.Name = "ucSplashScreen" Then
-                    log.AppendLine("SPLASH")
-                    f.Hide()
-                    Return
-                End If
-            Next
             Dim frame As Form = ProgramRunner.FindForm("frmFrame")
             ' The frame's Load ends with the tip of the day (TIPS=YES in these starts).
             If frame IsNot Nothing AndAlso _blnTipsClosed Then
