@@ -15,8 +15,8 @@ namespace Sage.Data.File {
 		/// splits on both.
 		/// </summary>
 		static readonly string DIR_SEP = System.IO.Path.DirectorySeparatorChar.ToString();
-        static readonly string ALT_DIR_SEP = System.IO.Path.AltDirectorySeparatorChar.ToString();
-        static readonly char[] SEPS = { System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar };
+        static readonly string ALT_DIR_SEP = DIR_SEP == "/" ? @"\" : "/";
+        static readonly char[] SEPS = { '\\', '/' };
         /// <summary>
         /// This hashes ignoring case, like Compare and CompareTo, so names that differ only in case
         /// hash alike.
@@ -66,23 +66,23 @@ namespace Sage.Data.File {
 
 			try
 			{
-				// convert forward slashes to backslashes for Path() 
-				string nFullName =
-					path.Replace(System.IO.Path.AltDirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar);
+				// convert every separator to the one of the name's form (SepOf)
+				string sep = SepOf(path);
+				string nFullName = InForm(path);
 				
 				// save copy of volume to get directory path
-				vol = System.IO.Path.GetPathRoot(nFullName);
+				vol = GetPathRoot(nFullName);
 				// For "C:\dir\file.txt" the root "C:\" is trimmed to "C:", which lets the
 				// directory below start with a separator.
-				vol = vol.TrimEnd(System.IO.Path.DirectorySeparatorChar);
+				vol = vol.TrimEnd(sep[0]);
 
 				// remove volume from directory and fix separators
 				bool isRoot = false;
 				// This is null for a root such as "C:" and empty for a bare "file.txt".
-				string packedPath = System.IO.Path.GetDirectoryName(nFullName);
+				string packedPath = GetDirectoryName(nFullName);
 				if (packedPath == null)
 				{
-					dir = DIR_SEP;
+					dir = sep;
 					// This holds only when the whole name equals the volume, ignoring case. For
 					// example, "C:" qualifies but "C:\" does not.
 					isRoot = FileSystemName.Compare(vol, nFullName);
@@ -94,11 +94,11 @@ namespace Sage.Data.File {
 					// The directory name begins with the root, so cutting vol.Length characters
 					// leaves "\dir", which then becomes "\dir\".
 					dir = packedPath.Substring(vol.Length);
-					if (!dir.EndsWith(DIR_SEP))
-						dir = dir + DIR_SEP;
+					if (!dir.EndsWith(sep))
+						dir = dir + sep;
 				}
 
-                if (System.IO.Path.GetPathRoot(nFullName) == "/") vol = DIR_SEP; // a "/" path: its root is its volume, as "C:" is
+                if (GetPathRoot(nFullName) == "/") vol = sep; // a "/" path: its root is its volume, as "C:" is
                 // Root volumes encode this way
                 if (isRoot)
                 {
@@ -108,8 +108,9 @@ namespace Sage.Data.File {
                 }
                 else
                 {
-                    bn = System.IO.Path.GetFileNameWithoutExtension(nFullName);
-                    ext = System.IO.Path.GetExtension(nFullName);
+                    string fileName = nFullName.Substring(nFullName.LastIndexOfAny(SEPS) + 1);
+                    bn = System.IO.Path.GetFileNameWithoutExtension(fileName);
+                    ext = System.IO.Path.GetExtension(fileName);
                     name = nFullName;
                 }
 			}
@@ -196,10 +197,8 @@ namespace Sage.Data.File {
 				name.Append(ext);
 			}
 			
-            // The output uses only the primary separator, whatever form the inputs had.
-            name.Replace(System.IO.Path.AltDirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar);
-
-			return name.ToString();
+            // The output uses only the separator of its form, whatever form the inputs had.
+			return InForm(name.ToString());
 		}
 		#endregion
 		#region public non-virtual methods
@@ -278,7 +277,7 @@ namespace Sage.Data.File {
 		/// <summary>
         /// Returns boolean indicating whether a volume.
 		/// </summary>
-        public bool IsVolume { get { return (HasVolume && IsFolder && Directory == DIR_SEP || IsEmpty); } }
+        public bool IsVolume { get { return (HasVolume && IsFolder && Directory == SepOf(_fn) || IsEmpty); } }
         
 		/// <summary>
         /// Returns boolean indicating whether is an empty string.
@@ -509,7 +508,7 @@ namespace Sage.Data.File {
 			// gives {"\"}.
 			string[] dirs = dir.TrimEnd(SEPS).Split(SEPS);
 			if (dirs.Length > 0 && dirs[0] == string.Empty)
-				dirs[0] = DIR_SEP; // << Prepend root if present
+				dirs[0] = dir.Substring(0, 1); // << Prepend root if present
 			return dirs;
 		}
 
@@ -559,14 +558,14 @@ namespace Sage.Data.File {
 			if (path != null)
 			{
 				string pathName = name.ToString();
-                if (! pathName.StartsWith(DIR_SEP))
+                if (pathName.IndexOfAny(SEPS) != 0)
                     name.Insert(0, DIR_SEP);
 				// The base loses its trailing separators so the join uses exactly one. For
 				// example, "C:\" with {"a"} gives "C:\a\".
 				path = path.TrimEnd(SEPS);
 				name.Insert(0, path);
 			}
-			return name.ToString();
+			return InForm(name.ToString());
 		}
 
 		/// <summary>
@@ -596,6 +595,56 @@ namespace Sage.Data.File {
 			string comboDirs = CombineDirectories(null, bDirs, bStartIndex, bCount);
             // If comboDirs starts with a separator, Path.Combine returns comboDirs alone.
             return System.IO.Path.Combine(comboPath, comboDirs);
+		}
+
+		/// <summary>
+		/// The separator a name is written with: "\" for the Windows forms (a drive letter, a UNC
+		/// share or any "\" not after a leading "/"), which parse alike on every platform, else the
+		/// platform's own, so "/tmp/file.txt" and "notes/*.txt" keep their "/".
+		/// </summary>
+		static string SepOf(string path)
+		{
+			if (path.StartsWith("/") || path.IndexOf('\\') < 0 && (path.Length < 2 || path[1] != ':'))
+				return DIR_SEP;
+			return @"\";
+		}
+
+		/// <summary>
+		/// The name with every separator in the form SepOf gives it.
+		/// </summary>
+		static string InForm(string path)
+		{
+			char sep = SepOf(path)[0];
+			return path.Replace(sep == '/' ? '\\' : '/', sep);
+		}
+
+		/// <summary>
+		/// The root of a name in its form: "c:\" or "c:", "\\machine\share\", a leading separator,
+		/// or empty for a relative name.
+		/// </summary>
+		static string GetPathRoot(string path)
+		{
+			if (path.Length > 1 && path[1] == ':')
+				return path.Substring(0, path.Length > 2 && path.IndexOfAny(SEPS, 2, 1) == 2 ? 3 : 2);
+			if (path.StartsWith(@"\\"))
+			{
+				int share = path.IndexOf('\\', 2);
+				int end = share < 0 ? -1 : path.IndexOf('\\', share + 1);
+				return end < 0 ? path : path.Substring(0, end + 1);
+			}
+			return path.IndexOfAny(SEPS) == 0 ? path.Substring(0, 1) : string.Empty;
+		}
+
+		/// <summary>
+		/// The name up to its last separator, the root kept whole; null when the name is a root.
+		/// </summary>
+		static string GetDirectoryName(string path)
+		{
+			string root = GetPathRoot(path);
+			if (path.Length <= root.Length)
+				return null;
+			int last = path.LastIndexOfAny(SEPS);
+			return last < root.Length ? root : path.Substring(0, last);
 		}
 		#endregion
 		#region IComparable members
