@@ -71,10 +71,10 @@ namespace Sage.Data.File {
 				string nFullName = InForm(path);
 				
 				// save copy of volume to get directory path
-				vol = GetPathRoot(nFullName);
+				string root = GetPathRoot(nFullName);
 				// For "C:\dir\file.txt" the root "C:\" is trimmed to "C:", which lets the
 				// directory below start with a separator.
-				vol = vol.TrimEnd(sep[0]);
+				vol = root.TrimEnd(sep[0]);
 
 				// remove volume from directory and fix separators
 				bool isRoot = false;
@@ -98,7 +98,7 @@ namespace Sage.Data.File {
 						dir = dir + sep;
 				}
 
-                if (GetPathRoot(nFullName) == "/") vol = sep; // a "/" path: its root is its volume, as "C:" is
+                if (root == "/") vol = sep; // a "/" path: its root is its volume, as "C:" is
                 // Root volumes encode this way
                 if (isRoot)
                 {
