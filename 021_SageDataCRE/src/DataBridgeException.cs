@@ -345,6 +345,7 @@ namespace Sage.Data.CRE {
 		NONE	= 0,
 		LOCK	= 1,
 		UNLOCK	= 2,
+		NoLock = NONE, ReadCurrentPassive = NONE, LockOnScan = LOCK, UnlockAll = UNLOCK,
 	}//public enum LockActions
 
 	/// <summary>
@@ -363,6 +364,8 @@ namespace Sage.Data.CRE {
 		CAN_WRITE						= 0x0004,
 		/// <summary>Turns off the cursor manager's cache coherency control for cursors opened via the Connection.</summary>
 		DISABLE_CACHE_COHERENCY_MANAGER	= 0x0008,
+		NONE = NO_OPTIONS, Security = RLS_ON, CompatibilityCheck = OPEN_COMPATIBLE, WriteCapability = CAN_WRITE,
+		DisableCacheCoherencyManager = DISABLE_CACHE_COHERENCY_MANAGER, NOT_CONNECTION_CACHE_ENABLED = DISABLE_CACHE_COHERENCY_MANAGER,
 	}	//public enum OpenOptions
 
 	/// <summary>
@@ -413,6 +416,7 @@ namespace Sage.Data.CRE {
 		INSERT = 0,
 		UPDATE = 1,
 		DELETE = 2,
+		Insert = INSERT, Update = UPDATE, Delete = DELETE,
 	}//public enum QueryType
 
 	#endregion IDataBridgeEx

@@ -22,6 +22,11 @@ namespace Sage.Data.CRE.Transactional {
 		DenyNone	= 0x0000,
 		DenyWrite	= 0x0002,
 		DenyAll		= 0x0004,
+		Compatible	= 0x0008,
+		New			= 0x0010,
+		Idle		= 0x0020,
+		Read		= ReadOnly,
+		Write		= ReadWrite,
 	}//public enum CursorMode
 	#endregion CursorMode
 
@@ -30,6 +35,7 @@ namespace Sage.Data.CRE.Transactional {
 		Open,
 		Broken,
 		Closed,
+		CatalogOpened = Open, CatalogOpenedBroken = Broken, CatalogOpenedClosed = Closed,
 	}//public enum CursorState
 	#endregion CursorState
 
@@ -40,7 +46,8 @@ namespace Sage.Data.CRE.Transactional {
 		/// </summary>
 		NONE = 0,
 		AND  = 1,
-		OR   = 2
+		OR   = 2,
+		And = AND, Or = OR
 	}//public enum FilterConnector
 	#endregion FilterConnector
 
@@ -56,7 +63,10 @@ namespace Sage.Data.CRE.Transactional {
 		LT		= 4,
 		LE		= 5,
 		LIKE	= 6,
-		NOTLIKE = 7
+		NOTLIKE = 7,
+		EQUAL = EQ, NEQUAL = NE, GTHAN = GT, GTHANEQUAL = GE, LTHAN = LT, LTHANEQUAL = LE,
+		Equal = EQ, NotEqual = NE, GreaterThan = GT, GreaterThanEqual = GE, LessThan = LT, LessThanEqual = LE, Like = LIKE,
+		BetweenBounds = EQ, GreaterOrEqual = GE, LessOrEqual = LE, NotLike = NOTLIKE
 	}//public enum FilterCompareOperator
 	#endregion FilterCompareOperator
 }//namespace Sage.Data.CRE.Transactional
