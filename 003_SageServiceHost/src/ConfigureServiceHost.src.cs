@@ -105,15 +105,15 @@ namespace Sage.ServiceHost {
         // The host name comparison ignores case.
         if (serverNameIsMyIPAddress || 0 == String.Compare(serverName, Dns.GetHostName(), true, CultureInfo.InvariantCulture)) {
           _operationModes = OperationModes.Server;
-          _workstationConnectedState = WorkstationConnectedState.Online;
+          _workstationConnectedState = WorkstationConnectedState.Connected;
           _serverName = serverName;
         } else {
           _operationModes = OperationModes.Workstation;
           try {
-            // A rejected name is never put on the ping command line; it is reported as Offline
+            // A rejected name is never put on the ping command line; it is reported as Disconnected
             // instead.
             if (!IsValidPingTarget(serverName)) {
-              _workstationConnectedState = WorkstationConnectedState.Offline;
+              _workstationConnectedState = WorkstationConnectedState.Disconnected;
             } else {
               // ping & wait for no more than 5-sec with 1 packet
               const int count = 1;
@@ -132,9 +132,9 @@ namespace Sage.ServiceHost {
               InfoTrace.WriteLine(this, "ping serverName={0} pingProcess.ExitCode={1}", serverName, pingProcess.ExitCode);
               VerboseTrace.WriteLine(this, pingProcess.StandardOutput.ReadToEnd());
               if (0 == pingProcess.ExitCode) {
-                _workstationConnectedState = WorkstationConnectedState.Online;
+                _workstationConnectedState = WorkstationConnectedState.Connected;
               } else {
-                _workstationConnectedState = WorkstationConnectedState.Offline;
+                _workstationConnectedState = WorkstationConnectedState.Disconnected;
               }
             }
           } catch (System.Exception ex) {
@@ -142,12 +142,12 @@ namespace Sage.ServiceHost {
             // on first run. The mode stays Workstation and the name is still recorded.
             ErrorTrace.WriteLine(this, ex.ToString());
           }
-          // The name is kept whether the ping result is Online or Offline.
+          // The name is kept whether the ping result is Connected or Disconnected.
           _serverName = serverName;
         }
       } else {
         _operationModes = OperationModes.Server;
-        _workstationConnectedState = WorkstationConnectedState.Online;
+        _workstationConnectedState = WorkstationConnectedState.Connected;
         _serverName = Dns.GetHostName();
       }
       _initialized = true;

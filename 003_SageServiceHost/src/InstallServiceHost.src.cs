@@ -4,7 +4,7 @@ using System.Globalization;
 using System.IO;
 using System.Net;
 using Sage.Configuration;
-using Sage.Configuration.Paths;
+using static Sage.Configuration.Paths;
 
 namespace Sage.ServiceHost {
   /// <summary>

@@ -11,7 +11,7 @@ namespace Sage.ServiceHost
 		/// <summary>
 		/// <see cref="String"/>.  The friendly assembly name of Sage.Messaging.  Appears here for efficiency.
 		/// </summary>
-		public const string TSMessagingInterfaces = "TSMessagingInterfaces";
+		public const string TSMessagingInterfaces = "Sage.Core";
 
 		/// <summary>
 		/// <see cref="String"/>.  The default type name for a Sage.Messaging.IMessageChannel.  Appears here for efficiency.

@@ -347,6 +347,14 @@ namespace Sage.ServiceHost
 			// Never returns false; every failure path throws.
 			bool result = false;
 
+			// Mono on Unix has no service manager (ServiceController throws NotImplementedException):
+			// there the host's ready event alone tells that it runs.
+			if (Environment.OSVersion.Platform == PlatformID.Unix)
+			{
+				WaitForHostReady();
+				return true;
+			}
+
 			using (ServiceController serviceController = new ServiceController("Sage.ServiceHost.Host"))
 			{
 				// Verify service is installed.  Normally if no installed, then we throw an InvalidOperationException

@@ -41,7 +41,7 @@ namespace Sage.ServiceHost
 			}
 		}
 
-		void ITargetCache.RemoveRunningTargets( string msgId )
+		public void RemoveRunningTargets( string msgId )
 		{
 			lock( this )
 			{
@@ -57,17 +57,17 @@ namespace Sage.ServiceHost
 			}
 		}
 
-		void ITargetCache.AddUniversalTarget( object target )
+		public void AddUniversalTarget( object target )
 		{
 			ThrowNotImplementedException( "AddUniversalTarget" );	// Will throw NotImplementedException
 		}
 
-		void ITargetCache.RemoveUniversalTarget( object target )
+		public void RemoveUniversalTarget( object target )
 		{
 			ThrowNotImplementedException( "RemoveUniversalTarget" );	// Will throw NotImplementedException
 		}
 
-		void ITargetCache.RemoveUniversalTargets()
+		public void RemoveUniversalTargets()
 		{
 			ThrowNotImplementedException( "RemoveUniversalTargets" );	// Will throw NotImplementedException
 		}
