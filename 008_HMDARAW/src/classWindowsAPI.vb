@@ -41,8 +41,13 @@ Public Class classWindowsAPI
         Dim result As Long
         Dim tempTotalSpace, tempTotalFreeSpace, tempFreeBytes As Long
         Try
-            'Get the drive space
-            result = GetDiskFreeSpaceEx(strDrive, tempFreeBytes, tempTotalSpace, tempTotalFreeSpace)
+            'Get the drive space: the framework's DriveInfo for kernel32 GetDiskFreeSpaceEx, missing under Mono
+            Dim drive As New System.IO.DriveInfo(System.IO.Path.GetFullPath(strDrive))
+            If drive.IsReady Then
+                tempTotalSpace = drive.TotalSize
+                tempTotalFreeSpace = drive.TotalFreeSpace
+                result = 1
+            End If
             '> 0 (1) means success
             If result > 0 Then
                 lngTotalSpace = HMDARawData.BytesToKB(tempTotalSpace)

@@ -235,6 +235,12 @@ Public Class LarSearchTests
         Assert.IsTrue(txt.All(Function(l) l.Split(CChar(vbTab)).Length = 45 AndAlso l.StartsWith("2012" & vbTab & "0000024680" & vbTab & "7" & vbTab)), txt(0))
         ' Both hold the same loans (the sequence is field 38).
         CollectionAssert.AreEquivalent(csv.Select(Function(l) l.Split(","c)(37)).ToArray, txt.Select(Function(l) l.Split(CChar(vbTab))(37)).ToArray)
+        ' The NUMERIC(5,2) percentages keep their two decimals: loan 22 holds 12.5 and 95.4 (fields 40 and 42).
+        Dim loan22 As String() = txt.Select(Function(l) l.Split(CChar(vbTab))).Single(Function(f) f(37) = "0000022")
+        CollectionAssert.AreEqual({"012.50", "095.40"}, {loan22(39), loan22(41)})
+        StringAssert.Contains(",012.50,", csv.Single(Function(l) l.Split(","c)(37) = "0000022"))
+        ' The free disk space is read, so nothing asks whether to go on without it.
+        StringAssert.DoesNotContain("unable to determine the available disk space", log)
         Assert.AreEqual(2, Regex.Matches(log, "MESSAGE Export of LAR records completed!").Count)
     End Sub
 

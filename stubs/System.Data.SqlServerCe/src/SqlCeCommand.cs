@@ -46,7 +46,7 @@ namespace System.Data.SqlServerCe
             inner.Transaction = Connection.Pending;
             inner.CommandText = CommandType == CommandType.TableDirect
                 ? "SELECT * FROM \"" + CommandText.Trim() + "\""
-                : SqlCeDialect.ToSqlite(CommandText);
+                : SqlCeDialect.ToSqlite(CommandText, Connection.Scales);
             return inner;
         }
 

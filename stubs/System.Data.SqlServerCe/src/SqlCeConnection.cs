@@ -1,5 +1,6 @@
 // Stand-in for SQL Server Compact's SqlCeConnection: the .sdf file named by "Data Source" is
 // opened as a SQLite database through Mono.Data.Sqlite.
+using System.Collections.Generic;
 using System.Data.Common;
 using System.IO;
 using Mono.Data.Sqlite;
@@ -43,7 +44,31 @@ namespace System.Data.SqlServerCe
         public override string ServerVersion => Inner.ServerVersion;
         public override ConnectionState State => Inner.State;
 
-        public override void Open() => Inner.Open();
+        public override void Open()
+        {
+            Inner.Open();
+            scales = null;
+        }
+
+        Dictionary<string, int> scales;
+
+        // Declared scale of each numeric(p,s)/decimal(p,s) column of the database, by column name.
+        internal Dictionary<string, int> Scales
+        {
+            get
+            {
+                if (scales != null) return scales;
+                scales = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase);
+                using (var columns = new SqliteCommand("SELECT c.name, c.type FROM sqlite_master t, pragma_table_info(t.name) c WHERE t.type = 'table'", Inner))
+                using (var reader = columns.ExecuteReader())
+                    while (reader.Read())
+                    {
+                        int scale = SqlCeDialect.Scale(reader.GetString(1));
+                        if (scale >= 0) scales[reader.GetString(0)] = scale;
+                    }
+                return scales;
+            }
+        }
 
         public override void Close()
         {

@@ -4,6 +4,9 @@
 // Rules (string literals are never touched):
 // - CONVERT(type, x) becomes CAST(x AS type). The type name keeps its length/precision; SQLite
 //   reads nchar/nvarchar as text, integer as integer and numeric(p,s) as a number.
+// - A numeric(p,s) column made text (the x of CONVERT to a char type, or of LEN) becomes
+//   SCALED(x, s), its value with the column's s decimals, as SQL Server Compact writes it
+//   (11.2 in a numeric(5,2) column is "11.20"); SQLite itself keeps no scale.
 // - '+' after an operand (a name, a literal or ')') becomes '||'. The program uses '+' only to join
 //   strings (codes padded with REPLICATE/substring, export lines, respid+agycd), never for
 //   arithmetic; a '+' after an operator or '(' is a sign and stays.
@@ -14,16 +17,31 @@
 using System.Collections.Generic;
 using System.Globalization;
 using System.Text;
+using System.Text.RegularExpressions;
 using Mono.Data.Sqlite;
 
 namespace System.Data.SqlServerCe
 {
     static class SqlCeDialect
     {
-        public static string ToSqlite(string sql)
+        public static string ToSqlite(string sql, IDictionary<string, int> scales)
         {
             var tokens = Tokenize(sql);
-            return Translate(tokens, 0, tokens.Count);
+            return Translate(tokens, 0, tokens.Count, scales, false);
+        }
+
+        // The s of a declared type numeric(p,s) or decimal(p,s); -1 for any other type.
+        internal static int Scale(string declaredType)
+        {
+            var match = Regex.Match(declaredType ?? "", @"^\s*(numeric|decimal)\s*\(\s*\d+\s*,\s*(\d+)\s*\)", RegexOptions.IgnoreCase);
+            return match.Success ? int.Parse(match.Groups[2].Value, CultureInfo.InvariantCulture) : -1;
+        }
+
+        // A number with exactly the given count of decimals (11.2 with scale 2 is 11.20).
+        internal static decimal ToScale(object value, int scale)
+        {
+            var text = Convert.ToDecimal(value, CultureInfo.InvariantCulture).ToString("F" + scale, CultureInfo.InvariantCulture);
+            return decimal.Parse(text, CultureInfo.InvariantCulture);
         }
 
         // Tokens: a quoted literal, a run of blanks, a number, a (dotted) name, or one other character.
@@ -52,7 +70,8 @@ namespace System.Data.SqlServerCe
             return tokens;
         }
 
-        static string Translate(List<string> t, int from, int to)
+        // asText: the range is made text, so a numeric(p,s) column in it keeps its scale.
+        static string Translate(List<string> t, int from, int to, IDictionary<string, int> scales, bool asText)
         {
             var sql = new StringBuilder();
             for (int i = from; i < to; i++)
@@ -64,8 +83,22 @@ namespace System.Data.SqlServerCe
                     int close = Close(t, open), comma = open + 1;
                     while (comma < close && t[comma] != ",") comma = t[comma] == "(" ? Close(t, comma) + 1 : comma + 1;
                     string type = string.Concat(t.GetRange(open + 1, comma - open - 1)).Trim();
-                    sql.Append("CAST(").Append(Translate(t, comma + 1, close).Trim()).Append(" AS ").Append(type).Append(')');
+                    bool toText = Regex.IsMatch(type, @"^n?(var)?char\b", RegexOptions.IgnoreCase);
+                    sql.Append("CAST(").Append(Translate(t, comma + 1, close, scales, toText).Trim()).Append(" AS ").Append(type).Append(')');
                     i = close;
+                    continue;
+                }
+                if (token.Equals("len", StringComparison.OrdinalIgnoreCase) && open < to && t[open] == "(")
+                {
+                    int close = Close(t, open);
+                    sql.Append(token).Append('(').Append(Translate(t, open + 1, close, scales, true)).Append(')');
+                    i = close;
+                    continue;
+                }
+                int scale;
+                if (asText && IsNameChar(token[0]) && (open >= to || t[open] != "(") && scales.TryGetValue(token.Substring(token.LastIndexOf('.') + 1), out scale))
+                {
+                    sql.Append("SCALED(").Append(token).Append(", ").Append(scale).Append(')');
                     continue;
                 }
                 if (token == "+" && EndsOperand(Previous(t, i, from))) token = "||";
@@ -110,6 +143,7 @@ namespace System.Data.SqlServerCe
         {
             SqliteFunction.RegisterFunction(typeof(Replicate));
             SqliteFunction.RegisterFunction(typeof(Len));
+            SqliteFunction.RegisterFunction(typeof(Scaled));
         }
 
         static string Text(object value) => Convert.ToString(value, CultureInfo.InvariantCulture);
@@ -131,6 +165,14 @@ namespace System.Data.SqlServerCe
         class Len : SqliteFunction
         {
             public override object Invoke(object[] args) => args[0] is DBNull ? (object)DBNull.Value : (long)Text(args[0]).TrimEnd(' ').Length;
+        }
+
+        // SCALED(x, s): the number x as text with s decimals; NULL for NULL, text as it is.
+        [SqliteFunction(Name = "SCALED", Arguments = 2, FuncType = FunctionType.Scalar)]
+        class Scaled : SqliteFunction
+        {
+            public override object Invoke(object[] args) => args[0] is DBNull || args[0] is string ? args[0]
+                : Text(SqlCeDialect.ToScale(args[0], Convert.ToInt32(args[1], CultureInfo.InvariantCulture)));
         }
     }
 }
