@@ -5,7 +5,7 @@ namespace Sage.Data.CRE.Transactional
     /// <summary>
     /// DataFolder is an IVirtualDataFolder C# implementation.
     /// </summary>
-    public sealed class DataFolder : IVirtualDataFolder
+    public sealed partial class DataFolder : IVirtualDataFolder
     {
 
         private IntPtr m_handle;

@@ -5,7 +5,7 @@ namespace Sage.Data.CRE.Transactional
 	/// <summary>
 	/// Special utility class for the TSMarshal CRE provider.
 	/// </summary>
-	public sealed class DataFormat
+	public sealed partial class DataFormat
 	{
 		/// <summary>
 		/// True when any character is not a letter or digit; empty text gives false, and null text

@@ -1,6 +1,6 @@
 namespace Sage.Data.CRE.Transactional
 {
-	public sealed class TransactionGroup
+	public sealed partial class TransactionGroup
 	{
 		private int m_number;
 		public int Number

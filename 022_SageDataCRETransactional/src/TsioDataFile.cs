@@ -71,7 +71,7 @@ namespace Sage.Data.CRE.Transactional
     /// <summary>
     /// Returns 0 for any key number and always reports the key as inactive.
     /// </summary>
-    public int IsKeyActive(int keynumber, ref bool result)
+    public int IsKeyActive(int keynumber, out bool result)
     {
       // Ignore request for key activation and return inactive key state.
 

@@ -3,7 +3,7 @@ namespace Sage.Data.CRE.Transactional
 	/// <summary>
 	/// Identifies a dictionary by file number alone, with no data folder.
 	/// </summary>
-	public sealed class TsioDictionary : IVirtualDictionary
+	public sealed partial class TsioDictionary : IVirtualDictionary
 	{
 		private int m_fileNum;
 		public TsioDictionary(int fileNum)

@@ -6,7 +6,7 @@ namespace Sage.Data.CRE.Transactional
 	/// TsioDictionaryFile is an IVirtualDictionaryFile C# implementation that connects to an .mkde
 	/// Btrieve (as opposed to TPS) file.
 	/// </summary>
-	public sealed class TsioDictionaryFile : IVirtualDictionaryFile
+	public sealed partial class TsioDictionaryFile : IVirtualDictionaryFile
 	{
 		private string m_filename;
 		private CursorMode m_mode;

@@ -156,7 +156,7 @@ namespace Sage.Data.CRE.Transactional
 
         public bool FetchLast(int keyNum, bool doLock)
         {
-            short status = Module.tsio_rd_previous((short)m_fileNum, (short)m_recNum, (short)keyNum, (short)(doLock ? 1 : 0));
+            short status = Module.tsio_rd_last((short)m_fileNum, (short)m_recNum, (short)keyNum, (short)(doLock ? 1 : 0));
             return HandleError(status, true, "FetchLast");
         }
 

@@ -2,7 +2,7 @@ using System.Runtime.InteropServices;
 
 namespace Sage.Data.CRE.Transactional
 {
-	public sealed class XioDictionary : IVirtualDictionary
+	public sealed partial class XioDictionary : IVirtualDictionary
 	{
 		private IVirtualDataFolder m_df;
 		private int m_fileNum;

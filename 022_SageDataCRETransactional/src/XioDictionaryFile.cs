@@ -6,7 +6,7 @@ namespace Sage.Data.CRE.Transactional
     /// XioDictionaryFile is an IVirtualDictionaryFile C# implementation that connects to an .mkde
     /// Xtrieve (as opposed to TPS) file.
     /// </summary>
-    public sealed class XioDictionaryFile : IVirtualDictionaryFile
+    public sealed partial class XioDictionaryFile : IVirtualDictionaryFile
     {
         private IVirtualDataFolder m_df;
         private string m_filename;

@@ -4,8 +4,6 @@ namespace Sage.Data.CRE
     using System.Collections;
     using System.Data;
     using System.IO;
-    using Sage.Data.CRE.Marshal;
-    using Sage.Data.CRE.Interfaces;
 
     /// <summary>
     /// Static cache of dictionary tables shared by every connection. Keys start with the

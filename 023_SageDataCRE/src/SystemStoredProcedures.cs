@@ -7,10 +7,8 @@ using System.Collections.Specialized;
 using System.Xml.Serialization;
 
 using Sage.Configuration;
-using Sage.Connection;
 
 using Sage.Data.CRE;
-using Sage.Data.RecordIdentifier;
 
 using Sage.Data.AOF;
 

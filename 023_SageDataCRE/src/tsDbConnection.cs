@@ -295,7 +295,7 @@ namespace Sage.Data.CRE
 				}
 				// A new bridge is created on every open, and the events are subscribed on that new
 				// bridge each time.
-				_dataBridge = new Marshal.DataBridge();
+				_dataBridge = new Sage.Data.CRE.DataBridge();
 				// The flags start empty and are OR'd together. Row-level security is on unless the
 				// string turns it off.
 				OpenOptions opts = (OpenOptions) 0;

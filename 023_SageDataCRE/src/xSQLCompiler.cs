@@ -40,12 +40,10 @@ namespace Sage.Data.CRE
 			CodeGeneratorOptions cgo = new CodeGeneratorOptions();
 			cgo.BlankLinesBetweenMembers = false;
 			cgo.BracingStyle = "C";	//Others are Block and C
-			// The helper code is appended after the generated namespace and is compiled as the
-			// same source.
+			// The helper code is compiled beside the generated namespace as a second source, since
+			// its using directives cannot follow a namespace.
 			gcs.GenerateCodeFromNamespace(nameSpace, sw, cgo);
 			string source = sw.ToString();
-
-			source += GetHelperCode();
 
 			//Only add the attributes if we're generating to file
 			if (!temporary)
@@ -88,7 +86,7 @@ namespace Sage.Data.CRE
 			cps.ReferencedAssemblies.Add("System.Xml.dll");
 			cps.ReferencedAssemblies.Add("System.Data.dll");
 						
-			CompilerResults compile = ccs.CompileAssemblyFromSource(cps, source);
+			CompilerResults compile = ccs.CompileAssemblyFromSourceBatch(cps, new string[] { source, GetHelperCode() });
 
 			// Now check the results
 			try

@@ -1,8 +1,5 @@
 using System.Collections;
 
-using Sage.Data.CRE.Marshal;
-using Sage.Data.CRE.HStruct;
-
 using Microsoft.CSharp;
 using System.CodeDom;
 using System.CodeDom.Compiler;

@@ -325,18 +325,19 @@ namespace Sage.Data.CRE.Transactional
         {
             if (_state == ConnectState.Open)
             {
-                if (_df != null)
+                if (_db != null)
                 {
-                    // The folder goes first since it closes any cursors still open on its files.
-                    _df.Close(); // close files, df handles any open cursors
+                    _db.Close();
                 }
                 if (_tg != null)
                 {
                     _tg.Close();
                 }
-                if (_db != null)
+                if (_df != null)
                 {
-                    _db.Close();
+                    // The folder goes after the tables, which close their own files; it closes
+                    // the files of any cursors still open.
+                    _df.Close(); // close files, df handles any open cursors
                 }
 
                 _corruptFiles = null;

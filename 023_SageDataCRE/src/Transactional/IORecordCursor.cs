@@ -1,6 +1,4 @@
 using System;
-using Sage.Data.CRE.Interfaces;
-using Sage.Data.CRE.IO;
 
 namespace Sage.Data.CRE.Transactional
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections;
-using Sage.Data.CRE.Interfaces;
 
 namespace Sage.Data.CRE.Transactional
 {

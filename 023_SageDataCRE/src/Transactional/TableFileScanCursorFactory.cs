@@ -1,8 +1,6 @@
 using System;
 using System.Collections;
 using System.IO;
-using Sage.Data.CRE.Interfaces;
-using Sage.Data.CRE.IO;
 
 namespace Sage.Data.CRE.Transactional
 {
@@ -69,7 +67,7 @@ namespace Sage.Data.CRE.Transactional
 			object[] metaData =  new object[3] { typeTable, false , buffer["FILE_ID"] };
 			string scannerTableName = String.Format("{0}_{1}", filename, extension);
 			string path = Path.Combine(Path.Combine(directory, "PVData"), scannerTableName);
-			string pattern = String.Format("{0}.DCT", dataFiles ? extension : filename);
+			string pattern = String.Format("{0}.dct", dataFiles ? extension : filename);
 			scanner.AddSpecification(path, pattern, metaData);
 		}
 

@@ -1,14 +1,13 @@
 using System;
 using System.Collections;
+using System.IO;
 using System.Runtime.InteropServices;
 using System.Text;
 using Microsoft.Win32;
 
-// The accounting system's folder settings from the data access library (Sage.Configuration),
-// missing from the tree; only the members this part calls.
 namespace Sage.Configuration
 {
-	internal enum SystemModeEnum
+	public enum SystemModeEnum
 	{
 		Standalone,
 		Personal,
@@ -17,10 +16,11 @@ namespace Sage.Configuration
 	}
 
 	/// <summary>
-	/// The accounting system's settings, read once from HKLM Software\Solvinor\General (beside
+	/// Named folders of the installation, resolved through PathRegistrar (tsPath://Name), and the
+	/// accounting system's settings, read once from HKLM Software\Solvinor\General (beside
 	/// "System Directory") until Refresh.
 	/// </summary>
-	internal sealed class Paths
+	public sealed class Paths
 	{
 		private const string GeneralSubKey = @"Software\Solvinor\General";
 		private static readonly Hashtable _values = new Hashtable();
@@ -42,9 +42,51 @@ namespace Sage.Configuration
 			}
 		}
 
-		internal sealed class AccountingPaths
+		/// <summary>
+		/// The shared install folder (tsPath://Shared), where the program's assemblies are.
+		/// </summary>
+		public static string SharedFolder
+		{
+			get { return PathRegistrar.ResolveUrl("tsPath://Shared"); }
+		}
+
+		public static string SharedFolderItem(string item)
+		{
+			return Path.Combine(SharedFolder, item);
+		}
+
+		public sealed class Accounting
+		{
+			private Accounting() {}
+
+			/// <summary>
+			/// Folder of the template data files (&lt;dictionary&gt;.def), tsPath://Accounting.DefaultData.
+			/// </summary>
+			public static string DefaultDataFolder
+			{
+				get { return PathRegistrar.ResolveUrl("tsPath://Accounting.DefaultData"); }
+			}
+
+			/// <summary>
+			/// "Enterprise System Directory": the server's system folder, a UNC or mapped-drive path.
+			/// </summary>
+			public static string EnterpriseSystemFolder
+			{
+				get { return Read("Enterprise System Directory"); }
+			}
+		}
+
+		public sealed class AccountingPaths
 		{
 			private AccountingPaths() {}
+
+			/// <summary>
+			/// Folder of the system text files (TS.APL, TS.NAM, TS.DST, TS.dct.ovr), tsPath://Accounting.Miscellaneous.
+			/// </summary>
+			public static string MiscellaneousFolder
+			{
+				get { return PathRegistrar.ResolveUrl("tsPath://Accounting.Miscellaneous"); }
+			}
 
 			/// <summary>
 			/// "System Mode" (a SystemModeEnum name); Standalone when it is not set.
@@ -69,22 +111,10 @@ namespace Sage.Configuration
 				}
 			}
 		}
-
-		internal sealed class Accounting
-		{
-			private Accounting() {}
-
-			/// <summary>
-			/// "Enterprise System Directory": the server's system folder, a UNC or mapped-drive path.
-			/// </summary>
-			public static string EnterpriseSystemFolder
-			{
-				get { return Read("Enterprise System Directory"); }
-			}
-		}
 	}
 
-	internal sealed class PathUtils
+
+	public sealed class PathUtils
 	{
 		private PathUtils() {}
 
