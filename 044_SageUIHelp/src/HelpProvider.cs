@@ -9,10 +9,14 @@ using System.Runtime.InteropServices;
 
 using Sage.Configuration;
 using Sage.Diagnostics;
-using Sage.Diagnostics.Dispatch;
 
 namespace Sage.UI.Help
 {
+#if NATIVE_HHCTRL // Windows Forms' Help (HTML Help, hhctrl.ocx); otherwise its stand-in
+    using Help = System.Windows.Forms.Help;
+#else
+    using Help = HelpViewers.Help;
+#endif
     /// <summary>
     /// Implements an IWhatsThisHelpProvider capable of displaying standard help pages and 'what's this' help pages.
     /// </summary>

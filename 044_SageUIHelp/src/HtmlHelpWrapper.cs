@@ -1,6 +1,9 @@
 using System;
 using System.Runtime.InteropServices;
 using Sage.UI.WindowsAPI;
+#if !NATIVE_HHCTRL
+using static HelpViewers.HtmlHelpExports;
+#endif
 
 namespace Sage.UI.Help
 {
@@ -56,6 +59,7 @@ namespace Sage.UI.Help
 
 
 		#region MICROSOFT PINVOKE declarations
+#if NATIVE_HHCTRL // with hhctrl.ocx; otherwise the calls go to its stand-in, imported above
 
 		[DllImport("hhctrl.ocx", CharSet = CharSet.Auto)]
 		private static extern int HtmlHelp(
@@ -70,6 +74,7 @@ namespace Sage.UI.Help
 			[MarshalAs(UnmanagedType.LPTStr)] string pszFile,
 			int uCommand,
 			ref long dwData);
+#endif
 
         #endregion
         #region MICROSOFT COM structures

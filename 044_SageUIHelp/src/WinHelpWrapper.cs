@@ -3,6 +3,9 @@ using System;
 using System.Runtime.InteropServices;
 
 using Sage.UI.WindowsAPI;
+#if !NATIVE_WINHELP
+using static HelpViewers.WinHelpExports;
+#endif
 
 namespace Sage.UI.Help
 {
@@ -12,8 +15,10 @@ namespace Sage.UI.Help
 	[ComVisible(false)]
     public class WinHelpWrapper
     {
+#if NATIVE_WINHELP // with user32's WinHelp; otherwise the call goes to its stand-in, imported above
         [DllImport("user32.dll", EntryPoint = "WinHelp")]
         private static extern bool WinHelp(IntPtr hWndMain, string lpszHelp, uint uCommand, uint dwData);
+#endif
 
 		/// <summary>
 		/// Call PINVOKE API function by MICROSOFT, Take OwnerWindowHandle,path name to help file, command ID and data as params.

@@ -50,6 +50,14 @@ namespace Sage.Configuration
 			get { return PathRegistrar.ResolveUrl("tsPath://Shared"); }
 		}
 
+		/// <summary>
+		/// The folder or file a tsPath:// URL names (PathRegistrar.ResolveUrl).
+		/// </summary>
+		public static string ResolveUrl(string url)
+		{
+			return PathRegistrar.ResolveUrl(url);
+		}
+
 		public static string SharedFolderItem(string item)
 		{
 			return Path.Combine(SharedFolder, item);
