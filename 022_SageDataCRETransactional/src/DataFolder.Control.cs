@@ -118,13 +118,14 @@ namespace Sage.Data.CRE.Transactional
 		}
 
 		/// <summary>
-		/// The gateway file of a file type's file: in the type's data path, else in the folder.
+		/// The gateway file of a file type's file (named with or without the type as extension): in
+		/// the type's data path, else in the folder.
 		/// </summary>
 		private string Gateway(string abbr, string filename)
 		{
 			DataRow row = Files("").Rows.Find(abbr);
 			string path = row == null || (string)row["DATA_PATH"] == "" ? m_folder : (string)row["DATA_PATH"];
-			return Path.Combine(path, String.Format("{0}.{1}", filename, abbr));
+			return Path.Combine(path, Path.HasExtension(filename) ? filename : String.Format("{0}.{1}", filename, abbr));
 		}
 
 		public void ActivateKey(string abbr, string filename, int keyNumber, bool activate)

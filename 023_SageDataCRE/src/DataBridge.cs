@@ -1305,10 +1305,10 @@ namespace Sage.Data.CRE
 							break;
 					}
 					filter.SetFilter(filterList, pushDown);
-					// An empty filter list still counts as pre-filtering when a record window or
-					// keyed mode is in use, because the scan loop depends on the cursor being
-					// positioned before the first record.
-					if (filterList.Count != 0 || (int)_rnfSettings.Key != UNINITIALIZED || _updateMode == RecordUpdateMode.BYKEY_CHANGESONLY)
+					// An empty filter list still counts as pre-filtering when a record window, a
+					// security list or keyed mode is in use, because the scan loop depends on the
+					// cursor being positioned before the first record.
+					if (filterList.Count != 0 || (int)_rnfSettings.Key != UNINITIALIZED || _rlsSettings != null || _updateMode == RecordUpdateMode.BYKEY_CHANGESONLY)
 					{
 						_filterType = FilterType.PREFILTERING;
 					}

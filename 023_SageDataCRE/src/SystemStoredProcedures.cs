@@ -590,7 +590,7 @@ namespace Sage.Data.CRE
 						dt.Rows.Add(new object[]
 							{
 								((StoredProcedureTableNameAttribute) tableNameAttrs[0]).StoredProcedureTableName,
-								((StoredProcedureColumnsAttribute) columnAttrs[0]).Columns.ToString()
+								string.Join(",", (string[]) ((StoredProcedureColumnsAttribute) columnAttrs[0]).Columns.ToArray(typeof (string)))
 							});
 					}
 				}

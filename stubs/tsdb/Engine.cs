@@ -30,7 +30,7 @@ namespace tsdb
             NO_CURRENT = 8, END_OF_FILE = 9, FILE_MISSING = 12, NO_TRANSACTION = 39, FILE_EXISTS = 59, RECORD_LOCKED = 84;
 
         private class Store { public SqliteConnection Con; public int Refs; public string Path; public Dictionary<int, Type> Types = new Dictionary<int, Type>(); }
-        private class Buffer { public Dictionary<int, object> Values = new Dictionary<int, object>(); public Dictionary<int, object> Row; public long Pos; public Func<bool> Filter; }
+        private class Buffer { public Dictionary<int, object> Values = new Dictionary<int, object>(); public Dictionary<int, object> Row; public long Pos; public int Edge; public Func<bool> Filter; }
         private class OpenFile { public int Folder; public Store Store; public int Group; public Dictionary<string, Buffer> Buffers = new Dictionary<string, Buffer>(); public Dictionary<int, int> Rls = new Dictionary<int, int>(); }
 
         private static readonly Dictionary<int, string> folders = new Dictionary<int, string>();
@@ -339,7 +339,8 @@ namespace tsdb
         /// <summary>
         /// Key 0 is the record's leading NUM_KEY_FIELDS fields, key n the alternate key n of this
         /// record type while its index is active, key -1 the row order. First/Last/Next/Previous
-        /// move in key order from the current record (Next/Previous with none act as First/Last);
+        /// move in key order from the current record (Next/Previous with none act as First/Last; a
+        /// move off either end leaves none);
         /// EQ/GE/GT search by the buffer's key values.
         /// A record the pushed-down filter rejects is stepped over.
         /// </summary>
@@ -368,6 +369,7 @@ namespace tsdb
                         if (b.Pos == 0) return NO_CURRENT;
                         sql = "WHERE rowid = @p0"; args = new object[] { b.Pos }; break;
                     case Op.Next: case Op.Previous:
+                        if (b.Edge == (desc ? -1 : 1)) return END_OF_FILE;
                         if (b.Row == null) { sql = ""; args = new object[0]; break; }
                         sql = string.Format("WHERE ({0}) {1} ({2})", cols, desc ? "<" : ">", string.Join(", ", keyFields.Select((n, i) => "@p" + i).Concat(new[] { "@p" + keyFields.Length })));
                         args = keyVals.Concat(new object[] { b.Pos }).ToArray(); break;
@@ -377,11 +379,16 @@ namespace tsdb
                 }
                 string order = string.Join(", ", cols.Split(',').Select(c => c.Trim() + (desc ? " DESC" : "")));
                 var row = Rows(f.Store.Con, string.Format("SELECT rowid, * FROM {0} {1} ORDER BY {2} LIMIT 1", table, sql, order), args).FirstOrDefault();
+                // A move that runs off an end leaves no current record, before the first or after
+                // the last: Next then fetches the first record and Previous the last, while a
+                // further move past that end fails again.
+                if (row == null && op <= Op.Previous) { b.Row = null; b.Pos = 0; b.Edge = desc ? -1 : 1; }
                 if (row == null) return op == Op.EQ ? KEY_NOT_FOUND : op == Op.Current ? NO_CURRENT : END_OF_FILE;
                 long pos = Convert.ToInt64(row["rowid"]);
                 int holder;
                 if (doLock && locks.TryGetValue(f.Store.Path + "|" + table + "|" + pos, out holder) && holder != fileNum) return RECORD_LOCKED;
                 b.Pos = pos;
+                b.Edge = 0;
                 b.Row = row.Where(p => p.Key.StartsWith("F")).ToDictionary(p => int.Parse(p.Key.Substring(1)), p => p.Value);
                 b.Values = new Dictionary<int, object>(b.Row);
                 if (b.Filter != null && op != Op.Current && !b.Filter())
@@ -421,6 +428,7 @@ namespace tsdb
             b.Values.Clear();
             b.Row = null;
             b.Pos = 0;
+            b.Edge = 0;
             return OK;
         }
 

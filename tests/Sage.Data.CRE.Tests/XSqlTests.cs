@@ -1,107 +1,102 @@
 using System;
 using System.Collections;
-using System.Collections.Specialized;
 using System.Data;
+using System.IO;
 using System.Reflection;
 using NUnit.Framework;
+using Sage.AOF;
+using Sage.Configuration;
+using Sage.Data.AOF;
 
 namespace Sage.Data.CRE
 {
 	/// <summary>
-	/// The xSQL pipeline: parse a script, generate the methods from the embedded templates and
-	/// compile them with the helper functions, then run them against a bridge that records what
-	/// the generated code asks of it.
+	/// xSQL procedures parsed, generated from the embedded templates, compiled at run time and run
+	/// on a data folder; and the stored-procedure dlls called by "Call dll;type;method [!Type:@p]"
+	/// through DataAccessor, with the command texts their command providers give.
 	/// </summary>
 	[TestFixture]
 	public class XSqlTests
 	{
-		[Test]
-		public void ScriptCompilesToMethodsThatScanAndDeleteThroughTheBridge()
+		private string _root;
+		private tsDbConnection _connection;
+
+		[SetUp]
+		public void Open()
 		{
-			RecordingBridge bridge = new RecordingBridge();
-			xSQLController controller = new xSQLController();
-			controller.Initialize(bridge);
-			ArrayList procedures = controller.Parse(
-				"CREATE PROCEDURE spSections (@code String) AS SELECT DISTINCT FLDCODE, SECTION FROM CTL_TS_SECTIONS\n" +
-				"  WHERE FLDCODE=@code and (SECTION<>0) ORDER BY SECTION\n\n" +
-				"-- removes a field's sections\n" +
-				"CREATE PROCEDURE spDrop (@code String) AS DELETE FROM CTL_TS_SECTIONS WHERE FLDCODE=@code");
-			controller.GenerateCode(procedures);
-			controller.Compile(procedures, "tmp", "Sections", "", "", "");
-
-			StoredProcedure select = (StoredProcedure)procedures[0];
-			object[] arguments = { "GL", bridge, 0 };
-			DataSet result = (DataSet)select.Execute(arguments);
-			Assert.AreEqual("CTL_TS_SECTIONS|" + " FLDCODE = __paramcode   AND   SECTION <> 0 " + "|GL|FLDCODE,SECTION", bridge.Call);
-			Assert.AreEqual(LockAction.NONE, bridge.Action);
-			Assert.AreEqual(1, result.Tables[0].Rows.Count, "DISTINCT");
-			Assert.AreEqual("SECTION", result.Tables[0].DefaultView.Sort);
-			Assert.AreEqual(1, arguments[2]);
-
-			StoredProcedure delete = (StoredProcedure)procedures[1];
-			Assert.AreEqual("-- removes a field's sections", delete.CommentBlock);
-			arguments = new object[] { "AP", bridge, 0 };
-			delete.Execute(arguments);
-			Assert.AreEqual("CTL_TS_SECTIONS|" + " FLDCODE = __paramcode " + "|AP", bridge.Call);
-			Assert.AreEqual(QueryType.DELETE, bridge.Query);
-			Assert.AreEqual(1, arguments[2]);
+			_root = TestDataFolder.Make();
+			_connection = TestDataFolder.Connect(_root);
 		}
 
-		/// <summary>
-		/// Knows one table, CTL_TS_SECTIONS, whose SECTION field is a short and the rest strings;
-		/// every scan returns the same two rows.
-		/// </summary>
-		private class RecordingBridge : IDataBridge
+		[TearDown]
+		public void Close()
 		{
-			public string Call;
-			public LockAction Action;
-			public QueryType Query;
+			_connection.Close();
+			TestDataFolder.Remove(_root);
+		}
 
-			public bool ValidTableName(string tableName)
+		[Test]
+		public void ScriptCompilesToProceduresThatRunOnTheFolder()
+		{
+			xSQLController controller = new xSQLController();
+			controller.Initialize(_connection.DataBridge);
+			ArrayList procedures = controller.Parse(
+				"CREATE PROCEDURE spOpen (@status String) AS SELECT DISTINCT STATUS, PHASE FROM JCM_ACME_COST_CODE\n" +
+				"  WHERE STATUS = @status ORDER BY PHASE\n\n" +
+				"CREATE PROCEDURE spTotal () AS SELECT SUM(AMOUNT) FROM JCM_ACME_COST_CODE\n\n" +
+				"CREATE PROCEDURE spNamed () AS SELECT C.CODE, S.CNDESC FROM JCM_ACME_COST_CODE AS C, CTL_TS_SECTIONS AS S WHERE C.PHASE = S.SECTION\n\n" +
+				"CREATE PROCEDURE spNew (@name String) AS CREATE FILE \"@name\" WITH \"JCM\"\n\n" +
+				"-- removes a cost code\n" +
+				"CREATE PROCEDURE spDrop (@code String) AS DELETE FROM JCM_ACME_COST_CODE WHERE CODE = @code\n\n" +
+				"CREATE PROCEDURE spAdd (@code String) AS INSERT INTO JCM_ACME_COST_CODE (CODE, DESCRIPTION) VALUES (@code, 'Roofing')\n\n" +
+				"CREATE PROCEDURE spPrice (@code String) AS UPDATE JCM_ACME_COST_CODE SET AMOUNT = 5 WHERE CODE = @code");
+			controller.GenerateCode(procedures);
+			controller.Compile(procedures, "tmp", "Costs", "", "", "");
+			IDataBridge bridge = _connection.DataBridge;
+
+			DataTable open = ((DataSet)((StoredProcedure)procedures[0]).Execute(new object[] { "Open", bridge, 0 })).Tables[0];
+			Assert.AreEqual(2, open.Rows.Count, "DISTINCT");
+			Assert.AreEqual("PHASE", open.DefaultView.Sort);
+			Assert.AreEqual(4680.75, ((DataSet)((StoredProcedure)procedures[1]).Execute(new object[] { bridge, 0 })).Tables[0].Rows[0][0]);
+			DataTable named = ((DataSet)((StoredProcedure)procedures[2]).Execute(new object[] { bridge, 0 })).Tables[0];
+			Assert.AreEqual(new object[] { "100", "Division", "200", "Account" }, new object[] { named.Rows[0][0], named.Rows[0][1], named.Rows[1][0], named.Rows[1][1] });
+
+			((StoredProcedure)procedures[3]).Execute(new object[] { "DELTA", bridge, 0 });
+			Assert.IsTrue(bridge.ValidTableName("JCM_DELTA_COST_CODE"));
+
+			Assert.AreEqual("-- removes a cost code", ((StoredProcedure)procedures[4]).CommentBlock);
+			for (int i = 4; i < 7; i++)
 			{
-				return tableName == "CTL_TS_SECTIONS";
+				StoredProcedure write = (StoredProcedure)procedures[i];
+				TargetInvocationException refused = Assert.Throws<TargetInvocationException>(delegate { write.Execute(new object[] { "400", bridge, 0 }); });
+				Assert.AreEqual("You do not have write permission.", refused.InnerException.Message, write.Name);
 			}
+		}
 
-			public ITSFieldInfo GetFieldObject(string tableName, string fieldName)
-			{
-				TSFieldInfo field = new TSFieldInfo();
-				field.Name = fieldName;
-				field.DataType = fieldName == "SECTION" ? typeof(short) : typeof(string);
-				return field;
-			}
+		[Test]
+		public void StoredProcedureDllsAreCalledThroughTheAccessor()
+		{
+			AccountingConnectionInfo info = new AccountingConnectionInfo(_root);
+			DataAccessor accessor = new DataAccessor(info);
+			WorkingSet parameters = new WorkingSet();
+			parameters.AddValue("@fieldCode", (ushort)7);
+			parameters.AddValue("@name", "GAMMA");
+			parameters.AddValue("@dictionary", "JCM");
+			parameters.AddValue("@fileCode", 3);
 
-			public DataTable ExecuteScan(string tablename, string filters, Hashtable parameterHash, Hashtable tableAliases, StringCollection selectFields, Hashtable fieldAliases, LockAction action)
-			{
-				string[] fields = new string[selectFields.Count];
-				selectFields.CopyTo(fields, 0);
-				Call = string.Join("|", new string[] { tablename, filters, (string)parameterHash["__paramcode"], string.Join(",", fields) });
-				Action = action;
-				DataTable table = new DataTable(tablename);
-				table.Columns.Add("FLDCODE");
-				table.Columns.Add("SECTION", typeof(short));
-				table.Rows.Add("GL", (short)1);
-				table.Rows.Add("GL", (short)1);
-				return table;
-			}
-
-			public void ExecuteNonQuery(string tablename, string filters, Hashtable parameterHash, Hashtable fields, QueryType queryType, out int recordsAffected)
-			{
-				Call = string.Join("|", new string[] { tablename, filters, (string)parameterHash["__paramcode"] });
-				Query = queryType;
-				recordsAffected = 1;
-			}
-
-			public void OpenConnection(string datafolder, string connectiontype, string username, string password, OpenOptions options) { throw new NotSupportedException(); }
-			public void CloseConnection() { throw new NotSupportedException(); }
-			public IDataBridge GetSystemConnection() { throw new NotSupportedException(); }
-			public string DataFolder { get { throw new NotSupportedException(); } }
-			public DataTable GetRecordCount(string tableName) { throw new NotSupportedException(); }
-			public void GetFieldDefSchema(DataTable table) { throw new NotSupportedException(); }
-			public string[] GetTableNames() { throw new NotSupportedException(); }
-			public ArrayList GetFields(string tablename) { throw new NotSupportedException(); }
-			public string GetTableName(string path, string recordType) { throw new NotSupportedException(); }
-			public void CreateFile(string filename, string dictionaryname, int fileCode) { throw new NotSupportedException(); }
-			public ITSTransaction GetTransaction() { throw new NotSupportedException(); }
+			// 025, named by 024's command provider
+			DataTable sections = accessor.GetDataTable("RAW_DB_COMMANDS", new Sage.Data.CRE.Shared.CommandProvider().Command("GetFieldCodeSections"), parameters);
+			Assert.AreEqual(new object[] { "Division", "Account" }, Array.ConvertAll(sections.Select(), r => r["CNDESC"]));
+			// 004, as 013's FormatCommandProvider names spSections
+			DataTable formats = accessor.GetDataTable("RAW_DB_COMMANDS", "call " + Paths.SharedFolderItem("Sage.Business.CRE.FormattingServiceSP.dll") + ";Sage.Business.CRE.FormattingServiceSP;spSections");
+			Assert.AreEqual(3, formats.Rows[0]["Length"]);
+			// 002, as 012's CommandProvider names createFile
+			accessor.ExecuteNonQueryCommand("RAW_DB_COMMANDS", "Call " + Paths.SharedFolderItem("Sage.Business.CRE.StoredProcedures.dll") + ";Sage.Business.CRE.StoredProcedures;spCreateFile [!String:@name] [!String:@dictionary] [!Int32:@fileCode]", parameters);
+			Assert.AreEqual(0, accessor.ExecuteScalarCommand("RAW_DB_COMMANDS", "SELECT COUNT(*) FROM JCM_GAMMA_COST_CODE"));
+			// 011
+			DataTable interfaces = accessor.GetDataTable("RAW_DB_COMMANDS", "call " + Paths.SharedFolderItem("Sage.Business.CRE.AppDataStoredProcedures.dll") + ";Sage.Business.CRE.AppDataStoredProcedures;CTLInterfaceDefs");
+			Assert.AreEqual(new object[] { "JC", "GL", true }, new object[] { interfaces.Rows[0]["SRCAPPL"], interfaces.Rows[0]["DSTAPPL"], interfaces.Rows[0]["CRTENTR"] });
+			((PervasiveAccessProvider)accessor.Provider).RemoveConnections(info.ConnectionString);
 		}
 	}
 }

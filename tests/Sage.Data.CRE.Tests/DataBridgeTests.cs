@@ -1,0 +1,64 @@
+using System;
+using System.Collections;
+using System.Data;
+using NUnit.Framework;
+
+namespace Sage.Data.CRE
+{
+	/// <summary>
+	/// The bridge of a provider connection on a data folder: its tables and fields, counts, scans
+	/// with filters and record-level security, key activation, cache flushes and its events.
+	/// </summary>
+	[TestFixture]
+	public class DataBridgeTests
+	{
+		[Test]
+		public void BridgeServesTablesScansKeysAndRefreshes()
+		{
+			string root = TestDataFolder.Make();
+			tsDbConnection connection = TestDataFolder.Connect(root);
+			DataBridge bridge = (DataBridge)connection.DataBridge;
+			int refreshed = 0;
+			ArrayList changed = new ArrayList();
+			ConnectionRefreshedHandler onRefresh = delegate { refreshed++; };
+			TableChangedHandler onChange = delegate(object sender, string table) { changed.Add(table); };
+			bridge.ConnectionRefreshed += onRefresh;
+			bridge.TableChanged += onChange;
+			try
+			{
+				CollectionAssert.IsSubsetOf(new string[] { "CTL_TS_SECTIONS", TestDataFolder.CostCodes, "ZZ_FILE_SCAN_DATA" }, bridge.GetTableNames());
+				Assert.AreEqual("DESCRIPTION", ((ITSFieldInfo)bridge.GetFields(TestDataFolder.CostCodes)[1]).Name);
+				Assert.AreEqual(3, bridge.GetRecordCount(TestDataFolder.CostCodes).Rows[0]["COUNT"]);
+
+				Hashtable parameters = new Hashtable();
+				parameters["__paramleast"] = 1000.0;
+				DataTable scanned = bridge.ExecuteScan(TestDataFolder.CostCodes, "(AMOUNT > __paramleast) AND _RLS_=(1)", parameters, null, null, null, LockAction.NONE);
+				Assert.AreEqual(new object[] { "100", "200" }, Array.ConvertAll(scanned.Select(), r => r["CODE"]));
+
+				Assert.IsTrue(bridge.IsKeyActive("JCM", "ACME.JCM", 1));
+				bridge.DeactivateKey("JCM", "ACME", 1);
+				Assert.IsFalse(bridge.IsKeyActive("JCM", "ACME.JCM", 1));
+				bridge.ActivateKey("JCM", "ACME.JCM", 1);
+				Assert.IsTrue(bridge.IsKeyActive("JCM", "ACME", 1));
+
+				// A refused write changes no table; a delayed flush still refreshes.
+				bridge.DelayCacheFlush(true);
+				int affected;
+				Assert.Throws<InvalidOperationException>(delegate { bridge.ExecuteNonQuery(TestDataFolder.CostCodes, "", null, new Hashtable(), QueryType.DELETE, out affected); });
+				bridge.FlushCache();
+				Assert.AreEqual(new object[] { 1, 0 }, new object[] { refreshed, changed.Count });
+
+				bridge.CreateFile("BETA", "JCM", 2);
+				Assert.AreEqual(2, refreshed);
+				Assert.IsTrue(bridge.ValidTableName("JCM_BETA_COST_CODE"));
+			}
+			finally
+			{
+				bridge.ConnectionRefreshed -= onRefresh;
+				bridge.TableChanged -= onChange;
+				connection.Close();
+				TestDataFolder.Remove(root);
+			}
+		}
+	}
+}
