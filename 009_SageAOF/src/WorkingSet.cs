@@ -319,6 +319,14 @@ namespace Sage.AOF
         }
 
         /// <summary>
+        /// The app-domain messageboard, the one the desktop session's agents share.
+        /// </summary>
+        public IMessageBoard MessageBoard()
+        {
+            return MessageBoard(WorkingSetScope.Global);
+        }
+
+        /// <summary>
         /// Gets the messageboard for a give messageboard.  Local scope gets a local messageboard specific to this running process
         /// and Applicationdomain scoped gets a domain specific messageboard
         /// </summary>

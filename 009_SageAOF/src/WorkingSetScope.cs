@@ -23,5 +23,11 @@ namespace Sage.AOF
 		/// NOT SUPPORTED!  Reserved
 		/// </summary>
 		Machine,
+
+		/// <summary>
+		/// Names of other versions for the app-domain scope, the one a desktop session's agents share.
+		/// </summary>
+		Global = AppDomain,
+		Session = AppDomain,
 	}
 }

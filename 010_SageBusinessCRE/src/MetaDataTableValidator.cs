@@ -87,9 +87,9 @@ namespace Sage.Business.CRE
 
                     if (field != null)
                     {
-                        // Reads the Proposed version, which exists only while the row is being
-                        // edited; outside an edit this indexer throws.
-                        ValidateColumn(row, c, row[c, DataRowVersion.Proposed]);
+                        // Reads the Default version: the proposed value while the row is being
+                        // edited, the current one otherwise.
+                        ValidateColumn(row, c, row[c, DataRowVersion.Default]);
                     }
                 }
             }

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 
 using Sage.AOF;
-using Sage.AOF.Infrastructure;
 
 using Sage.GoldInterop;
 

@@ -6,7 +6,6 @@ using System.Text;
 using System.ComponentModel;
 
 using Sage.AOF;
-using Sage.AOF.Infrastructure;
 
 using Sage.Business.AOF;
 using Sage.Business.CRE;
@@ -16,7 +15,6 @@ using Sage.Data.CRE;
 
 using Sage.Diagnostics;
 
-using Sage.GoldInterop;
 
 namespace Sage.Business.CRE
 {

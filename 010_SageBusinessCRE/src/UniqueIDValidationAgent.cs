@@ -6,7 +6,6 @@ using System.Data;
 using System.ComponentModel;
 
 using Sage.AOF;
-using Sage.AOF.Infrastructure;
 
 using Sage.Messaging;
 

@@ -20,7 +20,9 @@ namespace Sage.Business.CRE
 			UpperCase =   2,
 			LowerCase =   4,
 			InitialCaps = 8,
-			FirstCaps =   16
+			FirstCaps =   16,
+			// Names of other versions: NoroWrap changes nothing.
+			NoroWrap = 0, PLURALIZE = Pluralize, InitCap = InitialCaps
 		}
 
 		private FormatParser _parser;

@@ -23,6 +23,7 @@ namespace Sage.Business.CRE
         /// </summary>
         internal static readonly string AccountingSectionsTable = "CTL_TS_SECTIONS";
         internal static readonly string AccountingCustomListsTable = "CTL_TS_CUSTOM_LISTS";
+        internal static readonly string CustomListsTable = "CustomLists";
     }
 
     /// <summary>
@@ -39,6 +40,7 @@ namespace Sage.Business.CRE
         internal static readonly string Description = "Description";
         internal static readonly string Length = "Length";
         internal static readonly string Section = "Section";
+        internal static readonly string Id = "Id";
     }
 
     /// <summary>

@@ -14,7 +14,9 @@ namespace Sage.Business.CRE
 		/// <summary>
 		/// The numeric values 0 to 4 are explicit so stored or compared values stay stable.
 		/// </summary>
-		FiledToSave				= 4
+		FiledToSave				= 4,
+		// Names of other versions (036's wizard pages).
+		Unknown = NotStarted, SentToPrinterSucceeded = SuccessfullyPrinted, SavedToFileSucceeded = SuccessfullySaved, GenerationFailed = FiledToSave
 	}
 
 	/// <summary>

@@ -13,6 +13,8 @@ namespace Sage.Business.CRE
 		/// </summary>
 		Reading,
 		Moving,
-		Cleanup
+		Cleanup,
+		// Names of other versions (036's move page).
+		Retrieval = Reading, Rolling = Moving
 	}
 }

@@ -218,11 +218,13 @@ namespace Sage.Business.CRE
 			XmlTextReader xmlReader = new XmlTextReader( str );
 			xmlReader.XmlResolver = null;
 
-			XmlValidatingReader reader = new XmlValidatingReader( xmlReader );
-			reader.XmlResolver = null;
-			reader.ValidationType = ValidationType.Schema;
-			reader.Schemas.Add(null, validatingReader);
-			reader.ValidationEventHandler += new System.Xml.Schema.ValidationEventHandler(OnValidation);
+			// Mono's XmlValidatingReader applies no schema; a validating XmlReader does.
+			XmlReaderSettings settings = new XmlReaderSettings();
+			settings.XmlResolver = null;
+			settings.ValidationType = ValidationType.Schema;
+			settings.Schemas.Add(null, validatingReader);
+			settings.ValidationEventHandler += new System.Xml.Schema.ValidationEventHandler(OnValidation);
+			XmlReader reader = XmlReader.Create( xmlReader, settings );
 
 			try
 			{

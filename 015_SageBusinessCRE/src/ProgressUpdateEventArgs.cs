@@ -52,6 +52,11 @@ namespace Sage.Business.CRE
 		private bool _runDone = false ;
 
 		/// <summary>
+		/// the time the move has taken so far
+		/// </summary>
+		private TimeSpan _processTime = TimeSpan.Zero ;
+
+		/// <summary>
 		/// Whether or not the progress bar information was changed
 		/// </summary>
 		public bool ProgressBarUpdate
@@ -214,5 +219,11 @@ namespace Sage.Business.CRE
 				_currentActionUpdate = true ;
 			}
 		}
+
+		// Names of other versions (036's move page): the action, the item counts and the time so far.
+		public MoveAction MoveAction { get { return _currentAction ; } }
+		public int TotalNumberOfItems { get { return _progressBarMaximumValue ; } }
+		public int ItemBeingProcessed { get { return _progressBarCurrentValue ; } }
+		public TimeSpan ProcessTime { get { return _processTime ; } set { _processTime = value ; } }
 	}
 }

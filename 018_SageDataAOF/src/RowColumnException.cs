@@ -20,7 +20,8 @@ namespace Sage.Data.AOF
 		public enum MessageHint
 		{
 			None = 0,
-			Escape = 1
+			Escape = 1,
+			Change = 2
 		}
 
 		public enum MessageType

@@ -1,7 +1,8 @@
 namespace Sage.Data.CRE
 {
 	/// <summary>
-	/// Member names are spelled exactly like the WorkingSetConnectionKeys strings.
+	/// Member names are spelled exactly like the WorkingSetConnectionKeys strings. Accounting/Data
+	/// and System/Companies are the names other versions give the accounting and system kinds.
 	/// </summary>
 	public enum ConnectionInfoType
 	{
@@ -9,6 +10,8 @@ namespace Sage.Data.CRE
 		CREEstimatingEstimateConnectionInfo,
 		CREEstimatingDatabaseConnectionInfo,
 		CRESystemConnectionInfo,
-		SMConnectionInfo
+		SMConnectionInfo,
+		Accounting = CREAccountingConnectionInfo, Data = CREAccountingConnectionInfo,
+		System = CRESystemConnectionInfo, Companies = CRESystemConnectionInfo
 	}
 }

@@ -5,8 +5,6 @@ using Sage.AOF;
 using Sage.Data.AOF;
 using Sage.Business.AOF;
 using Sage.Data.CRE;
-using tsxCoreManaged;
-using TalleVex.tsDiagnostics;
 
 using System.Xml.Serialization;
 
@@ -301,7 +299,7 @@ namespace Sage.Business.CRE.Tests
 	}
 }
 
-namespace Sage.Business.CRE.NUnit
+namespace Sage.Business.CRE.Tests
 {
 	/// <summary>
 	/// Tests for FormattingAgent, which acts on later assignments to the table's columns.

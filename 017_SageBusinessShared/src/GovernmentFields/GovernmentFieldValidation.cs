@@ -8,6 +8,7 @@ using System.Xml;
 using Sage.Data.AOF;
 using Sage.AOF;
 using Sage.Messaging;
+using Sage.Diagnostics;
 
 namespace Sage.Business.Shared.GovernmentFields
 {

@@ -7,7 +7,24 @@ namespace Sage.Messaging
 	/// <summary>
 	/// A named value returned with a success response.
 	/// </summary>
-	public class ReturnParam
+	public interface IReturnParam
+	{
+		string Name { get; }
+		string Value { get; }
+	}
+
+	/// <summary>
+	/// A target's answer that it handled the message.
+	/// </summary>
+	public interface ISuccessResponse
+	{
+		ReturnParamCollection ReturnParams { get; }
+	}
+
+	/// <summary>
+	/// A named value returned with a success response.
+	/// </summary>
+	public class ReturnParam : IReturnParam
 	{
 		private readonly string _name;
 		private readonly string _value;
@@ -62,7 +79,7 @@ namespace Sage.Messaging
 	/// A target's answer that it handled the message, with any return parameters.
 	/// Xml: &lt;SuccessResponse MessageId="id"&gt;&lt;ReturnParam Name="n" Type="t"&gt;value&lt;/ReturnParam&gt;&lt;/SuccessResponse&gt;.
 	/// </summary>
-	public class SuccessResponse
+	public class SuccessResponse : ISuccessResponse
 	{
 		private readonly string _messageId;
 		private readonly ReturnParamCollection _returnParams = new ReturnParamCollection();
