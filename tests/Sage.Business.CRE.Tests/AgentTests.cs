@@ -58,6 +58,22 @@ namespace Sage.Business.CRE.Tests
 		}
 
 		[Test]
+		public void TableBuilderTypesColumnsFromTheEstimatingMetadata()
+		{
+			CurrentConnectionInfo.SetEstimatingEstimateInfo(new EstimatingEstimateConnectionInfo(PathRegistrar.ResolveUrl(ConstructionData.Folder)));
+			MetaDataTableBuilderAgent agent = new MetaDataTableBuilderAgent();
+			agent.DataTableName = "Accounts";
+			agent.SourceTableName = "GLM_MASTER_ACCOUNT";
+			agent.Columns.AddRange(new string[] { "AACCT", "ATITLE", "NO_SUCH_FIELD" });
+			WorkingSet ws = new WorkingSet();
+			agent.Activate(ws);
+			DataTable accounts = (DataTable)ws.GetValue("Accounts");
+			Assert.AreEqual(new object[] { "AACCT", typeof(string), "ATITLE", typeof(string) },
+				new object[] { accounts.Columns[0].ColumnName, accounts.Columns[0].DataType, accounts.Columns[1].ColumnName, accounts.Columns[1].DataType });
+			Assert.AreEqual(2, accounts.Columns.Count);
+		}
+
+		[Test]
 		public void EventValidatorRejectsEditsAgainstTheDictionaryUnlessTurnedOff()
 		{
 			DataTable accounts = Accounts();

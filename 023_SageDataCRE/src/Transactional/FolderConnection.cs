@@ -52,8 +52,17 @@ namespace Sage.Data.CRE.Transactional
 			files.Add(TableName_FileScan_Data, scan);
 			db.AddFactory(files);
 
+			// The dictionary scans and tables the metadata procedures read (ZZ_DATA, ZZ_DATA_X), as
+			// the accounting connection serves them.
+			TableFileScanCursorFactory dcts = new TableFileScanCursorFactory(this);
+			dcts.Add("ZZ_DICT_FILE_SCAN_DATA", TableName_FileScan_Data, false);
+			dcts.Add("ZZ_X_DICT_FILE_SCAN_DATA", TableName_FileScan_Data, false, true);
+			db.AddFactory(dcts);
+
 			DictionaryCursorFactory dct = new DictionaryCursorFactory(this, df);
 			dct.Add(Data_DataTypeSuffix, TableName_FileScan_Data, typeof(DictionaryFileManager));
+			dct.Add("ZZ_DATA", "ZZ_DICT_FILE_SCAN_DATA", typeof(DictionaryFileManager));
+			dct.Add("ZZ_DATA_X", "ZZ_X_DICT_FILE_SCAN_DATA", typeof(DictionaryFileManager));
 			db.AddFactory(dct);
 
 			IOCursorFactory io = new IOCursorFactory(this, df);
