@@ -1,5 +1,5 @@
 // Stand-in for the enumerations of Syncfusion.Windows.Forms.Grid (Syncfusion.Grid) that
-// 008_HMDARAW's designer code sets.
+// 008_HMDARAW's designer code and 041_weldeVik's ActivationGridControl set.
 using System;
 
 namespace Syncfusion.Windows.Forms.Grid
@@ -32,14 +32,16 @@ namespace Syncfusion.Windows.Forms.Grid
     public enum GridSortBehavior
     {
         None,
-        SingleClick
+        SingleClick,
+        NoSort = None
     }
 
     public enum GridShowCurrentCellBorder
     {
         GlobalCellBorder,
         GrayWhenLostFocus,
-        GridSettings
+        GridSettings,
+        LockedBorders
     }
 
     public enum GridResizeCellsBehavior
@@ -54,15 +56,29 @@ namespace Syncfusion.Windows.Forms.Grid
     {
         None = 0,
         ClickCells = 1,
+        MouseDown = 2,
         ExcelLikeSelection = 4,
         ResizeCells = 16,
         DragColumnHeader = 64
     }
 
-    // Only ever set from a number (CType(237, GridSelectionFlags)) and kept.
+    // Set from a number (CType(237, GridSelectionFlags)) or RowHeader, and kept.
     [Flags]
     public enum GridSelectionFlags
     {
-        None = 0
+        None = 0,
+        RowHeader = 2
+    }
+
+    // Kept only: Tab at either end of the grid moves on to the next control of the form.
+    public enum GridWrapCellBehavior
+    {
+        None,
+        AddRowAndVScroll
+    }
+
+    public enum GridCellSizeKind
+    {
+        ActualSize
     }
 }

@@ -1,7 +1,7 @@
 // Stand-in for the parts of Syncfusion.Windows.Forms.Grid.GridDataBoundGrid (Syncfusion.Grid)
-// that 008_HMDARAW reaches through its properties: Model (ColWidths, RowHeights), Binder,
-// CurrentCell, Selections and Properties. Indexes are grid rows and columns (row 0 the column
-// header row, column 0 the row header).
+// that 008_HMDARAW and 041_weldeVik reach through its properties: Model (ColWidths, RowHeights,
+// Options, hidden rows, RowCount), Binder, CurrentCell, Selections, Properties and ViewLayout.
+// Indexes are grid rows and columns (row 0 the column header row, column 0 the row header).
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -12,15 +12,84 @@ namespace Syncfusion.Windows.Forms.Grid
 {
     public class GridModel
     {
+        private readonly GridDataBoundGrid _grid;
+
         internal GridModel(GridDataBoundGrid grid)
         {
+            _grid = grid;
             ColWidths = new GridColWidths(grid);
             RowHeights = new GridRowHeights(grid);
+            Rows = new GridModelRowColOperations(grid);
         }
 
         public GridColWidths ColWidths { get; }
 
         public GridRowHeights RowHeights { get; }
+
+        public GridModelOptions Options { get; } = new GridModelOptions();
+
+        public GridModelRowColOperations Rows { get; }
+
+        // The last grid row: one per item of the bound list, hidden ones included.
+        public int RowCount => _grid.Rows.Count;
+    }
+
+    // Kept only: see GridWrapCellBehavior.
+    public class GridModelOptions
+    {
+        public bool WrapCell { get; set; }
+
+        public GridWrapCellBehavior WrapCellBehavior { get; set; }
+    }
+
+    public class GridModelRowColOperations
+    {
+        internal GridModelRowColOperations(GridDataBoundGrid grid)
+        {
+            Hidden = new GridModelHideRowColsIndexer(grid);
+        }
+
+        public GridModelHideRowColsIndexer Hidden { get; }
+    }
+
+    // Whether a grid row is hidden; row 0 is the column header row.
+    public class GridModelHideRowColsIndexer
+    {
+        private readonly GridDataBoundGrid _grid;
+
+        internal GridModelHideRowColsIndexer(GridDataBoundGrid grid)
+        {
+            _grid = grid;
+        }
+
+        public bool this[int rowIndex]
+        {
+            get { return rowIndex == 0 ? !_grid.ColumnHeadersVisible : !_grid.Rows[rowIndex - 1].Visible; }
+            set
+            {
+                if (rowIndex == 0)
+                    _grid.ColumnHeadersVisible = !value;
+                else
+                    _grid.Rows[rowIndex - 1].Visible = !value;
+            }
+        }
+    }
+
+    public class GridViewLayout
+    {
+        private readonly GridDataBoundGrid _grid;
+
+        internal GridViewLayout(GridDataBoundGrid grid)
+        {
+            _grid = grid;
+        }
+
+        // The cell's rectangle in the grid's client coordinates, as far as it is shown; the
+        // flag is kept only.
+        public Rectangle RangeInfoToRectangle(GridRangeInfo range, bool margins, GridCellSizeKind sizeKind)
+        {
+            return _grid.GetCellDisplayRectangle(range.Left - 1, range.Top - 1, false);
+        }
     }
 
     public class GridColWidths
@@ -123,6 +192,30 @@ namespace Syncfusion.Windows.Forms.Grid
         public void Activate(int rowIndex, int colIndex)
         {
             _grid.MoveCurrentCellTo(rowIndex, colIndex, true);
+        }
+
+        // Makes the cell current without raising the current-cell events.
+        public void SetPositionNoActivate(int rowIndex, int colIndex)
+        {
+            _grid.SetCurrentCellNoEvents(rowIndex, colIndex);
+        }
+
+        public void ScrollInView()
+        {
+            int row = _grid.CurrentCellAddress.Y;
+            if (row >= 0 && !_grid.Rows[row].Displayed)
+                _grid.FirstDisplayedScrollingRowIndex = row;
+        }
+
+        public void BeginEdit()
+        {
+            _grid.BeginEdit(true);
+        }
+
+        // Commits the edit of the current cell; false when the value was not taken.
+        public bool EndEdit()
+        {
+            return _grid.EndEdit();
         }
     }
 

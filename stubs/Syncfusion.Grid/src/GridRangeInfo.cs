@@ -1,5 +1,6 @@
-// Stand-in for Syncfusion.Windows.Forms.Grid.GridRangeInfo (Syncfusion.Grid), as 008_HMDARAW
-// uses it: a block of whole rows (Row) or the whole table (Table), in grid row numbers.
+// Stand-in for Syncfusion.Windows.Forms.Grid.GridRangeInfo (Syncfusion.Grid), as 008_HMDARAW and
+// 041_weldeVik use it: a block of whole rows (Row), one cell (Cell) or the whole table (Table),
+// in grid row and column numbers.
 namespace Syncfusion.Windows.Forms.Grid
 {
     public class GridRangeInfo
@@ -14,6 +15,14 @@ namespace Syncfusion.Windows.Forms.Grid
         internal int Top { get; }
 
         internal int Bottom { get; }
+
+        // Set for a cell only.
+        internal int Left { get; private set; }
+
+        public static GridRangeInfo Cell(int rowIndex, int colIndex)
+        {
+            return new GridRangeInfo(rowIndex, rowIndex, false) { Left = colIndex };
+        }
 
         internal bool IsTable { get; }
 

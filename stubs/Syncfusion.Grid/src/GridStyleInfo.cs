@@ -1,9 +1,11 @@
 // Stand-in for Syncfusion.Windows.Forms.Grid.GridStyleInfo, GridBaseStyle, GridBorder and their
-// sub-objects (Syncfusion.Grid), as 008_HMDARAW's designer code sets them. A style holds only
-// the values set on it; ApplyTo writes those onto a DataGridViewCellStyle (back colour from
-// Interior, font, alignment, format), leaving the rest as the style beneath gives it. Values
-// that a DataGridView has no place for (borders, cell type, check box values, Enabled,
-// Clickable, AllowEnter, AutoSize, TextAlign) are kept only.
+// sub-objects (Syncfusion.Grid), as 008_HMDARAW's designer code and 041_weldeVik's view styles
+// set them. A style holds only the values set on it; ApplyTo writes those onto a
+// DataGridViewCellStyle (back colour from Interior, text colour, font, alignment, format), leaving
+// the rest as the style beneath gives it; the grid shows a view style's CellValue and image and
+// takes no edit into a read-only or "Static" one. Other values that a DataGridView has no place
+// for (borders, cell type, check box values, Enabled, Clickable, AllowEnter, AutoSize, TextAlign)
+// are kept only.
 using System;
 using System.Drawing;
 using System.Windows.Forms;
@@ -20,6 +22,8 @@ namespace Syncfusion.Windows.Forms.Grid
         private string _baseStyle;
         private Type _cellValueType;
         private bool? _readOnly;
+        private Color? _textColor;
+        private object _cellValue;
 
         public GridStyleInfo()
         {
@@ -89,7 +93,33 @@ namespace Syncfusion.Windows.Forms.Grid
             set { _readOnly = value; OnChanged(); }
         }
 
+        public Color BackColor
+        {
+            get { return _interior?.BackColor ?? Color.Empty; }
+            set { Interior = new BrushInfo(value); }
+        }
+
+        public Color TextColor
+        {
+            get { return _textColor ?? Color.Empty; }
+            set { _textColor = value; OnChanged(); }
+        }
+
+        // The value shown in the cell in place of the bound one.
+        public object CellValue
+        {
+            get { return _cellValue; }
+            set { _cellValue = value; HasCellValue = true; OnChanged(); }
+        }
+
+        // Image ImageIndex of ImageList, drawn at the left of the cell.
+        public ImageList ImageList { get; set; }
+
+        public int ImageIndex { get; set; } = -1;
+
         internal bool HasReadOnly => _readOnly.HasValue;
+
+        internal bool HasCellValue { get; private set; }
 
         internal void OnChanged()
         {
@@ -100,6 +130,8 @@ namespace Syncfusion.Windows.Forms.Grid
         {
             if (_interior != null)
                 style.BackColor = _interior.BackColor;
+            if (_textColor.HasValue)
+                style.ForeColor = _textColor.Value;
             if (_format != null)
                 style.Format = _format;
             if (_horizontalAlignment.HasValue || _verticalAlignment.HasValue)
