@@ -12,25 +12,8 @@ namespace Sage.Data.CRE
 	/// transactions.
 	/// </summary>
 	[TestFixture]
-	public class ProviderTests
+	public class ProviderTests : OpenDataFolder
 	{
-		private string _root;
-		private tsDbConnection _connection;
-
-		[SetUp]
-		public void Open()
-		{
-			_root = TestDataFolder.Make();
-			_connection = TestDataFolder.Connect(_root);
-		}
-
-		[TearDown]
-		public void Close()
-		{
-			_connection.Close();
-			TestDataFolder.Remove(_root);
-		}
-
 		private tsDbDataAdapter Adapter(string select)
 		{
 			tsDbDataAdapter adapter = new tsDbDataAdapter();

@@ -10,25 +10,8 @@ namespace Sage.Data.CRE
 	/// data folder and on the system connection.
 	/// </summary>
 	[TestFixture]
-	public class SystemStoredProcedureTests
+	public class SystemStoredProcedureTests : OpenDataFolder
 	{
-		private string _root;
-		private tsDbConnection _connection;
-
-		[SetUp]
-		public void Open()
-		{
-			_root = TestDataFolder.Make();
-			_connection = TestDataFolder.Connect(_root);
-		}
-
-		[TearDown]
-		public void Close()
-		{
-			_connection.Close();
-			TestDataFolder.Remove(_root);
-		}
-
 		/// <summary>
 		/// The first table of a procedure's result; parameters are name/value pairs.
 		/// </summary>

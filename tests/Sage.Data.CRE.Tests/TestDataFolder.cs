@@ -8,6 +8,29 @@ using Sage.Data.CRE.Transactional;
 namespace Sage.Data.CRE
 {
 	/// <summary>
+	/// A fixture with a new test data folder and a tsDbConnection open on it for each test.
+	/// </summary>
+	public abstract class OpenDataFolder
+	{
+		protected string _root;
+		protected tsDbConnection _connection;
+
+		[SetUp]
+		public void Open()
+		{
+			_root = TestDataFolder.Make();
+			_connection = TestDataFolder.Connect(_root);
+		}
+
+		[TearDown]
+		public void Close()
+		{
+			_connection.Close();
+			TestDataFolder.Remove(_root);
+		}
+	}
+
+	/// <summary>
 	/// Makes the data the job tests run on, with the engine's own calls on the stand-in store:
 	/// dictionaries (XioDictionaryFile.Create), data files made from them and their records (a
 	/// Transactional connection's CreateFile and cursors). The system folder

@@ -16,25 +16,8 @@ namespace Sage.Data.CRE
 	/// through DataAccessor, with the command texts their command providers give.
 	/// </summary>
 	[TestFixture]
-	public class XSqlTests
+	public class XSqlTests : OpenDataFolder
 	{
-		private string _root;
-		private tsDbConnection _connection;
-
-		[SetUp]
-		public void Open()
-		{
-			_root = TestDataFolder.Make();
-			_connection = TestDataFolder.Connect(_root);
-		}
-
-		[TearDown]
-		public void Close()
-		{
-			_connection.Close();
-			TestDataFolder.Remove(_root);
-		}
-
 		[Test]
 		public void ScriptCompilesToProceduresThatRunOnTheFolder()
 		{
