@@ -42,7 +42,7 @@ namespace Sage.Presentation.CRE
 			{
                 // Connects with the current accounting connection details rather than anything
                 // held by the resolver.
-                CurrentConnectionInfo currentAccountingConnectionInfo = CurrentConnectionInfo.GetAccountingInfo();
+                Sage.Data.AOF.IConnectionInfo currentAccountingConnectionInfo = CurrentConnectionInfo.GetAccountingInfo();
 
 				tsDbConnectionString connectionString = new tsDbConnectionString(currentAccountingConnectionInfo.ConnectionString);
 

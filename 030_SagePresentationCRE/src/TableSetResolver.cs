@@ -242,10 +242,10 @@ namespace Sage.Presentation.CRE
 
 		void VerifyExtension(ref string name)
 		{
-			// A name without an extension gets the lower-cased dictionary. For example, ACME with
-			// DAT becomes ACME.dat.
+			// A name without an extension gets the dictionary, in the case the file scan looks for
+			// (*.DAT, case-sensitive on Linux). For example, ACME with DAT becomes ACME.DAT.
 			if (!Path.HasExtension(name))
-				name = Path.ChangeExtension(name, Dictionary.ToLower());
+				name = Path.ChangeExtension(name, Dictionary);
 		}
 
 		void DoCreate(TableSetClassNames classNames, string name)

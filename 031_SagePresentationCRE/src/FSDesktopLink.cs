@@ -4,7 +4,6 @@ using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using AxSHDocVw;
-using SHDocVw;
 using mshtml;
 using Sage.Data.CRE;
 using Sage.Business.CRE;

@@ -15,7 +15,9 @@ namespace Sage.Windows.Forms
 		/// </summary>
 		Next,
 		Back,
-		Closing
+		Closing,
+		// Names of other versions (the wizard component's and the archive wizard's).
+		ToNext = Next, ToPrevious = Back, OnFinish = Closing, eDirectionForward = Next
 	}
 
 	//=================================================================

@@ -40,6 +40,18 @@ namespace Sage.Activation
 		}
 
 		/// <summary>
+		/// A new instance through the constructor (public or not) that takes args; the assembly is
+		/// the file of that name (extension included) in the codebase folder, which may be a
+		/// tsPath:// URL.
+		/// </summary>
+		public object GetObject(object[] args)
+		{
+			string file = Path.Combine(PathRegistrar.ResolveUrl(_reader.Codebase), _reader.Assembly);
+			Type type = Assembly.LoadFrom(file).GetType(_reader.Type, true);
+			return Activator.CreateInstance(type, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, args, null);
+		}
+
+		/// <summary>
 		/// Loads the assembly by name (application folder or GAC) and creates the type through
 		/// its public parameterless constructor.
 		/// </summary>
@@ -93,6 +105,13 @@ namespace Sage.Activation
 		private readonly string _codebase;
 		private readonly string _url;
 		private readonly string _activation;
+
+		/// <summary>
+		/// A type of an assembly file (name with extension) in a folder, made locally.
+		/// </summary>
+		public TypeReader(string type, string assembly, string codebase) : this(type, assembly, codebase, null, null)
+		{
+		}
 
 		public TypeReader(string type, string assembly, string codebase, string url, string activation)
 		{

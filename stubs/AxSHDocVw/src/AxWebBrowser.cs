@@ -58,6 +58,15 @@ namespace AxSHDocVw
         }
 
         /// <summary>
+        /// Loads the page at URL, as Navigate2 does.
+        /// </summary>
+        public virtual void Navigate(string URL, ref object flags, ref object targetFrameName, ref object postData, ref object headers)
+        {
+            object url = URL;
+            Navigate2(ref url, ref flags, ref targetFrameName, ref postData, ref headers);
+        }
+
+        /// <summary>
         /// Loads the page at URL (the other arguments are not read). A page that cannot be loaded
         /// shows as the browser's error page.
         /// </summary>

@@ -2,11 +2,13 @@
 // parts call them, over the AxWebBrowser stand-in: a document is its body, a list of text blocks
 // (paragraphs, headings, list items, cells) laid out top to bottom in the browser's font with an
 // 8 pixel margin, wrapped to the browser's width unless the body's NOWRAP attribute is set.
-// scrollWidth and scrollHeight are the size of that layout.
+// scrollWidth and scrollHeight are the size of that layout. A document's all lists its html element
+// (the page's markup, outerHTML) and its body; setting the body's innerHTML shows the new text.
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 
 namespace mshtml
@@ -14,12 +16,22 @@ namespace mshtml
     public interface IHTMLDocument2
     {
         IHTMLElement body { get; }
+        IHTMLElementCollection all { get; }
+    }
+
+    /// <summary>
+    /// The elements of a document: the html element, then the body.
+    /// </summary>
+    public interface IHTMLElementCollection : IEnumerable
+    {
     }
 
     public interface IHTMLElement
     {
         void setAttribute(string strAttributeName, object AttributeValue, int lFlags = 1);
         string innerText { get; }
+        string innerHTML { get; set; }
+        string outerHTML { get; }
     }
 
     public interface IHTMLElement2
@@ -31,15 +43,70 @@ namespace mshtml
     public class HTMLDocumentClass : IHTMLDocument2
     {
         private readonly HTMLBodyClass _body;
+        private readonly string _html;
 
         internal HTMLDocumentClass(Control view, string html)
         {
             _body = new HTMLBodyClass(view, PageLoader.Blocks(html));
+            _html = html;
+            Match body = Regex.Match(html, @"<body\b[^>]*>(.*?)(</body\s*>|$)", RegexOptions.Singleline | RegexOptions.IgnoreCase);
+            _body._innerHTML = body.Success ? body.Groups[1].Value : html;
         }
 
         public IHTMLElement body
         {
             get { return _body; }
+        }
+
+        public IHTMLElementCollection all
+        {
+            get { return new HTMLElementCollection(new IHTMLElement[] { new HTMLHtmlElementClass(_html), _body }); }
+        }
+    }
+
+    internal class HTMLElementCollection : IHTMLElementCollection
+    {
+        private readonly IHTMLElement[] _elements;
+
+        internal HTMLElementCollection(IHTMLElement[] elements)
+        {
+            _elements = elements;
+        }
+
+        public IEnumerator GetEnumerator()
+        {
+            return _elements.GetEnumerator();
+        }
+    }
+
+    /// <summary>
+    /// The html element of a page: its markup as the page was read.
+    /// </summary>
+    public class HTMLHtmlElementClass : IHTMLElement
+    {
+        private readonly Hashtable _attributes = new Hashtable(StringComparer.OrdinalIgnoreCase);
+
+        internal HTMLHtmlElementClass(string html)
+        {
+            outerHTML = html;
+        }
+
+        public string outerHTML { get; private set; }
+
+        public string innerHTML
+        {
+            get { return Regex.Replace(outerHTML, @"^\s*(<!DOCTYPE[^>]*>\s*)?<html\b[^>]*>|</html\s*>\s*$", "", RegexOptions.IgnoreCase); }
+            set { outerHTML = "<html>" + value + "</html>"; }
+        }
+
+        public string innerText
+        {
+            get { return string.Join(Environment.NewLine, PageLoader.Blocks(outerHTML).ConvertAll(b => b.Text).ToArray()); }
+        }
+
+        public void setAttribute(string strAttributeName, object AttributeValue, int lFlags = 1)
+        {
+            _attributes[strAttributeName] = AttributeValue;
         }
     }
 
@@ -71,6 +138,28 @@ namespace mshtml
         {
             _attributes[strAttributeName] = AttributeValue;
             _view.Invalidate();
+        }
+
+        internal string _innerHTML = string.Empty;
+
+        /// <summary>
+        /// The body's markup; setting it shows the new text.
+        /// </summary>
+        public string innerHTML
+        {
+            get { return _innerHTML; }
+            set
+            {
+                _innerHTML = value ?? string.Empty;
+                _blocks.Clear();
+                _blocks.AddRange(PageLoader.Blocks(_innerHTML));
+                _view.Invalidate();
+            }
+        }
+
+        public string outerHTML
+        {
+            get { return "<body>" + _innerHTML + "</body>"; }
         }
 
         public int scrollWidth
