@@ -29,5 +29,6 @@ namespace Sage.AOF
 		/// </summary>
 		Global = AppDomain,
 		Session = AppDomain,
+		GLOBAL = AppDomain, Public = AppDomain, Browse = AppDomain, BufferedObjectManager = AppDomain, STACKED = AppDomain, INSTANCE = Local,
 	}
 }

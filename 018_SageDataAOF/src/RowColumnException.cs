@@ -29,7 +29,8 @@ namespace Sage.Data.AOF
 			Warning = 0,
 			Error = 1,
 			Information = 2,
-			OneTimeError = 3
+			OneTimeError = 3,
+			Fatal = 4, Save = 5, None = 6, OperationCanceled = 7
 		}
 
         private DataRow _row = null;

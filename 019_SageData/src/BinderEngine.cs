@@ -148,7 +148,8 @@ namespace Sage.Data
 		{
 			SQLServer,
 			OleDb,
-			Solvinor
+			Solvinor,
+			SqlServer = SQLServer, Integrated = SQLServer, System = Solvinor
 		}
 		
 		/// <summary>

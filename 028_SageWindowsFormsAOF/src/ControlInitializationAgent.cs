@@ -8,7 +8,6 @@ using Sage.AOF;
 using Sage.Data.AOF;
 using Sage.Data.CRE;
 using Sage.Windows.Forms.AOF;
-using Sage.Presentation.AOF;
 using Sage.Business.CRE;
 using Sage.Messaging;
 

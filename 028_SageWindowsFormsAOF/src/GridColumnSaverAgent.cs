@@ -11,7 +11,6 @@ namespace Sage.Windows.Forms.AOF
 	using Sage.Windows.Forms.AOF;
 
 	using Syncfusion.Windows.Forms.Grid;
-	using Syncfusion.Windows.Forms.Grid.Implementations;
  
 
 	/// <summary>

@@ -9,7 +9,6 @@ using Syncfusion.Windows.Forms.Grid;
 
 using Sage.AOF;
 using Sage.Messaging;
-using Sage.AOF.Job;
 
 namespace Sage.Windows.Forms.AOF
 {

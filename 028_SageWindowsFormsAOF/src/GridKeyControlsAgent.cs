@@ -7,7 +7,6 @@ using Syncfusion.Windows.Forms.Grid;
 
 using Sage.AOF;
 using Sage.Messaging;
-using Sage.AOF.Job;
 
 namespace Sage.Windows.Forms.AOF
 {

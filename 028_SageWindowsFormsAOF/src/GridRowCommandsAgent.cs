@@ -7,7 +7,6 @@ using Syncfusion.Windows.Forms.Grid;
 
 using Sage.AOF;
 using Sage.Messaging;
-using Sage.AOF.Job;
 using System.Diagnostics;
 
 namespace Sage.Windows.Forms.AOF

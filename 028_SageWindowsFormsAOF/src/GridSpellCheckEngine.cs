@@ -9,7 +9,6 @@ using Interop.SentryASC;
 
 using Syncfusion.Windows.Forms.Grid;
 
-using Sage.Windows.Forms.AOF.Interfaces;
 
 namespace Sage.Windows.Forms.AOF
 {
@@ -38,6 +37,9 @@ namespace Sage.Windows.Forms.AOF
 		{
 			_grid = grid;
 
+			// Get the SpellChecker session
+			_spellChecker = SpellCheckerCache.GetInitializedSpellChecker(ref _sid, ref _userLexId, ref _lexIds);
+
 			// Initial the entire list with all rows/cols for checking
 			// This will be done immediately on startup launch
 			CreateInitialList();
@@ -63,9 +65,6 @@ namespace Sage.Windows.Forms.AOF
 
 			// Add an event handler for the OnRefreshDictionary event
 			spellCheckerCache.RefreshDictionary += new SpellCheckerCache.RefreshDictionaryHandler(spellCheckerCache_OnRefreshDictionary);
-
-			// Get the SpellChecker session
-			_spellChecker = SpellCheckerCache.GetInitializedSpellChecker(ref _sid, ref _userLexId, ref _lexIds);
 		}
 
 		#region public StringCollection CheckTheseColumns

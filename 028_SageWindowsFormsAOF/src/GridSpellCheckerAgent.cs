@@ -23,7 +23,7 @@ namespace Sage.Windows.Forms.AOF
 	[AgentTargets("SpellingDialog, SpellingDialogUpdateUI")]
 	[Description("Adds background and foreground spell checking support to the grid")]
 	[Category("Grid")]
-	public class GridSpellCheckerAgent: Agent
+	public partial class GridSpellCheckerAgent: Agent
 	{
 		/// <summary>
 		/// Command name constants.

@@ -8,6 +8,7 @@ using Sage.AOF;
 using Sage.Diagnostics;
 using Sage.Messaging;
 using Sage.UI.Help;
+using HelpProvider = Sage.UI.Help.HelpProvider;
 
 namespace Sage.Windows.Forms.AOF
 {

@@ -12,7 +12,7 @@ namespace Sage.Windows.Forms.AOF
 	/// <remarks>
 	/// This class is internal as the use is contained entirely within the grid spell check render.
 	/// </remarks>
-	internal class MisspelledWord
+	internal partial class MisspelledWord
 	{
 		/// <summary>The misspelled words</summary>
 		private string _word;

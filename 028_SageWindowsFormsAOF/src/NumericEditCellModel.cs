@@ -3,6 +3,7 @@ using System.Globalization;
 using System.Windows.Forms;
 
 using Syncfusion.Windows.Forms.Grid;
+using Sage.Data.AOF;
 
 namespace Sage.Windows.Forms.AOF
 {

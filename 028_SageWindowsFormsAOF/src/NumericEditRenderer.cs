@@ -8,6 +8,7 @@ using System.Windows.Forms;
 using Styles = Syncfusion.Styles;
 
 using Syncfusion.Windows.Forms.Grid;
+using Sage.Data.AOF;
 
 namespace Sage.Windows.Forms.AOF
 {

@@ -277,7 +277,7 @@ namespace Sage.Windows.Forms.AOF
 				Control ctl = new Control();
 				// EventClick is the static key Control uses in its private Events list; the
 				// throwaway Control only supplies a type to reflect on.
-				FieldInfo fi = ctl.GetType().GetField("EventClick", BindingFlags.NonPublic | BindingFlags.Static);
+				FieldInfo fi = ctl.GetType().GetField("EventClick", BindingFlags.NonPublic | BindingFlags.Static) ?? ctl.GetType().GetField("ClickEvent", BindingFlags.NonPublic | BindingFlags.Static); // Mono names the key ClickEvent
 				object ob = fi.GetValue(ctl);
 				PropertyInfo pi = ctl.GetType().GetProperty("Events", BindingFlags.NonPublic | BindingFlags.Instance);
 				EventHandlerList evH = (EventHandlerList)pi.GetValue(c, null);
@@ -503,7 +503,7 @@ namespace Sage.Windows.Forms.AOF
 		{
 			//Record the old delegate for the event and replace it with the new one.
 			Control ctl = new Control();
-			FieldInfo fi = ctl.GetType().GetField("EventClick", BindingFlags.NonPublic | BindingFlags.Static);
+			FieldInfo fi = ctl.GetType().GetField("EventClick", BindingFlags.NonPublic | BindingFlags.Static) ?? ctl.GetType().GetField("ClickEvent", BindingFlags.NonPublic | BindingFlags.Static); // Mono names the key ClickEvent
 			object ob = fi.GetValue(ctl);
 			PropertyInfo pi = ctl.GetType().GetProperty("Events", BindingFlags.NonPublic | BindingFlags.Instance);
 			EventHandlerList evH = (EventHandlerList)pi.GetValue(c, null);

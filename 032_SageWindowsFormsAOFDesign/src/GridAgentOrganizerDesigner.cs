@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.ComponentModel.Design;
 using System.ComponentModel.Design.Serialization;
-using Sage.Windows.Forms.DataBinding.UI;
 
 
 namespace Sage.Windows.Forms.AOF.Design

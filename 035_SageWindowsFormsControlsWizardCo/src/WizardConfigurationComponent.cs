@@ -5,7 +5,6 @@ using System.Windows.Forms;
 
 using Sage.Windows.Forms.CommonLayoutControls;
 using Sage.Windows.Forms.Controls;
-using Sage.Windows.Forms.Controls.Elements;
 using Sage.Business.CRE;
 
 namespace Sage.Windows.Forms.Controls.WizardComponent 
@@ -1113,7 +1112,7 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
         /// </summary>
         private void OnElementDeactivating(object sender, CancelEventArgs e)
         {
-            IElement control = sender as Elements.IElement;
+            IElement control = sender as IElement;
 
             if (control != null)
             {

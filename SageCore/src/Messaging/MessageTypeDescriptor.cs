@@ -65,6 +65,16 @@ namespace Sage.Messaging
 	public interface IMessageTypeDescriptorReader
 	{
 		string MessageId { get; }
+
+		/// <summary>
+		/// The nested XML, or null when there is none.
+		/// </summary>
+		string ExtendedXml { get; }
+
+		/// <summary>
+		/// The descriptor's XML as it was read.
+		/// </summary>
+		string Xml { get; }
 	}
 
 	/// <summary>
@@ -74,9 +84,11 @@ namespace Sage.Messaging
 	{
 		private readonly string _messageId;
 		private readonly XmlElement _root;
+		private readonly string _xml;
 
 		public MessageTypeDescriptorReader(string xmlTypeDescriptor)
 		{
+			_xml = xmlTypeDescriptor;
 			Sage.Diagnostics.ArgumentValidator.ValidateNonEmptyString(xmlTypeDescriptor, "xmlTypeDescriptor", "MessageTypeDescriptorReader");
 			XmlDocument doc = new XmlDocument();
 			doc.XmlResolver = null;
@@ -92,6 +104,11 @@ namespace Sage.Messaging
 		public string MessageId
 		{
 			get { return _messageId; }
+		}
+
+		public string Xml
+		{
+			get { return _xml; }
 		}
 
 		/// <summary>

@@ -33,12 +33,29 @@ namespace Sage.UI.WindowsAPI
 			Message message = Message.Create(_handle, msg, (IntPtr)wParam, (IntPtr)lParam);
 			window.BeginInvoke(new MethodInvoker(delegate
 			{
-				if (!window.IsDisposed)
+				// The message loop's filters see a posted message first and may take it.
+				if (!window.IsDisposed && !Application.FilterMessage(ref message))
 				{
 					WindowProcedure.Invoke(window, new object[] { message });
 				}
 			}));
 			return true;
+		}
+
+		/// <summary>
+		/// Hands the message to the window's procedure now and returns its result, as user32's
+		/// SendMessage does; zero when the handle is no window of this program.
+		/// </summary>
+		public IntPtr SendMessage(int msg, IntPtr wParam, IntPtr lParam)
+		{
+			Control window = Control.FromHandle(_handle);
+			if (window == null || window.IsDisposed)
+			{
+				return IntPtr.Zero;
+			}
+			object[] args = new object[] { Message.Create(_handle, msg, wParam, lParam) };
+			WindowProcedure.Invoke(window, args);
+			return ((Message)args[0]).Result;
 		}
 	}
 }

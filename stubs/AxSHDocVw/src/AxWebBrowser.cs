@@ -44,6 +44,9 @@ namespace AxSHDocVw
         [Browsable(false)]
         public AxHost.State OcxState { get; set; }
 
+        // The form hosting the control (an ActiveX host's container); kept only.
+        public ContainerControl ContainingControl { get; set; }
+
         public void BeginInit() {}
 
         public void EndInit() {}

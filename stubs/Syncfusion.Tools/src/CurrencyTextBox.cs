@@ -12,7 +12,7 @@ using System.Windows.Forms;
 
 namespace Syncfusion.Windows.Forms.Tools
 {
-    public class CurrencyTextBox : TextBox, ISupportInitialize
+    public class CurrencyTextBox : NumericTextBox, ISupportInitialize
     {
         private bool _initializing;
         private int _decimalDigits = 2;
@@ -59,9 +59,6 @@ namespace Syncfusion.Windows.Forms.Tools
             get { return _maxValue; }
             set { _maxValue = value; }
         }
-
-        // The text the designer gives for "no value"; an empty box has DecimalValue 0 as well.
-        public string NullString { get; set; } = "";
 
         public override string Text
         {

@@ -1,0 +1,201 @@
+// Stand-in for Syncfusion.Windows.Forms.Grid.GridControl and GridListControl (Syncfusion.Grid): an
+// unbound grid whose model keeps the cells (RowCount, ColCount, Model[row, col]), shown by a
+// DataGridView in virtual mode; and a list of a data source's items shown in such a grid, one
+// column per field, with a selected item.
+using System;
+using System.Collections;
+using System.ComponentModel;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace Syncfusion.Windows.Forms.Grid
+{
+    public class GridControl : GridControlBase
+    {
+        public GridControl()
+        {
+            VirtualMode = true;
+            AllowUserToAddRows = false;
+            AllowUserToDeleteRows = false;
+        }
+
+        public new int RowCount
+        {
+            get { return Model.RowCount; }
+            set { Model.RowCount = value; }
+        }
+
+        public new int ColCount
+        {
+            get { return Model.ColCount; }
+            set { Model.ColCount = value; }
+        }
+
+        public GridModelRowColSizeIndexer RowHeights => Model.RowHeights;
+
+        public GridModelRowColSizeIndexer ColWidths => Model.ColWidths;
+
+        public GridModelRowColOperations Cols => Model.Cols;
+
+        public GridCellModelCollection CellModels => Model.CellModels;
+
+        // The style a cell is shown with.
+        public GridStyleInfo GetViewStyleInfo(int rowIndex, int colIndex)
+        {
+            return GetViewStyle(rowIndex, colIndex);
+        }
+
+        protected override void OnCellValueNeeded(DataGridViewCellValueEventArgs e)
+        {
+            base.OnCellValueNeeded(e);
+            e.Value = Model.GetDataValue(e.RowIndex + 1, GridColumnOf(e.ColumnIndex));
+        }
+
+        protected override void OnCellValuePushed(DataGridViewCellValueEventArgs e)
+        {
+            base.OnCellValuePushed(e);
+            Model.SetDataValue(e.RowIndex + 1, GridColumnOf(e.ColumnIndex), e.Value);
+        }
+
+        protected override void OnColumnAdded(DataGridViewColumnEventArgs e)
+        {
+            base.OnColumnAdded(e);
+            e.Column.HeaderText = "";
+        }
+
+        protected override void OnCellPainting(DataGridViewCellPaintingEventArgs e)
+        {
+            if (e.RowIndex == -1 && e.ColumnIndex >= 0)
+                Columns[e.ColumnIndex].HeaderText = Model[0, GridColumnOf(e.ColumnIndex)].Text;
+            base.OnCellPainting(e);
+        }
+    }
+
+    public class GridListControl : UserControl
+    {
+        private object _dataSource;
+        private string _displayMember = "";
+        private string _valueMember = "";
+        private IList _items;
+        private PropertyDescriptorCollection _fields;
+
+        public GridListControl()
+        {
+            Grid = new GridControl { Dock = DockStyle.Fill, ReadOnly = true, ListBoxMode = true };
+            Grid.AllowSelection = GridSelectionFlags.Row;
+            Controls.Add(Grid);
+        }
+
+        public event EventHandler SelectedValueChanged;
+
+        public GridControl Grid { get; }
+
+        public GridStyleInfo TableStyle => Grid.TableStyle;
+
+        public bool AllowResizeColumns { get; set; } = true;
+
+        public bool AutoSizeColumns { get; set; }
+
+        public bool FillLastColumn { get; set; }
+
+        public bool MultiColumn { get; set; } = true;
+
+        public object DataSource
+        {
+            get { return _dataSource; }
+            set
+            {
+                _dataSource = value;
+                Fill();
+            }
+        }
+
+        public string DisplayMember
+        {
+            get { return _displayMember; }
+            set { _displayMember = value ?? ""; Fill(); }
+        }
+
+        public string ValueMember
+        {
+            get { return _valueMember; }
+            set { _valueMember = value ?? ""; }
+        }
+
+        public int SelectedIndex
+        {
+            get { return Grid.CurrentCell.RowIndex >= 1 ? Grid.CurrentCell.RowIndex - 1 : -1; }
+            set
+            {
+                if (value >= 0 && value < Grid.RowCount)
+                    Grid.CurrentCell.SetCurrentCellNoActivate(value + 1, 1);
+                SelectedValueChanged?.Invoke(this, EventArgs.Empty);
+            }
+        }
+
+        public object SelectedItem
+        {
+            get { return _items != null && SelectedIndex >= 0 && SelectedIndex < _items.Count ? _items[SelectedIndex] : null; }
+            set { SelectedIndex = _items?.IndexOf(value) ?? -1; }
+        }
+
+        public object SelectedValue
+        {
+            get { return Member(SelectedItem, _valueMember); }
+            set
+            {
+                if (_items == null)
+                    return;
+                for (int i = 0; i < _items.Count; i++)
+                    if (Equals(Member(_items[i], _valueMember), value))
+                    {
+                        SelectedIndex = i;
+                        return;
+                    }
+            }
+        }
+
+        // The item at a point in client coordinates; -1 off the items.
+        public int IndexFromPoint(Point point)
+        {
+            int row, col;
+            Grid.PointToRowCol(Grid.PointToClient(PointToScreen(point)), out row, out col);
+            return row >= 1 && row <= Grid.RowCount ? row - 1 : -1;
+        }
+
+        private object Member(object item, string name)
+        {
+            if (item == null || string.IsNullOrEmpty(name) || _fields == null)
+                return item;
+            PropertyDescriptor field = _fields.Find(name, true);
+            return field != null ? field.GetValue(item) : item;
+        }
+
+        // One row per item, one column per field (only DisplayMember when not MultiColumn).
+        private void Fill()
+        {
+            _items = _dataSource is IListSource ? ((IListSource)_dataSource).GetList() : _dataSource as IList;
+            _fields = _items != null ? ListBindingHelper.GetListItemProperties(_items) : null;
+            if (_items == null || _fields == null)
+            {
+                Grid.RowCount = 0;
+                Grid.ColCount = 0;
+                return;
+            }
+            var shown = new ArrayList();
+            foreach (PropertyDescriptor field in _fields)
+                if (MultiColumn || field.Name == _displayMember)
+                    shown.Add(field);
+            Grid.ColCount = shown.Count;
+            Grid.RowCount = _items.Count;
+            for (int c = 0; c < shown.Count; c++)
+            {
+                var field = (PropertyDescriptor)shown[c];
+                Grid.Model.SetDataValue(0, c + 1, field.Name);
+                for (int r = 0; r < _items.Count; r++)
+                    Grid.Model.SetDataValue(r + 1, c + 1, field.GetValue(_items[r]));
+            }
+            Grid.Invalidate();
+        }
+    }
+}
