@@ -321,11 +321,11 @@ namespace Sage.Windows.Forms.CRE
 			XmlTextReader schemaTextReader = new XmlTextReader(stream);
 			System.IO.StringReader strReader = new System.IO.StringReader(node.OuterXml);
 			XmlTextReader xmlReader = new XmlTextReader(strReader);
-			// Resolvers are cleared so validation never fetches external DTDs or entities
-			// referenced by the document.
-			xmlReader.XmlResolver = null;
+			// Resolvers that hold nothing, so validation never fetches external DTDs or entities
+			// referenced by the document (under Mono a null resolver also hides the schema).
+			xmlReader.XmlResolver = new System.Xml.Resolvers.XmlPreloadedResolver();
 			XmlValidatingReader validatingReader = new XmlValidatingReader(xmlReader);
-			validatingReader.XmlResolver = null;
+			validatingReader.XmlResolver = new System.Xml.Resolvers.XmlPreloadedResolver();
 			validatingReader.ValidationType = ValidationType.Schema;
 			validatingReader.Schemas.Add(null, schemaTextReader);
 			validatingReader.ValidationEventHandler += new ValidationEventHandler(OnValidation);

@@ -12,7 +12,6 @@ using Sage.Business.CRE;
 using Sage.Data.AOF;
 using Sage.Threading;
 using Sage.Windows.Forms.Controls.WizardComponent;
-using Sage.Windows.Forms.Controls.Elements;
 using Sage.Windows.Forms.CommonLayoutControls;
 using Sage.Windows.Forms.Controls.WizardComponent.GlobalEnums;
 using Sage.AOF;

@@ -3,7 +3,6 @@ using System.Text;
 using System.Drawing;
 using System.Resources;
 using System.Windows.Forms;
-using tsDialogInterfaces;
 using Sage.Windows.Forms;
 using Sage.Windows.Forms.Controls;
 using Sage.Business.CRE;
@@ -57,6 +56,14 @@ namespace Sage.Windows.Forms.CRE
         #endregion
 
         #region Public Functions
+
+        public MovePageUIElement(object workingSet) : base(workingSet)
+        {
+            InitializeComponent();
+            _resourceManager = new ResourceManager("Sage.Windows.Forms.CRE.StringTable", System.Reflection.Assembly.GetExecutingAssembly());
+            _moveService = new MoveService();
+            _progressUpdate = new MethodInvoker(ProgressUpdate);
+        }
 
 		protected override void Dispose( bool disposing )
 		{
@@ -170,7 +177,17 @@ namespace Sage.Windows.Forms.CRE
             _progressBarInitialized = false;
             IMoveData moveData   = (IMoveData)WorkingSetReference().GetValue("IMoveData");
             IJournal journal     = (IJournal)WorkingSetReference().GetValue("IJournal");
-            _success             = _moveService.Move(moveData, journal);
+            try
+            {
+                _success         = _moveService.Move(moveData, journal);
+            }
+            catch (Exception e)
+            {
+                // A move the data store refuses ends unsuccessfully; its reason is the summary.
+                while (e.InnerException != null) e = e.InnerException;
+                Sage.Diagnostics.ErrorTrace.WriteLine(this, e.Message);
+                WorkingSetReference().SetValue("MoveSummary", e.Message);
+            }
         }
 
         public bool MovingData()

@@ -454,7 +454,7 @@ namespace Sage.Windows.Forms.CRE
 					VerboseTrace.WriteLine(this, "Lock typeof(ReviewPageUIElement) acquired");
 
 					// Get a reference to the review page workingset object
-					PerfTimer timer = new PerfTimer(PerfTimer.OutputType.VerboseTrace);
+					PerfTimer timer = new PerfTimer(PerfTimer.OutputType.Trace);
 					timer.Start();
 					IReviewPage reviewPage = this.WorkingSetReference().GetValue("IReviewPage") as IReviewPage;
 					// If NumberOfEntities throws, the catch below only traces the message and

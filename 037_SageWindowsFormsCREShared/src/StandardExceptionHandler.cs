@@ -7,7 +7,7 @@ using System.Diagnostics;
 using System.Windows.Forms;
 
 using Sage.Data.CRE.Transactional;
-using Sage.Data.CRE.Interfaces;
+
 
 using Sage.Diagnostics;
 

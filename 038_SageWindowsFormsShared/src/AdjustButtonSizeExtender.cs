@@ -166,7 +166,8 @@ namespace Sage.Windows.Forms.Shared
 			
 			// Adds 10 pixels of padding to the measured caption: a 60-pixel caption gives a
 			// 70-pixel button.
-			int nNewWidth = lbl.Width + 10;
+			// PreferredWidth: under Mono an auto-sized label that is on no form keeps its default Width.
+			int nNewWidth = lbl.PreferredWidth + 10;
 
 			// The width is set only when it exceeds the minimum. A shorter caption can still
 			// narrow the button, but never below that minimum.

@@ -160,8 +160,8 @@ namespace Sage.Windows.Forms.Shared
       if (_tipWindow == null)
       {
         _tipWindow = new ToolTipClass();
-        _tipWindow.BalloonType = BALLOON_TYPE.BALLOON_TYPE_YELLOW;
-        _tipWindow.IconType = ICON_TYPE.TIP_ICON_INFO;
+        _tipWindow.BalloonType = BALLOON_TYPE.BALLOON_TYPE_0;
+        _tipWindow.IconType = ICON_TYPE.ICON_TYPE_INFO;
       }
     }
 

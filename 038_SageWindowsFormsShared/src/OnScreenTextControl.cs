@@ -4,11 +4,8 @@ using System.Drawing;
 using System.Data;
 using System.Windows.Forms;
 using Sage.UI.CommonControls;
-using V32;
 using System.Collections.Specialized;
-using Sage.Business.CRE.TextServices;
 using Sage.Business.CRE;
-using TextServices = Sage.Business.CRE.TextServices;
 using System.Runtime.InteropServices;
 
 namespace Sage.Windows.Forms.Shared

@@ -1,4 +1,5 @@
 using System.Threading;
+using Sage.Threading;
 
 namespace Sage.Data.File
 {
@@ -19,11 +20,11 @@ namespace Sage.Data.File
     /// Create a thread on the operation's Validate method
     /// </summary>
     /// <param name="operation">The Operation to thread.</param>
-    protected override void CreateThread(Operation operation)
+    protected override void CreateThread(object operation)
     {
       // The thread runs Validate instead of the operation's main work. It is only created here,
       // not started.
-      _thread          = new Thread(new ThreadStart(operation.Validate));
+      _thread          = new Thread(new ThreadStart(((Operation)operation).Validate));
       _thread.Name     = "OperationValidation";
       // A background thread does not keep the process alive at exit.
       _thread.IsBackground = true;

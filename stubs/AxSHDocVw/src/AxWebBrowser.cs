@@ -51,6 +51,8 @@ namespace AxSHDocVw
 
         public void EndInit() {}
 
+        private string _url;
+
         /// <summary>
         /// The loaded page, an mshtml.IHTMLDocument2; null before the first navigation.
         /// </summary>
@@ -76,6 +78,7 @@ namespace AxSHDocVw
         public virtual void Navigate2(ref object URL, ref object flags, ref object targetFrameName, ref object postData, ref object headers)
         {
             string url = Convert.ToString(URL);
+            _url = url;
             _document = new HTMLDocumentClass(this, PageLoader.Load(url));
             Invalidate();
             if (IsHandleCreated)
@@ -86,6 +89,23 @@ namespace AxSHDocVw
             {
                 OnDocumentComplete(url);
             }
+        }
+
+        /// <summary>
+        /// Loads the current page again and repaints it (IE raises no DocumentComplete for it).
+        /// </summary>
+        public virtual void CtlRefresh()
+        {
+            if (_document != null)
+            {
+                _document = new HTMLDocumentClass(this, PageLoader.Load(_url));
+                Invalidate();
+            }
+        }
+
+        public virtual void Refresh2(ref object level)
+        {
+            CtlRefresh();
         }
 
         private void OnDocumentComplete(string url)

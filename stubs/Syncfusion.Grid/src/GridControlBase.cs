@@ -538,7 +538,13 @@ namespace Syncfusion.Windows.Forms.Grid
                 foreach (DataGridViewColumn column in Columns)
                     column.SortMode = DataGridViewColumnSortMode.Programmatic;
             if (base.SelectionMode != mode)
+            {
+                // Mono keeps selected columns selected into the new mode: they are let go first.
+                if (base.SelectionMode == DataGridViewSelectionMode.ColumnHeaderSelect || base.SelectionMode == DataGridViewSelectionMode.FullColumnSelect)
+                    foreach (DataGridViewColumn column in Columns)
+                        column.Selected = false;
                 base.SelectionMode = mode;
+            }
             MultiSelect = MultiSelectWanted;
         }
 
@@ -832,6 +838,62 @@ namespace Syncfusion.Windows.Forms.Grid
         protected override bool ProcessDataGridViewKey(KeyEventArgs e)
         {
             return WrapToNextControl(e.KeyData) || base.ProcessDataGridViewKey(e);
+        }
+
+        protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
+        {
+            _clipboardKey = !IsCurrentCellInEditMode && ClipboardKey(keyData) ? keyData & Keys.KeyCode : Keys.None;
+            return _clipboardKey != Keys.None || base.ProcessCmdKey(ref msg, keyData);
+        }
+
+        // The character and the release of a clipboard key (Ctrl+V) start no edit.
+        protected override bool ProcessKeyEventArgs(ref Message m)
+        {
+            if (_clipboardKey != Keys.None && (m.Msg == WM_CHAR || m.Msg == WM_KEYUP && (Keys)(int)m.WParam == _clipboardKey))
+                return true;
+            return base.ProcessKeyEventArgs(ref m);
+        }
+
+        // Mono sends F1's WM_HELP before the key's WM_KEYDOWN; on Windows the grid's KeyDown sees
+        // F1 first, so help is asked for once the key is handled.
+        protected override void WndProc(ref Message m)
+        {
+            if (m.Msg != WM_HELP)
+            {
+                base.WndProc(ref m);
+                return;
+            }
+            Point mouse = MousePosition;
+            BeginInvoke(new MethodInvoker(() => OnHelpRequested(new HelpEventArgs(mouse))));
+            m.Result = (IntPtr)1;
+        }
+
+        private const int WM_CHAR = 0x102, WM_KEYUP = 0x101, WM_HELP = 0x53;
+        private Keys _clipboardKey;
+
+        // Ctrl+C / Ctrl+Insert copy, Ctrl+X / Shift+Delete cut and Ctrl+V / Shift+Insert paste the
+        // selected cells through the model's CutPaste, when it allows.
+        private bool ClipboardKey(Keys keyData)
+        {
+            GridModelCutPaste cutPaste = Model.CutPaste;
+            if (keyData == (Keys.Control | Keys.C) || keyData == (Keys.Control | Keys.Insert))
+            {
+                if (cutPaste.CanCopy())
+                    cutPaste.Copy();
+            }
+            else if (keyData == (Keys.Control | Keys.X) || keyData == (Keys.Shift | Keys.Delete))
+            {
+                if (cutPaste.CanCut())
+                    cutPaste.Cut();
+            }
+            else if (keyData == (Keys.Control | Keys.V) || keyData == (Keys.Shift | Keys.Insert))
+            {
+                if (cutPaste.CanPaste())
+                    cutPaste.Paste();
+            }
+            else
+                return false;
+            return true;
         }
 
         protected override bool SetCurrentCellAddressCore(int columnIndex, int rowIndex, bool setAnchorCellAddress, bool validateCurrentCell, bool throughMouseClick)

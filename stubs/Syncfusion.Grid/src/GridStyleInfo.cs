@@ -106,6 +106,9 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public string Description { get { return Get("Description", ""); } set { Set("Description", value); } }
 
+        // Masked text: the mask and how its literals and digits are kept.
+        public GridMaskEditInfo MaskEdit { get { return new GridMaskEditInfo(this); } }
+
         // The control a "Control" cell shows.
         public Control Control { get { return Get<Control>("Control", null); } set { Set("Control", value); } }
 
