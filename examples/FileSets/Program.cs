@@ -241,7 +241,7 @@ namespace FileSets
             Console.WriteLine("Journal detail:\n" + Indent(op.Journal.Detail));
         }
 
-        static void Run(ThreadManager thread)
+        static void Run(Sage.Threading.ThreadManager thread)
         {
             thread.Invoke();
             while (thread.ThreadRunning())
