@@ -110,7 +110,7 @@ namespace Sage.Windows.Forms.AOF
 			IDataObject o = Clipboard.GetDataObject();
 			// Only text formats count; a clipboard holding only other formats, such as an image,
 			// is refused.
-			if (!o.GetDataPresent(DataFormats.UnicodeText) && !o.GetDataPresent(DataFormats.Text))
+			if (o == null || !o.GetDataPresent(DataFormats.UnicodeText) && !o.GetDataPresent(DataFormats.Text))
 			{
 				e.Handled = true;
 				e.Result = false;
