@@ -2,7 +2,7 @@
 // a cell model (one per CellType, in the model's CellModels) turns a cell's value into its text
 // and formatted text and parses typed text back; a renderer (one per cell model and grid) edits
 // and draws the current cell. Here the DataGridView draws and edits: a renderer prepares the
-// style a cell is drawn with (OnDraw), takes the keys and text changes of the editing text box
+// style a cell is drawn with (OnDraw; given a Graphics, it draws over a column header), takes the keys and text changes of the editing text box
 // (OnKeyPress, TextBoxChanged) and checks the typed text (OnValidate); GridCellValueConvert parses
 // text into typed values.
 using System;
@@ -109,6 +109,14 @@ namespace Syncfusion.Windows.Forms.Grid
         public virtual bool ApplyFormattedText(GridStyleInfo style, string text, int textInfo)
         {
             return ApplyText(style, text);
+        }
+
+        // The cell's size inside its borders; empty for a hidden row or column.
+        public virtual Size GetCellClientSize(int rowIndex, int colIndex, GridStyleInfo style)
+        {
+            if (Model == null || Model.Cols.Hidden[colIndex] || Model.Rows.Hidden[rowIndex])
+                return Size.Empty;
+            return new Size(Math.Max(0, Model.ColWidths[colIndex] - 1), Math.Max(0, Model.RowHeights[rowIndex] - 1));
         }
 
         public virtual void SetActiveText(int rowIndex, int colIndex, string text)
@@ -506,6 +514,11 @@ namespace Syncfusion.Windows.Forms.Grid
             _controlText = text ?? "";
             if (_control != null && _control.Text != _controlText)
                 _control.Text = _controlText;
+        }
+
+        internal void Draw(Graphics g, Rectangle clientRectangle, int rowIndex, int colIndex, GridStyleInfo style)
+        {
+            OnDraw(g, clientRectangle, rowIndex, colIndex, style);
         }
 
         internal void PrepareDraw(GridStyleInfo style, int rowIndex, int colIndex)

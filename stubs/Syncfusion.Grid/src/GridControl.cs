@@ -65,13 +65,25 @@ namespace Syncfusion.Windows.Forms.Grid
 
         protected override void OnCellPainting(DataGridViewCellPaintingEventArgs e)
         {
-            if (e.RowIndex == -1 && e.ColumnIndex >= 0)
-                Columns[e.ColumnIndex].HeaderText = Model[0, GridColumnOf(e.ColumnIndex)].Text;
+            if (e.RowIndex != -1 || e.ColumnIndex < 0)
+            {
+                base.OnCellPainting(e);
+                return;
+            }
+            // A header shows its view style (PrepareViewStyleInfo may change its text and cell
+            // type), drawn by its cell type's renderer over the painted header.
+            int col = GridColumnOf(e.ColumnIndex);
+            GridStyleInfo style = GetViewStyle(0, col);
+            Columns[e.ColumnIndex].HeaderText = style.Text;
             base.OnCellPainting(e);
+            if (!e.Handled)
+                e.Paint(e.ClipBounds, e.PaintParts);
+            e.Handled = true;
+            GetCellRenderer(style.CellModel, 0, col).Draw(e.Graphics, e.CellBounds, 0, col, style);
         }
     }
 
-    public class GridListControl : UserControl
+    public class GridListControl : ListControl
     {
         private object _dataSource;
         private string _displayMember = "";
@@ -86,7 +98,7 @@ namespace Syncfusion.Windows.Forms.Grid
             Controls.Add(Grid);
         }
 
-        public event EventHandler SelectedValueChanged;
+        public new event EventHandler SelectedValueChanged;
 
         public GridControl Grid { get; }
 
@@ -100,29 +112,33 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public bool MultiColumn { get; set; } = true;
 
-        public object DataSource
+        public new object DataSource
         {
             get { return _dataSource; }
             set
             {
+                if (_dataSource is IBindingList)
+                    ((IBindingList)_dataSource).ListChanged -= DataSource_ListChanged;
                 _dataSource = value;
+                if (_dataSource is IBindingList)
+                    ((IBindingList)_dataSource).ListChanged += DataSource_ListChanged;
                 Fill();
             }
         }
 
-        public string DisplayMember
+        public new string DisplayMember
         {
             get { return _displayMember; }
-            set { _displayMember = value ?? ""; Fill(); }
+            set { _displayMember = value ?? ""; Fill(); base.DisplayMember = _displayMember; }
         }
 
-        public string ValueMember
+        public new string ValueMember
         {
             get { return _valueMember; }
             set { _valueMember = value ?? ""; }
         }
 
-        public int SelectedIndex
+        public override int SelectedIndex
         {
             get { return Grid.CurrentCell.RowIndex >= 1 ? Grid.CurrentCell.RowIndex - 1 : -1; }
             set
@@ -139,7 +155,7 @@ namespace Syncfusion.Windows.Forms.Grid
             set { SelectedIndex = _items?.IndexOf(value) ?? -1; }
         }
 
-        public object SelectedValue
+        public new object SelectedValue
         {
             get { return Member(SelectedItem, _valueMember); }
             set
@@ -153,6 +169,22 @@ namespace Syncfusion.Windows.Forms.Grid
                         return;
                     }
             }
+        }
+
+        // The list changed (a sort): the rows are shown again.
+        private void DataSource_ListChanged(object sender, ListChangedEventArgs e)
+        {
+            Fill();
+        }
+
+        protected override void RefreshItem(int index)
+        {
+            Fill();
+        }
+
+        protected override void SetItemsCore(IList items)
+        {
+            DataSource = items;
         }
 
         // The item at a point in client coordinates; -1 off the items.

@@ -95,6 +95,9 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public event GridPrepareViewStyleInfoEventHandler PrepareViewStyleInfo;
 
+        // The user starts dragging a column header's divider (Reason MouseDown).
+        public event GridResizingColumnsEventHandler ResizingColumns;
+
         public event GridValidateFailedEventHandler ValidateFailed;
 
         public event GridWrapCellNextControlInFormEventHandler WrapCellNextControlInForm;
@@ -215,7 +218,12 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public GridCellRendererBase GetCellRenderer(int rowIndex, int colIndex)
         {
-            GridCellModelBase cellModel = Model.GetCellModel(rowIndex, colIndex);
+            return GetCellRenderer(Model.GetCellModel(rowIndex, colIndex), rowIndex, colIndex);
+        }
+
+        // The grid's renderer of a cell model, placed at a cell.
+        internal GridCellRendererBase GetCellRenderer(GridCellModelBase cellModel, int rowIndex, int colIndex)
+        {
             GridCellRendererBase renderer;
             if (!_renderers.TryGetValue(cellModel, out renderer))
             {
@@ -558,6 +566,13 @@ namespace Syncfusion.Windows.Forms.Grid
 
         protected override void OnMouseDown(MouseEventArgs e)
         {
+            HitTestInfo hit = base.HitTest(e.X, e.Y);
+            if (e.Button == MouseButtons.Left && hit.Type == DataGridViewHitTestType.ColumnHeader && hit.ColumnIndex >= 0)
+            {
+                Rectangle header = GetColumnDisplayRectangle(hit.ColumnIndex, false);
+                if (e.X >= header.Right - 4 || e.X <= header.Left + 4)
+                    ResizingColumns?.Invoke(this, new GridResizingColumnsEventArgs(GridResizeCellsReason.MouseDown));
+            }
             if (e.Button == MouseButtons.Left && !SelectsWholeRows)
             {
                 DataGridViewHitTestType type = base.HitTest(e.X, e.Y).Type;

@@ -22,6 +22,8 @@ namespace Syncfusion.Windows.Forms.Grid
 
     public delegate void GridCellClickEventHandler(object sender, GridCellClickEventArgs e);
 
+    public delegate void GridResizingColumnsEventHandler(object sender, GridResizingColumnsEventArgs e);
+
     public delegate void GridPrepareViewStyleInfoEventHandler(object sender, GridPrepareViewStyleInfoEventArgs e);
 
     public delegate void GridQueryCellInfoEventHandler(object sender, GridQueryCellInfoEventArgs e);
@@ -137,6 +139,16 @@ namespace Syncfusion.Windows.Forms.Grid
         }
 
         public int RowIndex { get; }
+    }
+
+    public class GridResizingColumnsEventArgs : CancelEventArgs
+    {
+        public GridResizingColumnsEventArgs(GridResizeCellsReason reason)
+        {
+            Reason = reason;
+        }
+
+        public GridResizeCellsReason Reason { get; }
     }
 
     public class GridCellClickEventArgs : EventArgs

@@ -534,6 +534,38 @@ namespace Syncfusion.Windows.Forms.Grid
         public int Top { get { return Get("Top", 0); } set { Set("Top", value); } }
 
         public int Bottom { get { return Get("Bottom", 0); } set { Set("Bottom", value); } }
+
+        public GridMargins ToMargins()
+        {
+            return new GridMargins(Left, Top, Right, Bottom);
+        }
+    }
+
+    public class GridMargins
+    {
+        public GridMargins(int left, int top, int right, int bottom)
+        {
+            Left = left;
+            Top = top;
+            Right = right;
+            Bottom = bottom;
+        }
+
+        public int Left { get; }
+
+        public int Top { get; }
+
+        public int Right { get; }
+
+        public int Bottom { get; }
+
+        // The size left inside the margins (none below zero).
+        public static Size RemoveMargins(Size size, GridMargins margins)
+        {
+            if (size.IsEmpty)
+                return size;
+            return new Size(Math.Max(0, size.Width - margins.Left - margins.Right), Math.Max(0, size.Height - margins.Top - margins.Bottom));
+        }
     }
 
     public class GridBaseStyle

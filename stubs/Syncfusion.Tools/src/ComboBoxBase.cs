@@ -1,19 +1,58 @@
-// Stand-in for Syncfusion.Windows.Forms.Tools.ComboBoxBase, ComboDropDown and
+// Stand-in for Syncfusion.Windows.Forms.Tools.ComboBoxBase, ComboDropDown, ComboBoxAdv and
 // ComboBoxBaseDataBound (Syncfusion.Tools): combo boxes. ComboBoxBase is a Windows Forms ComboBox
 // (it is its own ListControl) that may show another control (PopupControl, such as a
 // GridListControl) as its drop-down; ComboDropDown has the text box's MaxLength and TextAlign;
-// ComboBoxBaseDataBound lists a data source's items.
+// ComboBoxBaseDataBound lists a data source's items; ComboBoxAdv finds items by typed text.
+// PopupControlContainer is the drop-down window.
 using System.Windows.Forms;
 
 namespace Syncfusion.Windows.Forms.Tools
 {
     public class ComboBoxBase : ComboBox
     {
-        // The list of the items.
-        public ListControl ListControl => this;
+        private ListControl _listControl;
+        private readonly PopupControlContainer _popupContainer = new PopupControlContainer();
+        private Control _popupControl;
+
+        // The list of the items: the combo itself, or a list control set in its place.
+        public ListControl ListControl
+        {
+            get { return _listControl ?? this; }
+            set { _listControl = value; }
+        }
+
+        // A click in the shown drop-down (MouseClickPoint in screen coordinates); cancelled, the
+        // drop-down stays open, else it closes as Done.
+        public event MouseClickCancelEventHandler DropDownCloseOnClick;
+
+        // The drop-down window showing PopupControl.
+        public PopupControlContainer PopupContainer => _popupContainer;
+
+        // The edit part. Mono's ComboBox keeps it in a private TextBox field (none in the
+        // DropDownList style: then a detached text box stands for it).
+        public TextBox TextBox
+        {
+            get
+            {
+                foreach (var f in typeof(ComboBox).GetFields(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic))
+                    if (typeof(TextBox).IsAssignableFrom(f.FieldType) && f.GetValue(this) is TextBox t)
+                        return t;
+                return _detachedTextBox ?? (_detachedTextBox = new TextBox { Text = Text });
+            }
+        }
+        private TextBox _detachedTextBox;
 
         // The control shown as the drop-down instead of the list.
-        public Control PopupControl { get; set; }
+        public Control PopupControl
+        {
+            get { return _popupControl; }
+            set
+            {
+                _popupControl = value;
+                if (value != null)
+                    WatchClicks(value);
+            }
+        }
 
         protected override void OnDropDown(System.EventArgs e)
         {
@@ -21,9 +60,95 @@ namespace Syncfusion.Windows.Forms.Tools
             if (PopupControl == null)
                 return;
             DroppedDown = false;
-            var popup = new ToolStripDropDown { AutoSize = false, Size = new System.Drawing.Size(Width, 150) };
-            popup.Items.Add(new ToolStripControlHost(PopupControl) { AutoSize = false, Size = popup.Size });
-            popup.Show(this, 0, Height);
+            _popupContainer.Width = System.Math.Max(_popupContainer.Width, Width);
+            _popupContainer.ShowPopup(this, PopupControl, PopupControl.Height > 0 ? PopupControl.Height : 150);
+        }
+
+        private void WatchClicks(Control control)
+        {
+            control.MouseClick += PopupControl_MouseClick;
+            foreach (Control child in control.Controls)
+                WatchClicks(child);
+        }
+
+        private void PopupControl_MouseClick(object sender, MouseEventArgs e)
+        {
+            if (!_popupContainer.IsShowing())
+                return;
+            var args = new MouseClickCancelEventArgs(((Control)sender).PointToScreen(e.Location));
+            DropDownCloseOnClick?.Invoke(this, args);
+            if (!args.Cancel)
+                _popupContainer.HidePopup(PopupCloseType.Done);
+        }
+    }
+
+    public class PopupClosedEventArgs : System.EventArgs
+    {
+        public PopupClosedEventArgs(PopupCloseType popupCloseType)
+        {
+            PopupCloseType = popupCloseType;
+        }
+
+        public PopupCloseType PopupCloseType { get; }
+    }
+
+    public delegate void PopupClosedEventHandler(object sender, PopupClosedEventArgs e);
+
+    public class MouseClickCancelEventArgs : System.ComponentModel.CancelEventArgs
+    {
+        public MouseClickCancelEventArgs(System.Drawing.Point mouseClickPoint)
+        {
+            MouseClickPoint = mouseClickPoint;
+        }
+
+        public System.Drawing.Point MouseClickPoint { get; }
+    }
+
+    public delegate void MouseClickCancelEventHandler(object sender, MouseClickCancelEventArgs e);
+
+    // The drop-down window of a combo: shows a control under its owner and tells how it closed
+    // (CloseUp): Done by a chosen item, Canceled, or Deactivated when focus went elsewhere.
+    public class PopupControlContainer : ToolStripDropDown
+    {
+        private PopupCloseType _closeType = PopupCloseType.Deactivated;
+        private ToolStripControlHost _host;
+
+        public PopupControlContainer()
+        {
+            AutoSize = false;
+        }
+
+        public event PopupClosedEventHandler CloseUp;
+
+        public bool IsShowing()
+        {
+            return Visible;
+        }
+
+        public void ShowPopup(Control owner, Control content, int height)
+        {
+            if (_host == null || _host.Control != content)
+            {
+                Items.Clear();
+                _host = new ToolStripControlHost(content) { AutoSize = false };
+                Items.Add(_host);
+            }
+            Height = height;
+            _host.Size = new System.Drawing.Size(Width, height);
+            _closeType = PopupCloseType.Deactivated;
+            Show(owner, 0, owner.Height);
+        }
+
+        public void HidePopup(PopupCloseType closeType)
+        {
+            _closeType = closeType;
+            Close();
+        }
+
+        protected override void OnClosed(ToolStripDropDownClosedEventArgs e)
+        {
+            base.OnClosed(e);
+            CloseUp?.Invoke(this, new PopupClosedEventArgs(_closeType));
         }
     }
 
@@ -41,5 +166,45 @@ namespace Syncfusion.Windows.Forms.Tools
 
     public class ComboBoxBaseDataBound : ComboDropDown
     {
+    }
+
+    // A combo of its own items whose typed text selects the first item starting with it.
+    public class ComboBoxAdv : ComboBoxBase
+    {
+        protected override void OnTextChanged(System.EventArgs e)
+        {
+            base.OnTextChanged(e);
+            if (DroppedDown)
+                SetPopupText(Text);
+        }
+
+        // Selects the item the text starts (none for no text).
+        protected virtual void SetPopupText(string value)
+        {
+            ListControl.SelectedIndex = string.IsNullOrEmpty(value) ? -1 : FindItem(value, false, -1, true);
+        }
+
+        // The text of the selected item.
+        protected string GetPopupText()
+        {
+            return SelectedIndex >= 0 ? GetItemText(Items[SelectedIndex]) : "";
+        }
+
+        // The index of the first item after start whose text starts with prefix, selected if asked;
+        // -1 if none.
+        protected virtual int FindItem(string prefix, bool select, int start, bool ignoreCase)
+        {
+            var comparison = ignoreCase ? System.StringComparison.CurrentCultureIgnoreCase : System.StringComparison.CurrentCulture;
+            for (int i = start + 1; i < Items.Count; i++)
+            {
+                if (GetItemText(Items[i]).StartsWith(prefix ?? "", comparison))
+                {
+                    if (select)
+                        SelectedIndex = i;
+                    return i;
+                }
+            }
+            return -1;
+        }
     }
 }

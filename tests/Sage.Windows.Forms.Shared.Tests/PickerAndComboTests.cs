@@ -1,0 +1,58 @@
+using System;
+using System.Windows.Forms;
+using NUnit.Framework;
+
+namespace Sage.Windows.Forms.Shared.Tests
+{
+	/// <summary>
+	/// The date picker allows an empty date, shown as a space, and shows dates short; the combo
+	/// swallows typing once its text is at MaxLength and finds items from the top of the list.
+	/// </summary>
+	[TestFixture]
+	public class PickerAndComboTests
+	{
+		private class TypingCombo : ComboBoxAdv1
+		{
+			public bool Type(Keys key)
+			{
+				Message msg = new Message();
+				return ProcessCmdKey(ref msg, key);
+			}
+
+			public int Find(string prefix, int start)
+			{
+				return FindItem(prefix, false, start, true);
+			}
+		}
+
+		[Test]
+		public void PickerTakesAnEmptyDate()
+		{
+			Form form = new Form();
+			DateTimePickerExt2 picker = new DateTimePickerExt2();
+			form.Controls.Add(picker);
+			form.Show();
+			picker.Value = new DateTime(2024, 3, 9);
+			Assert.AreEqual(new DateTime(2024, 3, 9).ToShortDateString(), picker.Text);
+			picker.IsNullDate = true;
+			Assert.AreEqual(" ", picker.Text);
+			form.Dispose();
+		}
+
+		[Test]
+		public void ComboStopsAtMaxLengthAndSearchesFromTheTop()
+		{
+			Form form = new Form();
+			TypingCombo combo = new TypingCombo();
+			combo.Items.AddRange(new object[] { "Apple", "Banana", "Avocado" });
+			combo.MaxLength = 3;
+			form.Controls.Add(combo);
+			form.Show();
+			combo.Text = "abc";
+			combo.Select(3, 0);
+			Assert.IsTrue(combo.Type(Keys.D));
+			Assert.AreEqual(0, combo.Find("a", 1));
+			form.Dispose();
+		}
+	}
+}
