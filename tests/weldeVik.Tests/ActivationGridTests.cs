@@ -10,6 +10,7 @@ using System.Windows.Forms;
 using NUnit.Framework;
 using solroRenDataObjects;
 using Solvinor.Presentation;
+using Sage.Windows.Forms.AOF.Tests;
 using Syncfusion.Windows.Forms.Grid;
 
 namespace weldeVik
@@ -223,99 +224,6 @@ namespace weldeVik
                 Application.Run(loop);
             }
             return done();
-        }
-    }
-
-    /// <summary>
-    /// What a window manager and a user do on the Xvfb display: give a form the input focus
-    /// (which makes it Form.ActiveForm), type keys and move the pointer.
-    /// </summary>
-    internal static class X11
-    {
-        private const int KeyPress = 2, KeyRelease = 3, XK_Return = 0xff0d, XK_Tab = 0xff09, XK_Shift_L = 0xffe1;
-
-        private static int _time = 1;
-
-        [StructLayout(LayoutKind.Sequential)]
-        private struct XKeyEvent
-        {
-            public int type;
-            public IntPtr serial;
-            public int send_event;
-            public IntPtr display, window, root, subwindow, time;
-            public int x, y, x_root, y_root;
-            public uint state, keycode;
-            public int same_screen;
-            [MarshalAs(UnmanagedType.ByValArray, SizeConst = 100)]
-            public byte[] pad;
-        }
-
-        [DllImport("libX11")]
-        private static extern IntPtr XOpenDisplay(IntPtr name);
-
-        [DllImport("libX11")]
-        private static extern int XSetInputFocus(IntPtr display, IntPtr window, int revertTo, IntPtr time);
-
-        [DllImport("libX11")]
-        private static extern IntPtr XDefaultRootWindow(IntPtr display);
-
-        [DllImport("libX11")]
-        private static extern int XWarpPointer(IntPtr display, IntPtr source, IntPtr destination, int sourceX, int sourceY, uint sourceWidth, uint sourceHeight, int x, int y);
-
-        [DllImport("libX11")]
-        private static extern byte XKeysymToKeycode(IntPtr display, IntPtr keysym);
-
-        [DllImport("libX11")]
-        private static extern int XSendEvent(IntPtr display, IntPtr window, bool propagate, IntPtr eventMask, ref XKeyEvent e);
-
-        [DllImport("libX11")]
-        private static extern int XSync(IntPtr display, bool discard);
-
-        private static readonly IntPtr Display = XOpenDisplay(IntPtr.Zero);
-
-        public static void Activate(Form form)
-        {
-            XSetInputFocus(Display, form.Handle, 2, IntPtr.Zero);
-            XSync(Display, false);
-        }
-
-        public static void MovePointer(Point screen)
-        {
-            XWarpPointer(Display, IntPtr.Zero, XDefaultRootWindow(Display), 0, 0, 0, 0, screen.X, screen.Y);
-            XSync(Display, false);
-        }
-
-        // Presses and lets go each key of the text ('\r' is Return, '\t' Tab) on the form's window, with
-        // Shift for capitals.
-        public static void Type(Form form, string text)
-        {
-            foreach (char c in text)
-            {
-                if (char.IsUpper(c))
-                    Key(form, KeyPress, XK_Shift_L);
-                int keysym = c == '\r' ? XK_Return : c == '\t' ? XK_Tab : char.ToLowerInvariant(c);
-                Key(form, KeyPress, keysym);
-                Key(form, KeyRelease, keysym);
-                if (char.IsUpper(c))
-                    Key(form, KeyRelease, XK_Shift_L);
-            }
-            XSync(Display, false);
-        }
-
-        private static void Key(Form form, int type, int keysym)
-        {
-            XKeyEvent e = new XKeyEvent
-            {
-                type = type,
-                display = Display,
-                window = form.Handle,
-                root = XDefaultRootWindow(Display),
-                time = (IntPtr)(_time += 10),
-                same_screen = 1,
-                keycode = XKeysymToKeycode(Display, (IntPtr)keysym),
-                pad = new byte[100]
-            };
-            XSendEvent(Display, form.Handle, true, (IntPtr)(type == KeyPress ? 1 : 2), ref e);
         }
     }
 }
