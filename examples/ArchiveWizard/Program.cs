@@ -35,8 +35,8 @@ namespace ArchiveWizardExample
 			ArchiveWizard wizard = new ArchiveWizard();
 			wizard.XML = "<ArchiveWizard><WelcomePage Description='This wizard moves closed jobs 03-* and their cost codes into an archive.'/>"
 				+ "<JournalPage Display='" + (journalPage ? "true" : "false") + "'/><DataTypes>"
-				+ string.Format(element, "Jobs", "CompanyJobsPage", "Jobs of the company")
-				+ string.Format(element, "Jobs in SQLite files", "FileJobsPage", "Jobs in jobs.db")
+				+ string.Format(element, "Job", "CompanyJobsPage", "Jobs of the company")
+				+ string.Format(element, "SQLite job", "FileJobsPage", "Jobs in jobs.db")
 				+ "</DataTypes></ArchiveWizard>";
 			wizard.SetCurrentConnection(company);
 			wizard.SetClientSize(640, 440);

@@ -154,5 +154,31 @@ namespace Sage.Business.CRE.Tests
 			Assert.AreEqual(new string[] { "Job archive", "jobs: jobs 03-*" }, new string[] { lines[0], lines[1] });
 			Assert.AreEqual("Job 03-002 was not moved: the job is still open", lines[lines.Length - 1]);
 		}
+
+		private class Mover : Sage.Threading.ThreadManager
+		{
+			public Mover() : base(null) {}
+
+			protected override void CreateThread(object argument) {}
+		}
+
+		[Test]
+		public void CancelStopsTheMoveBetweenTwoRecords()
+		{
+			Journal journal = new Journal();
+			journal.DataType = "jobs";
+			MoveService service = new MoveService();
+			Mover thread = new Mover();
+			service.SetCancelableThread(thread);
+			service.ProgressUpdate += delegate(object sender, ProgressUpdateEventArgs e)
+			{
+				if (e.CurrentMoveAction == MoveAction.Moving)
+					thread.Cancel();
+			};
+
+			Assert.IsFalse(service.Move(new JobMove(_company, _archive), journal));
+			Assert.AreEqual("03-001 NW Food Warehouse Closed", Rows(_archive, "SELECT * FROM Jobs"));
+			Assert.AreEqual("Moved 1 of 2 jobs. The move was cancelled.", service.MoveSummary());
+		}
 	}
 }
