@@ -25,10 +25,11 @@ namespace Sage.AOF
 		Machine,
 
 		/// <summary>
-		/// Names of other versions for the app-domain scope, the one a desktop session's agents share.
+		/// Names of other versions for the app-domain scope, the one a desktop session's agents share;
+		/// INSTANCE and WorkingSet name the working set's own (Local) scope.
 		/// </summary>
 		Global = AppDomain,
 		Session = AppDomain,
-		GLOBAL = AppDomain, Public = AppDomain, Browse = AppDomain, BufferedObjectManager = AppDomain, STACKED = AppDomain, INSTANCE = Local,
+		GLOBAL = AppDomain, Public = AppDomain, Browse = AppDomain, BufferedObjectManager = AppDomain, STACKED = AppDomain, INSTANCE = Local, WorkingSet = Local,
 	}
 }

@@ -20,6 +20,11 @@ namespace Sage.Windows.Forms.Shared
 		public event PasteHandler Pasting;
 
 		/// <summary>
+		/// Whether the value may be cleared (a grid cell editing it then takes Delete).
+		/// </summary>
+		public bool AllowNull { get; set; }
+
+		/// <summary>
 		/// The text kept to restore after the list changes.
 		/// </summary>
 		public string SavedValue

@@ -215,12 +215,14 @@ namespace Sage.Windows.Forms.Shared
 		{
 			if (SuperTargetControls != null)
 			{
-				// Only focus is tested, so a super target reached by mouse or mnemonic must
+				// Focus is tested, so a super target reached by mouse or mnemonic must
 				// already hold focus when validation runs; SuperTargetButton takes focus for this.
+				// Mono validates before it moves the focus, when the target is already its
+				// container's active control, so that counts as focus too.
 				foreach (object ctrl in SuperTargetControls)
 				{
 					Control theCtrl = ctrl as Control;
-					if (theCtrl != null && theCtrl.Focused)
+					if (theCtrl != null && (theCtrl.Focused || (theCtrl.GetContainerControl() != null && theCtrl.GetContainerControl().ActiveControl == theCtrl)))
 						return true;
 				}
 			}

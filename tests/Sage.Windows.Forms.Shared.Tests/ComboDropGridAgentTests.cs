@@ -18,7 +18,7 @@ namespace Sage.Windows.Forms.Shared.Tests
 	[TestFixture]
 	public class ComboDropGridAgentTests
 	{
-		private class JobsProvider : IComboDropGridDataProvider
+		internal class JobsProvider : IComboDropGridDataProvider
 		{
 			public DataTable Table = new DataTable("Jobs");
 

@@ -4,7 +4,10 @@
 // and draws the current cell. Here the DataGridView draws and edits: a renderer prepares the
 // style a cell is drawn with (OnDraw; given a Graphics, it draws over a column header), takes the keys and text changes of the editing text box
 // (OnKeyPress, TextBoxChanged) and checks the typed text (OnValidate); GridCellValueConvert parses
-// text into typed values.
+// text into typed values. A renderer may host its own control instead (SetControl): it then draws
+// its cells (OnDraw, the button at the right taking the model's ButtonBarSize), shows the control
+// over the current cell while it is edited, takes the control's characters and the cell's clicks, and
+// is initialized, activated, begins, saves and is deactivated by the current cell.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -82,7 +85,7 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public GridModel Model { get; }
 
-        public virtual Size ButtonBarSize => Size.Empty;
+        public Size ButtonBarSize { get; set; }
 
         public abstract GridCellRendererBase CreateRenderer(GridControlBase control);
 
@@ -409,6 +412,19 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public virtual bool HasFocusControl => _control != null && _control.Focused;
 
+        // The renderer edits its cell with its own control (SetControl).
+        internal bool HostsControl { get; private set; }
+
+        // Set up for the current cell (Initialize) until deactivated.
+        public bool Initalized { get; private set; }
+
+        // The value the control holds.
+        public object ControlValue { get; set; }
+
+        protected virtual bool IsDroppedDown => (_control as ComboBox)?.DroppedDown ?? false;
+
+        internal bool DroppedDown => IsDroppedDown;
+
         // The style of the cell this renderer is at (kept while it stays there).
         public GridStyleInfo StyleInfo
         {
@@ -455,9 +471,113 @@ namespace Syncfusion.Windows.Forms.Grid
             return true;
         }
 
-        public virtual void Cut()
+        public virtual bool Cut()
         {
-            (_control as TextBoxBase)?.Cut();
+            var textBox = _control as TextBoxBase;
+            if (textBox == null)
+                return false;
+            textBox.Cut();
+            return true;
+        }
+
+        // The cell's area inside its grid lines, in the grid's client coordinates.
+        public GridCellLayout GetCellLayout(int rowIndex, int colIndex, GridStyleInfo style)
+        {
+            return new GridCellLayout(GridCellLayout.ClientOf(Grid.CellRectangle(rowIndex, colIndex)));
+        }
+
+        public virtual bool IsReadOnly()
+        {
+            return Grid.ReadOnly || Grid.GetViewStyle(RowIndex, ColIndex).ReadOnly;
+        }
+
+        // Whether the text can be the value of the cell (of its CellValueType).
+        public virtual bool ValidateString(string text)
+        {
+            GridStyleInfo style = StyleInfo;
+            try
+            {
+                GridCellValueConvert.Parse(text, style.CellValueType, style.CultureInfo?.NumberFormat, style.Format);
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+        }
+
+        // Whether a control belongs to the edit of the cell (the hosted control or one inside it).
+        public virtual bool IsRelatedControl(Control control, bool askPopupParent)
+        {
+            return control != null && _control != null && (control == _control || _control.Contains(control));
+        }
+
+        // Sets the renderer up for the current cell.
+        public void Initialize(int rowIndex, int colIndex)
+        {
+            SetCell(rowIndex, colIndex);
+            OnInitialize(rowIndex, colIndex);
+            Initalized = true;
+        }
+
+        // The control the renderer edits its cells with; its typed characters go to OnKeyPress.
+        protected void SetControl(Control control)
+        {
+            _control = control;
+            HostsControl = true;
+            control.KeyPress += (sender, e) => { if (CurrentCell.IsEditing) OnKeyPress(e); };
+        }
+
+        // Shows a value as the control's text.
+        protected void InitializeControlText(object value)
+        {
+            ControlText = Model.GetFormattedText(StyleInfo, value, -1);
+        }
+
+        protected virtual void OnInitialize(int rowIndex, int colIndex)
+        {
+        }
+
+        protected virtual void OnActivated()
+        {
+        }
+
+        protected virtual void OnDeactived(int rowIndex, int colIndex)
+        {
+        }
+
+        protected virtual void OnBeginEdit()
+        {
+        }
+
+        protected virtual void OnCloseDropDown(PopupCloseType reason)
+        {
+        }
+
+        protected virtual void OnClick(int rowIndex, int colIndex, MouseEventArgs e)
+        {
+        }
+
+        protected virtual void OnDoubleClick(int rowIndex, int colIndex, MouseEventArgs e)
+        {
+        }
+
+        // False cancels the clearing of the cell by Delete or Backspace.
+        protected virtual bool OnDeleting()
+        {
+            return true;
+        }
+
+        // Raises the grid's CurrentCellChanging; false when a handler refuses the change.
+        protected bool NotifyCurrentCellChanging()
+        {
+            return Grid.RaiseCurrentCellChanging();
+        }
+
+        // Raises the grid's CurrentCellChanged.
+        protected virtual void NotifyCurrentCellChanged()
+        {
+            Grid.RaiseCurrentCellChanged();
         }
 
         // The cell's rectangle in the grid's client coordinates.
@@ -501,6 +621,43 @@ namespace Syncfusion.Windows.Forms.Grid
 
         protected virtual void OnKeyDown(KeyEventArgs e)
         {
+        }
+
+        internal void Activate(int rowIndex, int colIndex)
+        {
+            Initialize(rowIndex, colIndex);
+            OnActivated();
+        }
+
+        internal void Deactivate()
+        {
+            if (!Initalized)
+                return;
+            Initalized = false;
+            OnDeactived(RowIndex, ColIndex);
+        }
+
+        internal void BeginEdit()
+        {
+            OnBeginEdit();
+        }
+
+        internal void SaveChanges()
+        {
+            OnSaveChanges();
+        }
+
+        internal void CloseDropDown(PopupCloseType reason)
+        {
+            OnCloseDropDown(reason);
+        }
+
+        internal void RaiseClick(int rowIndex, int colIndex, MouseEventArgs e, bool twice)
+        {
+            if (twice)
+                OnDoubleClick(rowIndex, colIndex, e);
+            else
+                OnClick(rowIndex, colIndex, e);
         }
 
         internal void SetCell(int rowIndex, int colIndex)
@@ -561,6 +718,23 @@ namespace Syncfusion.Windows.Forms.Grid
                 _controlText = _control.Text;
             _control = null;
             _styleInfo = null;
+        }
+    }
+
+    // Where a cell lies: its client area, inside the grid lines.
+    public class GridCellLayout
+    {
+        internal GridCellLayout(Rectangle clientRectangle)
+        {
+            ClientRectangle = clientRectangle;
+        }
+
+        public Rectangle ClientRectangle { get; }
+
+        // A cell's bounds less the grid lines at its right and bottom.
+        internal static Rectangle ClientOf(Rectangle cell)
+        {
+            return new Rectangle(cell.X, cell.Y, Math.Max(0, cell.Width - 1), Math.Max(0, cell.Height - 1));
         }
     }
 

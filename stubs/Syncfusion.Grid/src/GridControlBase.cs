@@ -6,7 +6,8 @@
 // column and cell styles, QueryCellInfo, PrepareViewStyleInfo) and edited through the renderer of
 // its cell model: keys, text changes and validation of the editing text box go to the renderer,
 // the typed text is parsed by the cell model, and a saved value is recorded on the model's
-// command stack. Selections: clicking a column header selects the column, a row header the row,
+// command stack; a renderer hosting its own control draws its cells and edits them itself (see
+// GridCurrentCell). Selections: clicking a column header selects the column, a row header the row,
 // dragging over cells a block of cells; the model's ranges and the highlighted cells follow one
 // another.
 using System;
@@ -67,6 +68,13 @@ namespace Syncfusion.Windows.Forms.Grid
         public new event EventHandler CurrentCellChanged;
 
         public event CancelEventHandler CurrentCellStartEditing;
+
+        // The text of the current cell is about to change (a hosted control's edit); cancelled, it
+        // stays.
+        public event CancelEventHandler CurrentCellChanging;
+
+        // Delete or Backspace is about to clear the current cell; cancelled, it stays.
+        public event CancelEventHandler CurrentCellDeleting;
 
         // After an edit of the current cell has been saved to the cell.
         public event EventHandler CurrentCellEditingComplete;
@@ -230,7 +238,9 @@ namespace Syncfusion.Windows.Forms.Grid
                 renderer = cellModel.CreateRenderer(this);
                 _renderers[cellModel] = renderer;
             }
-            renderer.SetCell(rowIndex, colIndex);
+            // A renderer set up for the current cell stays there.
+            if (!renderer.Initalized)
+                renderer.SetCell(rowIndex, colIndex);
             return renderer;
         }
 
@@ -356,6 +366,15 @@ namespace Syncfusion.Windows.Forms.Grid
             base.Refresh();
         }
 
+        // The renderers (and the controls they host) go with the grid.
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+                foreach (GridCellRendererBase renderer in _renderers.Values)
+                    renderer.Dispose();
+            base.Dispose(disposing);
+        }
+
         protected virtual GridModel CreateModel()
         {
             return new GridModel(this);
@@ -399,6 +418,42 @@ namespace Syncfusion.Windows.Forms.Grid
         {
             CurrentCellMoved?.Invoke(this, new GridCurrentCellMovedEventArgs(rowIndex, colIndex));
             CurrentCellActivated?.Invoke(this, EventArgs.Empty);
+        }
+
+        public bool RaiseCurrentCellDeleting()
+        {
+            var e = new CancelEventArgs();
+            CurrentCellDeleting?.Invoke(this, e);
+            return !e.Cancel;
+        }
+
+        internal bool RaiseCurrentCellChanging()
+        {
+            var e = new CancelEventArgs();
+            CurrentCellChanging?.Invoke(this, e);
+            return !e.Cancel;
+        }
+
+        internal void RaiseCurrentCellChanged()
+        {
+            CurrentCellChanged?.Invoke(this, EventArgs.Empty);
+        }
+
+        internal void RaiseCurrentCellEditingComplete()
+        {
+            CurrentCellEditingComplete?.Invoke(this, EventArgs.Empty);
+        }
+
+        // Whether a cell takes an edit: the grid and the cell's view style are not read-only,
+        // disabled or static, and CurrentCellStartEditing does not cancel it.
+        internal bool MayEdit(int rowIndex, int colIndex)
+        {
+            GridStyleInfo style = GetViewStyle(rowIndex, colIndex);
+            if (ReadOnly || style.ReadOnly || !style.Enabled || style.CellType == "Static" || Model.ReadOnly)
+                return false;
+            var start = new CancelEventArgs();
+            CurrentCellStartEditing?.Invoke(this, start);
+            return !start.Cancel;
         }
 
         internal void RaiseCurrentCellRejectedChanges()
@@ -589,6 +644,7 @@ namespace Syncfusion.Windows.Forms.Grid
             base.OnCellMouseClick(e);
             var args = new GridCellClickEventArgs(e.RowIndex + 1, e.ColumnIndex >= 0 ? GridColumnOf(e.ColumnIndex) : 0, new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
             CellClick?.Invoke(this, args);
+            ClickHosted(e, args, false);
             if (!args.Cancel && e.Button == MouseButtons.Left && e.RowIndex < 0 && e.ColumnIndex >= 0 && _sortBehavior == GridSortBehavior.SingleClick)
                 SortByHeader(args.ColIndex);
         }
@@ -598,8 +654,21 @@ namespace Syncfusion.Windows.Forms.Grid
             base.OnCellMouseDoubleClick(e);
             var args = new GridCellClickEventArgs(e.RowIndex + 1, e.ColumnIndex >= 0 ? GridColumnOf(e.ColumnIndex) : 0, new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
             CellDoubleClick?.Invoke(this, args);
+            ClickHosted(e, args, true);
             if (!args.Cancel && e.Button == MouseButtons.Left && e.RowIndex < 0 && e.ColumnIndex >= 0 && _sortBehavior == GridSortBehavior.DoubleClick)
                 SortByHeader(args.ColIndex);
+        }
+
+        // A click on a cell whose renderer hosts a control goes to the renderer (at the point in
+        // the grid's client coordinates).
+        private void ClickHosted(DataGridViewCellMouseEventArgs e, GridCellClickEventArgs args, bool twice)
+        {
+            if (e.RowIndex < 0 || e.ColumnIndex < 0)
+                return;
+            GridCellRendererBase renderer = GetCellRenderer(args.RowIndex, args.ColIndex);
+            Rectangle cell = GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, false);
+            if (renderer.HostsControl)
+                renderer.RaiseClick(args.RowIndex, args.ColIndex, new MouseEventArgs(e.Button, e.Clicks, cell.X + e.X, cell.Y + e.Y, e.Delta), twice);
         }
 
         // Sorts the rows by a header click; the data-bound grid sorts its list.
@@ -617,7 +686,9 @@ namespace Syncfusion.Windows.Forms.Grid
             GridStyleInfo style = GetViewStyle(row, col);
             try
             {
-                GetCellRenderer(row, col).PrepareDraw(style, row, col);
+                GridCellRendererBase renderer = GetCellRenderer(row, col);
+                if (!renderer.HostsControl)
+                    renderer.PrepareDraw(style, row, col);
                 e.Value = style.FormattedText;
                 e.FormattingApplied = true;
             }
@@ -640,6 +711,14 @@ namespace Syncfusion.Windows.Forms.Grid
             if (row > 0 && (e.RowIndex >= Rows.Count || Rows[e.RowIndex].IsNewRow))
                 return;
             GridStyleInfo style = row > 0 && col > 0 ? GetViewStyle(row, col) : Model.ComposeStyle(row, col, false);
+            GridCellRendererBase hosting = row > 0 && col > 0 ? GetCellRenderer(style.CellModel, row, col) : null;
+            if (hosting != null && hosting.HostsControl)
+            {
+                e.Paint(e.ClipBounds, e.PaintParts);
+                e.Handled = true;
+                hosting.Draw(e.Graphics, GridCellLayout.ClientOf(e.CellBounds), row, col, style);
+                return;
+            }
             bool hasImage = row > 0 && col > 0 && style.ImageList != null && style.ImageIndex >= 0 && style.ImageIndex < style.ImageList.Images.Count;
             GridBorder right = style.Borders.Right;
             bool hasBorder = right != null && !right.IsEmpty;
@@ -680,15 +759,14 @@ namespace Syncfusion.Windows.Forms.Grid
         {
             int row = e.RowIndex + 1;
             int col = GridColumnOf(e.ColumnIndex);
-            GridStyleInfo style = GetViewStyle(row, col);
-            if (style.ReadOnly || !style.Enabled || style.CellType == "Static" || Model.ReadOnly)
-                e.Cancel = true;
-            if (!e.Cancel)
+            // A renderer hosting its own control edits the cell itself.
+            if (GetCellRenderer(row, col).HostsControl)
             {
-                var start = new CancelEventArgs();
-                CurrentCellStartEditing?.Invoke(this, start);
-                e.Cancel = start.Cancel;
+                e.Cancel = true;
+                CurrentCell.BeginEdit();
             }
+            else if (!MayEdit(row, col))
+                e.Cancel = true;
             if (!e.Cancel)
             {
                 _editOldValue = Model.GetCellValueOrNull(row, col);
@@ -936,6 +1014,8 @@ namespace Syncfusion.Windows.Forms.Grid
                     columnIndex = column.Index;
             }
             int oldRow = CurrentCell.RowIndex, oldCol = CurrentCell.ColIndex;
+            if ((rowIndex != CurrentCellAddress.Y || columnIndex != CurrentCellAddress.X) && !CurrentCell.LeaveHosted())
+                return false;
             if (rowIndex != CurrentCellAddress.Y && CurrentCellAddress.Y >= 0 && rowIndex >= 0 && rowIndex < CurrentCellAddress.Y)
                 OnLeavingRow(CurrentCellAddress.Y + 1);
             bool moved = base.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick);
@@ -943,7 +1023,10 @@ namespace Syncfusion.Windows.Forms.Grid
             {
                 CurrentCell.ClearPosition();
                 if (CurrentCell.RowIndex != oldRow || CurrentCell.ColIndex != oldCol)
+                {
+                    CurrentCell.ActivateHosted();
                     RaiseCurrentCellMoved(CurrentCell.RowIndex, CurrentCell.ColIndex);
+                }
             }
             else if (rowIndex >= 0 && columnIndex >= 0)
             {

@@ -1,7 +1,10 @@
 // Stand-in for Syncfusion.Windows.Forms.Grid.GridCurrentCell (Syncfusion.Grid): the current cell
 // of a grid. It is the DataGridView's current cell; a position the DataGridView can't hold (the
 // header row, the row header column, a hidden cell) is kept here until the next move. Editing is
-// the DataGridView's edit mode, with the renderer of the cell attached to the editing control.
+// the DataGridView's edit mode, with the renderer of the cell attached to the editing control; a
+// renderer hosting its own control (SetControl) edits the cell itself: it is activated when its
+// cell becomes current, begins, saves (OnValidate, OnSaveChanges) or cancels the edit here and is
+// deactivated when the edit ends or the cell is left.
 using System;
 using System.Windows.Forms;
 
@@ -15,6 +18,9 @@ namespace Syncfusion.Windows.Forms.Grid
         private bool _positionKept;
         private bool _deactivated;
         private int _suspended;
+        private GridCellRendererBase _hosted;
+        private bool _hostEditing;
+        private bool _hostModified;
 
         internal GridCurrentCell(GridControlBase grid)
         {
@@ -32,29 +38,33 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public bool IsInDeactivate { get; private set; }
 
-        public bool IsEditing => _grid.IsCurrentCellInEditMode;
+        public bool IsEditing => _grid.IsCurrentCellInEditMode || _hostEditing;
 
         // The edited text differs from the cell's (or the grid marked the cell dirty).
         public bool IsModified
         {
-            get { return _grid.IsCurrentCellInEditMode && (_grid.IsCurrentCellDirty || (_grid.EditingControl != null && _grid.EditingControl.Text != _grid.EditStartText)); }
+            get { return _hostEditing ? _hostModified : _grid.IsCurrentCellInEditMode && (_grid.IsCurrentCellDirty || (_grid.EditingControl != null && _grid.EditingControl.Text != _grid.EditStartText)); }
             set
             {
-                if (!value && _grid.IsCurrentCellDirty)
+                if (_hostEditing)
+                    _hostModified = value;
+                else if (!value && _grid.IsCurrentCellDirty)
                     _grid.NotifyCurrentCellDirty(false);
             }
         }
 
         public bool IsVisible => ((DataGridView)_grid).CurrentCell == null || ((DataGridView)_grid).CurrentCell.Displayed;
 
-        public bool IsDroppedDown => (_grid.EditingControl as ComboBox)?.DroppedDown ?? false;
+        public bool IsDroppedDown => _hosted != null ? _hosted.DroppedDown : (_grid.EditingControl as ComboBox)?.DroppedDown ?? false;
 
         public bool HasControlFocus
         {
-            get { return _grid.EditingControl != null && _grid.EditingControl.Focused; }
+            get { return _hostEditing ? _hosted.Control.ContainsFocus : _grid.EditingControl != null && _grid.EditingControl.Focused; }
             set
             {
-                if (value)
+                if (value && _hostEditing)
+                    _hosted.Control.Focus();
+                else if (value)
                     _grid.FixCurrentCellGotFocus();
             }
         }
@@ -116,8 +126,9 @@ namespace Syncfusion.Windows.Forms.Grid
                     if (discardChanges)
                         CancelEdit();
                     else
-                        _grid.EndEdit();
+                        EndEdit();
                 }
+                DeactivateHosted();
                 _deactivated = true;
             }
             finally
@@ -131,17 +142,40 @@ namespace Syncfusion.Windows.Forms.Grid
             _deactivated = false;
         }
 
-        public void BeginEdit()
+        // Begins the edit of the current cell; false when the cell takes none.
+        public bool BeginEdit()
         {
             _deactivated = false;
-            if (HasCurrentCell && !_positionKept)
-                _grid.BeginEdit(true);
+            if (!HasCurrentCell || _positionKept)
+                return false;
+            GridCellRendererBase renderer = _grid.GetCellRenderer(RowIndex, ColIndex);
+            if (!renderer.HostsControl)
+                return _grid.BeginEdit(true);
+            if (_hostEditing)
+                return true;
+            if (!_grid.MayEdit(RowIndex, ColIndex))
+                return false;
+            _hosted = renderer;
+            _hostEditing = true;
+            _hostModified = false;
+            renderer.BeginEdit();
+            _grid.OnEditStarted(RowIndex);
+            Refresh();
+            return true;
         }
 
         // Saves the edit of the current cell; false when the value was not taken.
         public bool EndEdit()
         {
-            return !IsEditing || _grid.EndEdit();
+            if (!_hostEditing)
+                return !IsEditing || _grid.EndEdit();
+            if (_hostModified && !_hosted.RaiseValidate())
+                return false;
+            if (_hostModified)
+                _hosted.SaveChanges();
+            DeactivateHosted();
+            _grid.RaiseCurrentCellEditingComplete();
+            return true;
         }
 
         public bool ConfirmChanges()
@@ -152,6 +186,8 @@ namespace Syncfusion.Windows.Forms.Grid
         // Leaves edit mode, the cell keeping its value.
         public void CancelEdit()
         {
+            if (_hostEditing)
+                DeactivateHosted();
             if (!IsEditing)
                 return;
             _grid.CancelEdit();
@@ -182,6 +218,11 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public void CloseDropDown(PopupCloseType reason)
         {
+            if (_hosted != null)
+            {
+                _hosted.CloseDropDown(reason);
+                return;
+            }
             var combo = _grid.EditingControl as ComboBox;
             if (combo != null)
                 combo.DroppedDown = false;
@@ -196,6 +237,46 @@ namespace Syncfusion.Windows.Forms.Grid
         {
             if (_suspended > 0)
                 _suspended--;
+        }
+
+        // The current cell's renderer, when it hosts its own control, is activated.
+        internal void ActivateHosted()
+        {
+            GridCellRendererBase renderer = HasCurrentCell ? _grid.GetCellRenderer(RowIndex, ColIndex) : null;
+            if (renderer == null || !renderer.HostsControl)
+                return;
+            _hosted = renderer;
+            renderer.Activate(RowIndex, ColIndex);
+        }
+
+        // Leaving the cell: its hosted edit is saved (false when the value was not taken) and its
+        // renderer deactivated.
+        internal bool LeaveHosted()
+        {
+            if (_hostEditing && !EndEdit())
+                return false;
+            DeactivateHosted();
+            return true;
+        }
+
+        private void DeactivateHosted()
+        {
+            GridCellRendererBase renderer = _hosted;
+            _hosted = null;
+            _hostEditing = false;
+            _hostModified = false;
+            if (renderer == null)
+                return;
+            bool inDeactivate = IsInDeactivate;
+            IsInDeactivate = true;
+            try
+            {
+                renderer.Deactivate();
+            }
+            finally
+            {
+                IsInDeactivate = inDeactivate;
+            }
         }
 
         internal void ClearPosition()

@@ -121,14 +121,22 @@ namespace Syncfusion.Windows.Forms.Grid
         VisibleSize
     }
 
-    public enum GridCellActivateAction
+    // What begins the edit of a cell: a click on it, a double click, or the focus coming to it.
+    [Flags]
+    public enum GridActivateCurrentCellBehaviorFlags
     {
-        None,
-        SetCurrent,
-        SelectAll,
-        ClickOnCell,
-        DblClickOnCell,
-        PositionCaret
+        None = 0,
+        Click = 1,
+        DoubleClick = 2,
+        FocusCellOnTabIn = 4
+    }
+
+    // Names of the behaviours of ActivateCurrentCellBehavior.
+    public static class GridCellActivateAction
+    {
+        public const GridActivateCurrentCellBehaviorFlags None = GridActivateCurrentCellBehaviorFlags.None;
+        public const GridActivateCurrentCellBehaviorFlags ClickOnCell = GridActivateCurrentCellBehaviorFlags.Click;
+        public const GridActivateCurrentCellBehaviorFlags DblClickOnCell = GridActivateCurrentCellBehaviorFlags.DoubleClick;
     }
 
     public enum GridCommandMode

@@ -251,6 +251,13 @@ namespace Syncfusion.Windows.Forms.Grid
             return Grid.CreateGraphics();
         }
 
+        // The pixels the style's borders take on each side.
+        public GridMargins StyleInfoBordersToMargins(GridStyleInfo style)
+        {
+            GridBordersInfo borders = style.Borders;
+            return new GridMargins(borders.Left?.Width ?? 0, borders.Top?.Width ?? 0, borders.Right?.Width ?? 0, borders.Bottom?.Width ?? 0);
+        }
+
         internal virtual bool RaisesClearingCells => true;
 
         internal virtual bool RaisesClipboardCut => true;
@@ -624,8 +631,9 @@ namespace Syncfusion.Windows.Forms.Grid
     }
 
     // The grid's options; AllowSelection and ShowCurrentCellBorderBehavior are the grid's own.
-    // WrapCell, WrapCellBehavior, EnterKeyBehavior and ActivateCurrentCellBehavior are kept only:
-    // the DataGridView moves and activates its current cell its own way.
+    // WrapCell, WrapCellBehavior and EnterKeyBehavior are kept only: the DataGridView moves its
+    // current cell its own way. ActivateCurrentCellBehavior says which clicks begin the edit of a
+    // cell whose renderer hosts a control (its renderer reads it).
     public class GridModelOptions
     {
         private readonly GridModel _model;
@@ -641,7 +649,7 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public GridDirectionType EnterKeyBehavior { get; set; } = GridDirectionType.Bottom;
 
-        public GridCellActivateAction ActivateCurrentCellBehavior { get; set; } = GridCellActivateAction.DblClickOnCell;
+        public GridActivateCurrentCellBehaviorFlags ActivateCurrentCellBehavior { get; set; } = GridCellActivateAction.DblClickOnCell;
 
         public GridShowCurrentCellBorder ShowCurrentCellBorderBehavior
         {

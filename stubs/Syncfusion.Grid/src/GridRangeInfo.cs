@@ -200,6 +200,16 @@ namespace Syncfusion.Windows.Forms.Grid
                 && range.Left == Left && range.Right == Right;
         }
 
+        public static bool operator ==(GridRangeInfo a, GridRangeInfo b)
+        {
+            return Equals(a, b);
+        }
+
+        public static bool operator !=(GridRangeInfo a, GridRangeInfo b)
+        {
+            return !Equals(a, b);
+        }
+
         public override int GetHashCode()
         {
             return ((int)RangeType * 397) ^ (Top * 31 + Left) ^ (Bottom * 17 + Right) << 8;

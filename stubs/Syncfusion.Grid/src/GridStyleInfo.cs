@@ -433,6 +433,9 @@ namespace Syncfusion.Windows.Forms.Grid
         public GridBorderWeight Weight { get; }
 
         public bool IsEmpty => Style == GridBorderStyle.None || Style == GridBorderStyle.NotSet;
+
+        // The pixels the border takes.
+        internal int Width => IsEmpty ? 0 : Weight >= GridBorderWeight.Thick ? 3 : Weight == GridBorderWeight.Medium ? 2 : 1;
     }
 
     public class GridBordersInfo : GridStyleInfoSubObject
@@ -565,6 +568,11 @@ namespace Syncfusion.Windows.Forms.Grid
             if (size.IsEmpty)
                 return size;
             return new Size(Math.Max(0, size.Width - margins.Left - margins.Right), Math.Max(0, size.Height - margins.Top - margins.Bottom));
+        }
+
+        public static Rectangle RemoveMargins(Rectangle rectangle, GridMargins margins)
+        {
+            return new Rectangle(rectangle.Location + new Size(margins.Left, margins.Top), RemoveMargins(rectangle.Size, margins));
         }
     }
 

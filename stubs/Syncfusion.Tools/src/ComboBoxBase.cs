@@ -1,7 +1,7 @@
 // Stand-in for Syncfusion.Windows.Forms.Tools.ComboBoxBase, ComboDropDown, ComboBoxAdv and
 // ComboBoxBaseDataBound (Syncfusion.Tools): combo boxes. ComboBoxBase is a Windows Forms ComboBox
 // (it is its own ListControl) that may show another control (PopupControl, such as a
-// GridListControl) as its drop-down; ComboDropDown has the text box's MaxLength and TextAlign;
+// GridListControl) as its drop-down, may be read-only, and cuts its selected text; ComboDropDown has the text box's MaxLength and TextAlign;
 // ComboBoxBaseDataBound lists a data source's items; ComboBoxAdv finds items by typed text.
 // PopupControlContainer is the drop-down window.
 using System.Windows.Forms;
@@ -42,6 +42,38 @@ namespace Syncfusion.Windows.Forms.Tools
         }
         private TextBox _detachedTextBox;
 
+        // Kept only: the combo is drawn in its own colours.
+        public bool UseColors { get; set; } = true;
+
+        // A read-only combo takes no typed text and does not drop down.
+        public bool ReadOnly { get; set; }
+
+        public bool IsCutEnabled()
+        {
+            return !ReadOnly && DropDownStyle != ComboBoxStyle.DropDownList && SelectionLength > 0;
+        }
+
+        public bool IsPasteEnabled()
+        {
+            return !ReadOnly && DropDownStyle != ComboBoxStyle.DropDownList && Clipboard.ContainsText();
+        }
+
+        // Moves the selected text to the clipboard.
+        public void Cut()
+        {
+            if (!IsCutEnabled())
+                return;
+            Clipboard.SetText(SelectedText);
+            SelectedText = "";
+        }
+
+        protected override void OnKeyPress(KeyPressEventArgs e)
+        {
+            base.OnKeyPress(e);
+            if (ReadOnly)
+                e.Handled = true;
+        }
+
         // The control shown as the drop-down instead of the list.
         public Control PopupControl
         {
@@ -57,7 +89,9 @@ namespace Syncfusion.Windows.Forms.Tools
         protected override void OnDropDown(System.EventArgs e)
         {
             base.OnDropDown(e);
-            if (PopupControl == null)
+            if (ReadOnly)
+                DroppedDown = false;
+            if (PopupControl == null || ReadOnly)
                 return;
             DroppedDown = false;
             _popupContainer.Width = System.Math.Max(_popupContainer.Width, Width);
