@@ -74,7 +74,7 @@ namespace Syncfusion.Windows.Forms.Tools
                 e.Handled = true;
         }
 
-        // The control shown as the drop-down instead of the list.
+        // The control shown as the drop-down instead of the list (hidden until it drops down).
         public Control PopupControl
         {
             get { return _popupControl; }
@@ -82,12 +82,17 @@ namespace Syncfusion.Windows.Forms.Tools
             {
                 _popupControl = value;
                 if (value != null)
+                {
+                    value.Visible = false;
                     WatchClicks(value);
+                }
             }
         }
 
         protected override void OnDropDown(System.EventArgs e)
         {
+            // The list shown in the drop-down keeps its selected item (Mono's grid resets it).
+            int selected = ListControl.SelectedIndex;
             base.OnDropDown(e);
             if (ReadOnly)
                 DroppedDown = false;
@@ -96,6 +101,8 @@ namespace Syncfusion.Windows.Forms.Tools
             DroppedDown = false;
             _popupContainer.Width = System.Math.Max(_popupContainer.Width, Width);
             _popupContainer.ShowPopup(this, PopupControl, PopupControl.Height > 0 ? PopupControl.Height : 150);
+            if (ListControl != this && ListControl.SelectedIndex != selected)
+                ListControl.SelectedIndex = selected;
         }
 
         private void WatchClicks(Control control)
@@ -170,6 +177,7 @@ namespace Syncfusion.Windows.Forms.Tools
             Height = height;
             _host.Size = new System.Drawing.Size(Width, height);
             _closeType = PopupCloseType.Deactivated;
+            content.Visible = true;
             Show(owner, 0, owner.Height);
         }
 
