@@ -87,7 +87,7 @@ namespace Sage.Business.CRE
 			Report(MoveAction.Cleanup, primary.Rows.Count, done, started);
 			Activate(metaData.FinalCleanupAgent, null, moveData);
 
-			_summary = string.Format(_resourceManager.GetString("MOVE_SUMMARY"), moved, primary.Rows.Count, journal.DataType);
+			_summary = string.Format(_resourceManager.GetString("MOVE_SUMMARY"), moved, primary.Rows.Count, FormattingService.ModifyString(journal.DataType, "P"));
 			if (done > moved)
 			{
 				_summary += " " + string.Format(_resourceManager.GetString("NOT_MOVED"), done - moved);

@@ -106,7 +106,7 @@ namespace BusinessCRE
 	{
 		private PrinterSettings _settings;
 		private string _filePath = "";
-		private string _dataType = "jobs";
+		private string _dataType = "job";
 		private string _title = "Job archive";
 		private string _criteria = "closed jobs 03-*";
 		private JournalStatus _status;

@@ -129,7 +129,7 @@ namespace Sage.Business.CRE.Tests
 		{
 			Journal journal = new Journal();
 			journal.Title = "Job archive";
-			journal.DataType = "jobs";
+			journal.DataType = "job";
 			journal.CriteriaDescription = "jobs 03-*";
 			journal.FilePath = Path.Combine(Path.GetTempPath(), "move-journal-" + Guid.NewGuid().ToString("N") + ".txt");
 			MoveService service = new MoveService();
@@ -151,7 +151,7 @@ namespace Sage.Business.CRE.Tests
 			Assert.AreEqual(JournalStatus.SuccessfullySaved, journal.Status);
 			string[] lines = File.ReadAllLines(journal.FilePath);
 			File.Delete(journal.FilePath);
-			Assert.AreEqual(new string[] { "Job archive", "jobs: jobs 03-*" }, new string[] { lines[0], lines[1] });
+			Assert.AreEqual(new string[] { "Job archive", "job: jobs 03-*" }, new string[] { lines[0], lines[1] });
 			Assert.AreEqual("Job 03-002 was not moved: the job is still open", lines[lines.Length - 1]);
 		}
 
@@ -166,7 +166,7 @@ namespace Sage.Business.CRE.Tests
 		public void CancelStopsTheMoveBetweenTwoRecords()
 		{
 			Journal journal = new Journal();
-			journal.DataType = "jobs";
+			journal.DataType = "job";
 			MoveService service = new MoveService();
 			Mover thread = new Mover();
 			service.SetCancelableThread(thread);
