@@ -1,9 +1,10 @@
 using System;
-using System.Collections;
+using System.Collections.Generic;
 using System.IO;
 using Sage.Configuration;
 using Sage.Data.CRE;
 using Sage.Data.CRE.Transactional;
+using static Sage.Data.CRE.DataFiles;
 
 namespace Sage.Business.CRE.Tests
 {
@@ -43,23 +44,23 @@ namespace Sage.Business.CRE.Tests
 			{
 				string[] sections = { "FLDCODE U2 Field code", "SECTION U2 Section", "CNDESC A20 Description", "CSTYPE U2", "CSLEN U2 Length",
 					"CNPUNCT A1 Punctuation", "CNTDEC A1", "CNTRJ B Right justify", "CNTCAP B Capitals" };
-				Dictionary(df, misc, "CTL", Definitions("CT", 'L', "TS",
+				Dictionary(df, Path.Combine(misc, "CTL.dct"), Definitions("CT", 'L', "TS",
 					"Company Information", 1, new string[] { "CMPNAME A30 Company name", "CMPCITY A20 City", "CMPPHN P13 Phone" },
 					"File Locations", 1, new string[] { "FILEABR A3 File type", "FILECOD U2", "ASKNAME B", "DATAPTH A60 Data path" },
 					"Sections", 2, sections,
 					"Interfaces", 2, new string[] { "SRCAPPL A2 Source", "DSTAPPL A2 Destination", "CRTENTR B", "UPDCTRL S2", "CTRLTOT B" },
 					"Custom Lists", 2, new string[] { "FLDCOD U2 Field code", "LSTIDX U4", "LSTITEM A20 Item", "LSTDEF B Default" }));
-				ArrayList glm = Definitions("GL", 'M', "General Ledger",
+				List<object> glm = Definitions("GL", 'M', "General Ledger",
 					"Account", 1, new string[] { "AACCT A7 Account", "ATITLE A30 Title" },
 					"Base Account", 1, new string[] { "BSBASE A4 Base account", "BSTITLE A30 Title" });
-				Change(glm, "AACCT", 9, 0, 7);
-				Dictionary(df, misc, "GLM", glm);
-				Dictionary(df, misc, "JCM", Definitions("JC", 'M', "Jobs",
+				Change(glm, "AACCT", delegate(ref FieldDef f) { f.Formatted = true; f.CorrespondenceCode = 9; f.SectionNumber = 0; f.DefaultWidth = 7; });
+				Dictionary(df, Path.Combine(misc, "GLM.dct"), glm);
+				Dictionary(df, Path.Combine(misc, "JCM.dct"), Definitions("JC", 'M', "Jobs",
 					"Job", 1, new string[] { "JOB A10 Job", "JDESC A30 Description" },
 					"Cost Code", 3, new string[] { "PJOB A10 Job", "PHASE A10 Cost code", "PEXTRA A4 Extra", "PDESC A30 Description" }));
-				Dictionary(df, misc, "PRM", Definitions("PR", 'M', "Payroll",
+				Dictionary(df, Path.Combine(misc, "PRM.dct"), Definitions("PR", 'M', "Payroll",
 					"Employee Pay", 2, new string[] { "EPEMPID A11 Employee", "EPPAYID A6 Pay", "EPLIMIT D2 Limit" }));
-				Dictionary(df, misc, "FLD", Definitions("TS", 'D', "Fields",
+				Dictionary(df, Path.Combine(misc, "FLD.dct"), Definitions("TS", 'D', "Fields",
 					"Fields", 1, new string[] { "FIELD_NUMBER S4 Field code", "FIELD_DESCRIPTION A30 Description", "FIELD_LENGTH S4 Length" },
 					"Sections", 2, sections,
 					"Custom Lists", 2, new string[] { "FIELD_CODE S4 Field code", "LIST_INDEX U4", "LIST_ITEM A20 Item", "LIST_DEFAULT B Default" }));
@@ -110,105 +111,6 @@ namespace Sage.Business.CRE.Tests
 			finally
 			{
 				con.Close();
-			}
-		}
-
-		private static IDataConnection Open(string folder)
-		{
-			IDataConnection con = ConnectionFactory.CreateConnection("Estimating Database");
-			con.DatabaseQualifier = folder;
-			con.Open();
-			return con;
-		}
-
-		private static void Insert(IDataConnection con, string table, params object[] values)
-		{
-			using (IDataCursor cursor = con.CreateCursor(table, CursorMode.ReadWrite, true))
-			{
-				cursor.RecordBuffer.Clear();
-				for (int i = 0; i < values.Length; i += 2)
-				{
-					cursor.RecordBuffer[(string)values[i]] = values[i + 1];
-				}
-				((IDataChange)cursor).Insert();
-			}
-		}
-
-		private static void Dictionary(DataFolder df, string folder, string name, ArrayList defs)
-		{
-			XioDictionaryFile dct = new XioDictionaryFile(df);
-			dct.Create(Path.Combine(folder, name + ".dct"), CursorMode.ReadWrite, defs.ToArray());
-			dct.Close();
-		}
-
-		/// <summary>
-		/// A file's FileDef, then per record (description, number of key fields, fields) a
-		/// RecordDef and its FieldDefs. A field is "NAME TYPE Description", TYPE A&lt;length&gt;
-		/// text, P&lt;length&gt; a phone number, S/U&lt;bytes&gt; a signed/unsigned whole number, D&lt;places&gt; a decimal
-		/// number of 10 digits, B a check box.
-		/// </summary>
-		private static ArrayList Definitions(string app, char type, string description, params object[] records)
-		{
-			FileDef file = new FileDef();
-			file.FileID = 1;
-			file.AppAbbr = app;
-			file.FileType = type;
-			file.FileDescription = description;
-			ArrayList defs = new ArrayList();
-			defs.Add(null);
-			for (int r = 0; r < records.Length; r += 3)
-			{
-				string[] fields = (string[])records[r + 2];
-				RecordDef record = new RecordDef();
-				record.FileID = 1;
-				record.RecordID = r / 3 + 1;
-				record.RecordDescription = (string)records[r];
-				record.StartField = file.NumFields + 1;
-				record.NumFields = fields.Length;
-				record.NumKeyFields = (int)records[r + 1];
-				defs.Add(record);
-				foreach (string spec in fields)
-				{
-					string[] parts = spec.Split(new char[] { ' ' }, 3);
-					char kind = parts[1][0];
-					int size = parts[1].Length > 1 ? int.Parse(parts[1].Substring(1)) : 1;
-					FieldDef field = new FieldDef();
-					field.FileId = 1;
-					field.FieldId = ++file.NumFields;
-					field.FieldName = parts[0];
-					field.FieldDescription = parts.Length > 2 ? parts[2] : parts[0];
-					field.ClassType = 2;
-					field.ClassNum = record.RecordID;
-					field.PrimaryKeyField = field.FieldId < record.StartField + record.NumKeyFields;
-					field.FieldType = kind == 'A' ? "X_ALPHA" : kind == 'P' ? "X_PHONE" : kind == 'B' ? "X_CHECKBOX" : "X_NUMERIC";
-					field.FieldLength = kind == 'D' ? 10 : size;
-					field.Bytes = kind == 'D' ? 8 : size;
-					field.NumericSigned = kind != 'U';
-					field.NumericDecimalPlaces = kind == 'D' ? size : 0;
-					defs.Add(field);
-				}
-				file.NumRecords++;
-			}
-			defs[0] = file;
-			return defs;
-		}
-
-		/// <summary>
-		/// Makes a field a formatted one of the field code and section, shown in width characters.
-		/// </summary>
-		private static void Change(ArrayList defs, string name, int code, int section, int width)
-		{
-			for (int i = 0; i < defs.Count; i++)
-			{
-				if (defs[i] is FieldDef && ((FieldDef)defs[i]).FieldName == name)
-				{
-					FieldDef field = (FieldDef)defs[i];
-					field.Formatted = true;
-					field.CorrespondenceCode = code;
-					field.SectionNumber = section;
-					field.DefaultWidth = width;
-					defs[i] = field;
-				}
 			}
 		}
 	}

@@ -6,6 +6,7 @@ using System.Xml;
 using NUnit.Framework;
 using Sage.AOF;
 using Sage.Data.AOF;
+using Sage.Data.AOF.Tests;
 
 namespace Sage.Business.CRE.Tests
 {

@@ -8,6 +8,7 @@ using NUnit.Framework;
 using Sage.AOF;
 using Sage.Business.Shared.GovernmentFields;
 using Sage.Data.AOF;
+using Sage.Data.AOF.Tests;
 using Sage.Messaging;
 
 namespace Sage.Business.Shared.Tests

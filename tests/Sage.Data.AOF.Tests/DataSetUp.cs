@@ -14,30 +14,17 @@ namespace Sage.Data.AOF.Tests
 	[SetUpFixture]
 	public class DataSetUp
 	{
-		private static string Installed
-		{
-			get { return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Sage", "Data"); }
-		}
-
 		[OneTimeSetUp]
 		public void Install()
 		{
-			string shipped = Path.Combine(TestContext.CurrentContext.TestDirectory, "Sage", "Data");
-			foreach (string folder in new string[] { "Providers", "CommandMaps" })
-			{
-				Directory.CreateDirectory(Path.Combine(Installed, folder));
-				foreach (string file in Directory.GetFiles(Path.Combine(shipped, folder), "*.xml"))
-				{
-					File.Copy(file, Path.Combine(Installed, folder, Path.GetFileName(file)), true);
-				}
-			}
-			File.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "AofTests.CommandMaps.xml"), Path.Combine(Installed, "CommandMaps", "AofTests.CommandMaps.xml"), true);
+			Installer.ProvidersAndCommandMaps();
+			File.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "AofTests.CommandMaps.xml"), Path.Combine(Installer.Data, "CommandMaps", "AofTests.CommandMaps.xml"), true);
 		}
 
 		[OneTimeTearDown]
 		public void Uninstall()
 		{
-			File.Delete(Path.Combine(Installed, "CommandMaps", "AofTests.CommandMaps.xml"));
+			File.Delete(Path.Combine(Installer.Data, "CommandMaps", "AofTests.CommandMaps.xml"));
 		}
 	}
 
@@ -48,17 +35,6 @@ namespace Sage.Data.AOF.Tests
 		{
 			return commandName == "ItemsFrom" ? "SELECT name FROM Items WHERE qty >= [!Int32:min] ORDER BY id" : string.Empty;
 		}
-	}
-
-	/// <summary>A SQLite file reached through the Pervasive provider.</summary>
-	public class FileConnectionInfo : ConnectionInfo
-	{
-		public readonly string File;
-
-		public FileConnectionInfo(string file) : base("Pervasive") { File = file; }
-
-		protected override string GetConnectionString() { return "Data Source=" + File; }
-		protected override IConnectionInfo CreateType() { return new FileConnectionInfo(File); }
 	}
 
 	/// <summary>A fresh database per test: Items(id, name, qty) holding bolt 40, nut 25, washer 10.</summary>

@@ -4,6 +4,7 @@ using System.IO;
 using NUnit.Framework;
 using Sage.Configuration;
 using Sage.Data.CRE.Transactional;
+using static Sage.Data.CRE.DataFiles;
 
 namespace Sage.Data.CRE
 {
@@ -99,33 +100,6 @@ namespace Sage.Data.CRE
 		}
 
 		/// <summary>
-		/// A Transactional connection over a folder's data files, as the engine serves them.
-		/// </summary>
-		private static IDataConnection Open(string folder)
-		{
-			IDataConnection con = ConnectionFactory.CreateConnection("Estimating Database");
-			con.DatabaseQualifier = folder;
-			con.Open();
-			return con;
-		}
-
-		/// <summary>
-		/// Inserts one record of name/value pairs through a cursor of the connection.
-		/// </summary>
-		private static void Insert(IDataConnection con, string table, params object[] values)
-		{
-			using (IDataCursor cursor = con.CreateCursor(table, CursorMode.ReadWrite, true))
-			{
-				cursor.RecordBuffer.Clear();
-				for (int i = 0; i < values.Length; i += 2)
-				{
-					cursor.RecordBuffer[(string)values[i]] = values[i + 1];
-				}
-				((IDataChange)cursor).Insert();
-			}
-		}
-
-		/// <summary>
 		/// The system folders, once per run.
 		/// </summary>
 		public static void MakeSystem()
@@ -150,7 +124,7 @@ namespace Sage.Data.CRE
 					"Sections", 2, new string[] { "FLDCODE U2 Field code", "SECTION U2 Section", "CNDESC A20 Description", "CSTYPE U2", "CSLEN U2 Length",
 						"CNPUNCT A1 Punctuation", "CNTDEC A1", "CNTRJ B Right justify", "CNTCAP B Capitals" },
 					"Interfaces", 2, new string[] { "SRCAPPL A2 Source", "DSTAPPL A2 Destination", "CRTENTR B", "UPDCTRL S2", "CTRLTOT B" },
-					"Custom Lists", 2, new string[] { "FLDCOD U2 Field code", "LSTIDX U4", "LSTITEM A20 Item", "LSTDEF B Default" }).ToArray());
+					"Custom Lists", 2, new string[] { "FLDCOD U2 Field code", "LSTIDX U4", "LSTITEM A20 Item", "LSTDEF B Default" }));
 
 				List<object> jobs = Definitions("JC", 'M', "Jobs", "Cost Code", 1, new string[] { "CODE A6 Cost code", "DESCRIPTION A30 Description",
 					"ACCOUNT A7 Account", "AMOUNT D2 Amount", "STATUS A10 Status", "PHASE L Phase", "STARTED T Started" });
@@ -175,7 +149,7 @@ namespace Sage.Data.CRE
 				access.RecordNum = 1;
 				jobs.AddRange(new object[] { byDescription, access, Item(6, 1, "PRE", "Preconstruction"), Item(6, 2, "CON", "Construction") });
 				string jcm = Path.Combine(misc, "JCM.dct");
-				Dictionary(df, jcm, jobs.ToArray());
+				Dictionary(df, jcm, jobs);
 
 				// The CreateFile template JCM.def: the store of a data file made from the dictionary.
 				string defaults = PathRegistrar.ResolveUrl("tsPath://Accounting.DefaultData");
@@ -191,75 +165,6 @@ namespace Sage.Data.CRE
 				df.Close();
 			}
 			_systemMade = true;
-		}
-
-		private static void Dictionary(DataFolder df, string path, params object[] defs)
-		{
-			XioDictionaryFile dct = new XioDictionaryFile(df);
-			dct.Create(path, CursorMode.ReadWrite, defs);
-			dct.Close();
-		}
-
-		private delegate void FieldChange(ref FieldDef field);
-
-		/// <summary>
-		/// The definitions of a dictionary of one file: its FileDef, then for each record (a
-		/// description, its number of key fields and its fields) a RecordDef and FieldDefs. A field
-		/// is "NAME TYPE [Description]", TYPE being A&lt;length&gt; text, S&lt;bytes&gt; or
-		/// U&lt;bytes&gt; a signed or unsigned whole number, D&lt;places&gt; a decimal number, B a
-		/// check box, L a list, T a date.
-		/// </summary>
-		private static List<object> Definitions(string app, char type, string description, params object[] records)
-		{
-			List<object> defs = new List<object>();
-			FileDef file = new FileDef();
-			file.FileID = 1;
-			file.AppAbbr = app;
-			file.FileType = type;
-			file.FileDescription = description;
-			defs.Add(file);
-			for (int r = 0; r < records.Length; r += 3)
-			{
-				string[] fields = (string[])records[r + 2];
-				RecordDef rd = new RecordDef();
-				rd.FileID = 1;
-				rd.RecordID = r / 3 + 1;
-				rd.RecordDescription = (string)records[r];
-				rd.StartField = file.NumFields + 1;
-				rd.NumFields = fields.Length;
-				rd.NumKeyFields = (int)records[r + 1];
-				defs.Add(rd);
-				foreach (string spec in fields)
-				{
-					string[] parts = spec.Split(new char[] { ' ' }, 3);
-					int size = parts[1].Length > 1 ? int.Parse(parts[1].Substring(1)) : 1;
-					FieldDef f = new FieldDef();
-					f.FileId = 1;
-					f.FieldId = ++file.NumFields;
-					f.FieldName = parts[0];
-					f.FieldDescription = parts.Length > 2 ? parts[2] : parts[0];
-					f.ClassType = 2;
-					f.ClassNum = rd.RecordID;
-					f.PrimaryKeyField = f.FieldId < rd.StartField + rd.NumKeyFields;
-					f.FieldType = parts[1][0] == 'A' ? "X_ALPHA" : parts[1][0] == 'B' ? "X_CHECKBOX" : parts[1][0] == 'L' ? "X_LIST" : parts[1][0] == 'T' ? "X_DATE" : "X_NUMERIC";
-					f.FieldLength = size;
-					f.Bytes = parts[1][0] == 'D' ? 8 : parts[1][0] == 'L' ? 2 : size;
-					f.NumericSigned = parts[1][0] != 'U';
-					f.NumericDecimalPlaces = parts[1][0] == 'D' ? size : 0;
-					defs.Add(f);
-				}
-				file.NumRecords++;
-			}
-			defs[0] = file;
-			return defs;
-		}
-
-		private static void Change(List<object> defs, string name, FieldChange change)
-		{
-			int i = defs.FindIndex(d => d is FieldDef && ((FieldDef)d).FieldName == name);
-			FieldDef f = (FieldDef)defs[i];
-			change(ref f);
-			defs[i] = f;
 		}
 
 		private static ItemAlpha Item(int field, int id, string abbreviation, string description)
@@ -285,15 +190,7 @@ namespace Sage.Data.CRE
 		public void Install()
 		{
 			TestDataFolder.MakeSystem();
-			string installed = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Sage", "Data");
-			foreach (string folder in new string[] { "Providers", "CommandMaps" })
-			{
-				Directory.CreateDirectory(Path.Combine(installed, folder));
-				foreach (string file in Directory.GetFiles(Path.Combine(TestContext.CurrentContext.TestDirectory, "Sage", "Data", folder), "*.xml"))
-				{
-					File.Copy(file, Path.Combine(installed, folder, Path.GetFileName(file)), true);
-				}
-			}
+			Sage.Data.AOF.Tests.Installer.ProvidersAndCommandMaps();
 		}
 	}
 }

@@ -6,6 +6,7 @@ using System.Reflection;
 using System.Windows.Forms;
 using NUnit.Framework;
 using Sage.AOF;
+using Sage.Data.AOF.Tests;
 using Sage.Data.CRE;
 
 namespace Sage.Presentation.CRE.Tests
@@ -20,20 +21,8 @@ namespace Sage.Presentation.CRE.Tests
 		[OneTimeSetUp]
 		public void Files()
 		{
-			string shipped = Path.Combine(TestContext.CurrentContext.TestDirectory, "Sage", "Data");
-			string data = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Sage", "Data");
-			Copy(Path.Combine(shipped, "Providers"), Path.Combine(data, "Providers"));
-			Copy(Path.Combine(shipped, "CommandMaps"), Path.Combine(data, "CommandMaps"));
-			Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "Services"), Sage.Business.AOF.EntityService.DomainServicesFolder);
-		}
-
-		private static void Copy(string from, string to)
-		{
-			Directory.CreateDirectory(to);
-			foreach (string file in Directory.GetFiles(from, "*.xml"))
-			{
-				File.Copy(file, Path.Combine(to, Path.GetFileName(file)), true);
-			}
+			Installer.ProvidersAndCommandMaps();
+			Installer.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "Services"), Sage.Business.AOF.EntityService.DomainServicesFolder);
 		}
 	}
 
