@@ -129,7 +129,7 @@ namespace Sage.Windows.Forms.AOF.Tests
                 _form.Activate();
                 _form.Type("Xy\r");
                 Interop.HoverTool.ToolTipClass tip = (Interop.HoverTool.ToolTipClass)typeof(ValidationManagerBaseAgent).GetField("hoverTip", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(agent);
-                TestGridForm.Pump(() => tip.IsVisible() == 1, 2);
+                X11.Pump(() => tip.IsVisible() == 1, 2);
                 StringAssert.StartsWith("A city has three letters or more.", tip.Tip);
                 Assert.That(Grid.CurrentCell.RowIndex, Is.EqualTo(2));
                 Assert.That(Grid.CurrentCell.ColIndex, Is.EqualTo(Col("City")));
@@ -286,11 +286,11 @@ namespace Sage.Windows.Forms.AOF.Tests
                 validation.Activate(ws);
                 augmentation.Activate(ws);
                 X11.Activate(form);
-                TestGridForm.Pump(() => Form.ActiveForm == form);
+                X11.Pump(() => Form.ActiveForm == form);
                 name.Focus();
                 X11.Press(form, Keys.Space);
                 X11.Press(form, Keys.Back);
-                TestGridForm.Pump(() => false, 0.3);
+                X11.Pump(() => false, 0.3);
                 save.PerformClick();
                 Assert.That(saved, Is.EqualTo(0), "the empty name stops the click");
                 name.Text = "Ann";
@@ -299,7 +299,7 @@ namespace Sage.Windows.Forms.AOF.Tests
 
                 new Sage.UI.WindowsAPI.Win32Window(name.Handle).PostMessage(0x0053, 0, 0);
                 HelpViewers.HtmlHelpWindow viewer = null;
-                TestGridForm.Pump(() => (viewer = Application.OpenForms.OfType<HelpViewers.HtmlHelpWindow>().FirstOrDefault()) != null);
+                X11.Pump(() => (viewer = Application.OpenForms.OfType<HelpViewers.HtmlHelpWindow>().FirstOrDefault()) != null);
                 Assert.That(viewer?.Topic, Is.EqualTo("name.htm#Customer=7"));
                 viewer.Close();
             }

@@ -54,7 +54,7 @@ namespace Sage.Windows.Forms.AOF.Tests
         // The context menu item of the grid's current selection with this text (without '&').
         private MenuItem MenuItem(string text)
         {
-            TestGridForm.Pump(() => Grid.ContextMenu != null && Grid.ContextMenu.MenuItems.Cast<MenuItem>().Any(i => i.Text.Replace("&", "") == text), 1);
+            X11.Pump(() => Grid.ContextMenu != null && Grid.ContextMenu.MenuItems.Cast<MenuItem>().Any(i => i.Text.Replace("&", "") == text), 1);
             return Grid.ContextMenu.MenuItems.Cast<MenuItem>().First(i => i.Text.Replace("&", "") == text);
         }
 
@@ -206,7 +206,7 @@ namespace Sage.Windows.Forms.AOF.Tests
             int city = Grid.NameToColIndex("City");
             Grid.CurrentCell.MoveTo(2, city);
             Select(GridRangeInfo.Cells(2, city, 4, city));
-            TestGridForm.Pump(() => false, 0.3);
+            X11.Pump(() => false, 0.3);
             _form.Press(Keys.Control | Keys.D);
             Assert.That(Column("City"), Is.EqualTo(new[] { "Leeds", "York", "York", "York" }));
             _form.Press(Keys.Control | Keys.Z);
@@ -288,7 +288,7 @@ namespace Sage.Windows.Forms.AOF.Tests
             hierarchy.Layouts.Add(new ArrayList { "Item" });
             _form = new TestGridForm(order, new IAgent[] { new GridFacilitiesAgent(), hierarchy }, values: new Hashtable { { "HierarchicalData", orders } });
             _form.Show();
-            TestGridForm.Pump(() => Grid.Rows.Count >= 5);
+            X11.Pump(() => Grid.Rows.Count >= 5);
             Assert.That(Enumerable.Range(1, Grid.Rows.Count).Select(r => _form.CellText(r, 1) + "/" + _form.CellText(r, 2)),
                 Is.EqualTo(new[] { "100/Acme", "Anvil/", "Bolt/", "101/Brill", "Chisel/" }));
         }
@@ -321,7 +321,7 @@ namespace Sage.Windows.Forms.AOF.Tests
 
             Grid.GridBoundColumns["Code"].StyleInfo.ReadOnly = false;
             _form.Press(Keys.Control | Keys.V);
-            TestGridForm.Pump(() => false, 1);
+            X11.Pump(() => false, 1);
             Assert.That(Column("Code"), Is.EqualTo(new[] { "A1", "B2", "C3", "X1", "Y2" }));
             _form.Press(Keys.Control | Keys.Z);
             Assert.That(Column("Code"), Is.EqualTo(new[] { "A1", "B2", "C3", "D4" }));

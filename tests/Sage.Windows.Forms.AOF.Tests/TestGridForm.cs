@@ -78,7 +78,7 @@ namespace Sage.Windows.Forms.AOF.Tests
         public new void Show()
         {
             base.Show();
-            Pump(() => Grid.IsHandleCreated && Grid.Rows.Count >= Table.DefaultView.Count);
+            X11.Pump(() => Grid.IsHandleCreated && Grid.Rows.Count >= Table.DefaultView.Count);
         }
 
         protected override void Dispose(bool disposing)
@@ -105,7 +105,7 @@ namespace Sage.Windows.Forms.AOF.Tests
         public void Activate(Control focus = null)
         {
             X11.Activate(this);
-            Pump(() => Form.ActiveForm == this);
+            X11.Pump(() => Form.ActiveForm == this);
             (focus ?? Grid).Focus();
         }
 
@@ -114,7 +114,7 @@ namespace Sage.Windows.Forms.AOF.Tests
         {
             Activate(ActiveControl ?? Grid);
             X11.Type(this, text);
-            Pump(() => false, 0.3);
+            X11.Pump(() => false, 0.3);
         }
 
         // Presses one key with its modifiers (Keys.Control | Keys.C, Keys.F1...) on the activated form.
@@ -122,26 +122,7 @@ namespace Sage.Windows.Forms.AOF.Tests
         {
             Activate(focus ?? ActiveControl ?? Grid);
             X11.Press(this, keys);
-            Pump(() => false, 0.3);
-        }
-
-        // Runs the program's message loop (Application.Run: keys reach the dialog-key handling
-        // there, not in Mono's DoEvents) until done, or for the given seconds at most.
-        public static bool Pump(Func<bool> done, double seconds = 5)
-        {
-            DateTime end = DateTime.Now.AddSeconds(seconds);
-            using (ApplicationContext loop = new ApplicationContext())
-            using (Timer check = new Timer { Interval = 20 })
-            {
-                check.Tick += delegate
-                {
-                    if (done() || DateTime.Now > end)
-                        loop.ExitThread();
-                };
-                check.Start();
-                Application.Run(loop);
-            }
-            return done();
+            X11.Pump(() => false, 0.3);
         }
 
         // Runs action while every other form that opens (a dialog, a message box) is handed to
@@ -164,7 +145,7 @@ namespace Sage.Windows.Forms.AOF.Tests
                 };
                 check.Start();
                 action();
-                Pump(() => false, 0.2);
+                X11.Pump(() => false, 0.2);
             }
             return seen;
         }

@@ -7,7 +7,8 @@ namespace Sage.Windows.Forms.AOF.Tests
 {
     /// <summary>
     /// What a window manager and a user do on the Xvfb display: give a form the input focus
-    /// (which makes it Form.ActiveForm), press keys and move the pointer.
+    /// (which makes it Form.ActiveForm), press keys and move the pointer; and the message loop
+    /// that lets the program take them in.
     /// </summary>
     public static class X11
     {
@@ -57,6 +58,25 @@ namespace Sage.Windows.Forms.AOF.Tests
         {
             XSetInputFocus(Display, form.Handle, 2, IntPtr.Zero);
             XSync(Display, false);
+        }
+
+        // Runs the program's message loop (Application.Run: keys reach the dialog-key handling
+        // there, not in Mono's DoEvents) until done, or for the given seconds at most.
+        public static bool Pump(Func<bool> done, double seconds = 5)
+        {
+            DateTime end = DateTime.Now.AddSeconds(seconds);
+            using (ApplicationContext loop = new ApplicationContext())
+            using (Timer check = new Timer { Interval = 20 })
+            {
+                check.Tick += delegate
+                {
+                    if (done() || DateTime.Now > end)
+                        loop.ExitThread();
+                };
+                check.Start();
+                Application.Run(loop);
+            }
+            return done();
         }
 
         public static void MovePointer(Point screen)

@@ -40,16 +40,6 @@ namespace Sage.Windows.Forms.Shared.Tests
 			_form.Dispose();
 		}
 
-		// Lets the X events in until done, at most two seconds.
-		private static void Pump(System.Func<bool> done)
-		{
-			for (int i = 0; i < 100 && !done(); i++)
-			{
-				Application.DoEvents();
-				System.Threading.Thread.Sleep(20);
-			}
-		}
-
 		// Moves to row 1 and begins its edit; the combo editing it.
 		private ComboBoxExt1 BeginEdit()
 		{
@@ -92,9 +82,9 @@ namespace Sage.Windows.Forms.Shared.Tests
 			combo.UpdateText(true);
 			X11.Activate(_form);
 			combo.Focus();
-			Pump(delegate { return combo.ContainsFocus; });
+			X11.Pump(delegate { return combo.ContainsFocus; });
 			X11.Press(_form, Keys.Escape);
-			Pump(delegate { return !_grid.CurrentCell.IsEditing; });
+			X11.Pump(delegate { return !_grid.CurrentCell.IsEditing; });
 			Assert.IsFalse(_grid.CurrentCell.IsEditing);
 			Assert.AreEqual("B", _grid.Model[1, 1].CellValue);
 			Assert.AreEqual("B", combo.SelectedValue);

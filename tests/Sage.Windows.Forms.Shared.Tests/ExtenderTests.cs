@@ -32,12 +32,12 @@ namespace Sage.Windows.Forms.Shared.Tests
 			{
 				Interop.HoverTool.ToolTipClass window = (Interop.HoverTool.ToolTipClass)typeof(DataEntryTipControl).GetField("_tipWindow", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(tip);
 				X11.MovePointer(tip.PointToScreen(new Point(16, 17)));
-				Assert.IsTrue(Pump(delegate { return window.IsVisible() == 1; }, 3000));
+				Assert.IsTrue(X11.Pump(delegate { return window.IsVisible() == 1; }, 3));
 				Assert.AreEqual("Type the job's number as 03-001.", window.Tip);
-				Pump(delegate { return false; }, 1000);
+				X11.Pump(delegate { return false; }, 1);
 				Assert.AreEqual(1, window.IsVisible(), "the tip stays while the pointer rests on the icon");
 				X11.MovePointer(form.PointToScreen(new Point(5, form.ClientSize.Height - 5)));
-				Assert.IsTrue(Pump(delegate { return window.IsVisible() == 0; }, 3000));
+				Assert.IsTrue(X11.Pump(delegate { return window.IsVisible() == 0; }, 3));
 			}
 			finally
 			{
@@ -128,17 +128,6 @@ namespace Sage.Windows.Forms.Shared.Tests
 			{
 				Thread.CurrentThread.CurrentCulture = culture;
 			}
-		}
-
-		private static bool Pump(Func<bool> done, int milliseconds)
-		{
-			DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
-			while (!done() && DateTime.Now < end)
-			{
-				Application.DoEvents();
-				Thread.Sleep(20);
-			}
-			return done();
 		}
 	}
 }

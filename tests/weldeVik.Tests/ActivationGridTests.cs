@@ -42,7 +42,7 @@ namespace weldeVik
             _form.Controls.AddRange(new Control[] { _control, _next });
             _grid = (GridDataBoundGrid)_control.Controls[0];
             _form.Show();
-            Pump(() => _grid.Rows.Count > 0);
+            X11.Pump(() => _grid.Rows.Count > 0);
         }
 
         [TearDown]
@@ -66,16 +66,16 @@ namespace weldeVik
             _grid.CurrentCell.SetPositionNoActivate(1, code);
             Type("GL5-7Q2M-K8WD\r");
             AccountingApp ledger = _control.Config.AccountingApps[0];
-            Assert.That(Pump(() => ledger.ActivationCode == "GL5-7Q2M-K8WD"), Is.True);
+            Assert.That(X11.Pump(() => ledger.ActivationCode == "GL5-7Q2M-K8WD"), Is.True);
             Assert.That(ledger.IsValidActivationInfo, Is.False);
             Assert.That(ViewStyle(1, code).TextColor, Is.EqualTo(Color.Red));
 
             HoverTip tip = (HoverTip)typeof(ActivationGridControl).GetField("_tip", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_control);
             PointAt(1, code);
-            Assert.That(Pump(() => tip.TipForm.Visible), Is.True);
+            Assert.That(X11.Pump(() => tip.TipForm.Visible), Is.True);
             Assert.That(tip.Text, Is.EqualTo("The activation code for General Ledger is refused: activation codes cannot be checked here."));
             PointAt(1, 1);
-            Assert.That(Pump(() => !tip.TipForm.Visible), Is.True, "the tip goes as the pointer leaves the cell");
+            Assert.That(X11.Pump(() => !tip.TipForm.Visible), Is.True, "the tip goes as the pointer leaves the cell");
         }
 
         [Test]
@@ -144,7 +144,7 @@ namespace weldeVik
             Assert.That(disabled.BackColor, Is.EqualTo(Color.LightGray));
             _grid.CurrentCell.SetPositionNoActivate(5, uses);
             Type("7");
-            Pump(() => false, 1);
+            X11.Pump(() => false, 1);
             Assert.That(_control.Config.AccountingApps[4].NumUses, Is.EqualTo("1"));
             Assert.That(_grid.IsCurrentCellInEditMode, Is.False);
         }
@@ -156,19 +156,19 @@ namespace weldeVik
             _control.WrapCellNextControlInForm += (sender, e) => forward = e.IsMovingForward;
             _grid.CurrentCell.SetPositionNoActivate(5, _grid.NameToColIndex("ActivationCode"));
             Type("XL1\t");
-            Assert.That(Pump(() => forward != null), Is.True);
+            Assert.That(X11.Pump(() => forward != null), Is.True);
             Assert.That(forward, Is.True);
             AccountingApp link = _control.Config.AccountingApps[4];
             Assert.That(link.ActivationCode, Is.EqualTo("XL1"));
             Assert.That(link.ToolTipText, Is.EqualTo("The activation code for Spreadsheet Link is refused: activation codes cannot be checked here."));
-            Assert.That(Pump(() => _next.Focused), Is.True);
+            Assert.That(X11.Pump(() => _next.Focused), Is.True);
         }
 
         // Types on the form, made active, into the grid.
         private void Type(string keys)
         {
             X11.Activate(_form);
-            Pump(() => Form.ActiveForm == _form);
+            X11.Pump(() => Form.ActiveForm == _form);
             _grid.Focus();
             X11.Type(_form, keys);
         }
@@ -205,25 +205,6 @@ namespace weldeVik
         private string[] Shown(int column)
         {
             return _grid.Rows.Cast<DataGridViewRow>().Where(r => r.Visible).Select(r => (string)r.Cells[column - 1].FormattedValue).ToArray();
-        }
-
-        // Runs the program's message loop (Application.Run: keys reach the dialog-key handling
-        // there, not in DoEvents) until done, or for the given seconds at most.
-        private static bool Pump(Func<bool> done, int seconds = 5)
-        {
-            DateTime end = DateTime.Now.AddSeconds(seconds);
-            using (ApplicationContext loop = new ApplicationContext())
-            using (System.Windows.Forms.Timer check = new System.Windows.Forms.Timer { Interval = 20 })
-            {
-                check.Tick += delegate
-                {
-                    if (done() || DateTime.Now > end)
-                        loop.ExitThread();
-                };
-                check.Start();
-                Application.Run(loop);
-            }
-            return done();
         }
     }
 }
