@@ -125,6 +125,9 @@ namespace Syncfusion.Windows.Forms.Grid
         // The style of a cell; what is set on it is saved to the cell.
         public GridStyleInfo this[int rowIndex, int colIndex] => Model[rowIndex, colIndex];
 
+        // Kept out of the designer's code: Mono's CodeDom serializer would recurse without end
+        // through the style's properties.
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public GridStyleInfo TableStyle
         {
             get { return _tableStyle; }

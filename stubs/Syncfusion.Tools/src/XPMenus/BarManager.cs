@@ -19,16 +19,27 @@ namespace Syncfusion.Windows.Forms.Tools.XPMenus
             container.Add(this);
         }
 
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public StringCollection Categories { get; } = new StringCollection();
 
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public BarItems Items { get; } = new BarItems();
     }
 
-    public class BarItems : IEnumerable
+    public class BarItems : ICollection
     {
         private readonly ArrayList _items = new ArrayList();
 
         public int Count => _items.Count;
+
+        bool ICollection.IsSynchronized => false;
+
+        object ICollection.SyncRoot => _items;
+
+        void ICollection.CopyTo(System.Array array, int index)
+        {
+            _items.CopyTo(array, index);
+        }
 
         public BarItem this[int index] => (BarItem)_items[index];
 
