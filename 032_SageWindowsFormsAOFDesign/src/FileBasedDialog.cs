@@ -174,7 +174,6 @@ namespace Sage.Windows.Forms.AOF.Design
 			// 
 			// OKButton
 			// 
-			this.OKButton.DialogResult = System.Windows.Forms.DialogResult.OK;
 			this.OKButton.Location = new System.Drawing.Point(180, 128);
 			this.OKButton.Name = "OKButton";
 			this.OKButton.TabIndex = 9;
@@ -227,9 +226,22 @@ namespace Sage.Windows.Forms.AOF.Design
 			}
 		}
 
+		/// <summary>
+		/// The dialog closes with OK only once the engine is connected; otherwise it shows why and
+		/// stays open.
+		/// </summary>
 		private void OKButton_Click(object sender, System.EventArgs e)
 		{
-			_engine.Connect(_connectionType, this.UserID.Text, this.Password.Text, this.Provider.Text, "", this.DatabaseFile.Text);
+			try
+			{
+				_engine.Connect(_connectionType, this.UserID.Text, this.Password.Text, this.Provider.Text, "", this.DatabaseFile.Text);
+			}
+			catch(Exception ex)
+			{
+				MessageBox.Show(this, ex.Message, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+				return;
+			}
+			this.DialogResult = DialogResult.OK;
 			this.Close();
 		}
 
