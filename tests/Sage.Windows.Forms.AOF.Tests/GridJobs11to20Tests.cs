@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Specialized;
+using System.ComponentModel.Design;
 using System.Data;
 using System.Drawing;
 using System.IO;
@@ -419,6 +420,41 @@ namespace Sage.Windows.Forms.AOF.Tests
             {
                 engine.Disconnect(Sage.Data.BinderEngine.ConnectionType.Solvinor);
                 Sage.Data.CRE.TestDataFolder.Remove(root);
+            }
+        }
+
+        // The organizer's designer on Mono's designer host (DesignSurface): Configure Grid's dialog,
+        // answered as a developer does, gives the organizer its grid, working set, bucket and
+        // pipeline (the agents checked, in the list's order) and each of those agents the grid's name.
+        [Test]
+        public void OrganizerDesignerConfiguresTheGrid()
+        {
+            using (DesignSurface surface = new DesignSurface())
+            {
+                surface.BeginLoad(typeof(Form));
+                IDesignerHost host = (IDesignerHost)surface.GetService(typeof(IDesignerHost));
+                GridDataBoundGrid grid = (GridDataBoundGrid)host.CreateComponent(typeof(GridDataBoundGrid), "itemsGrid");
+                WorkingSet workingSet = (WorkingSet)host.CreateComponent(typeof(WorkingSet), "workingSet1");
+                GridCutCopyPasteAgent copy = (GridCutCopyPasteAgent)host.CreateComponent(typeof(GridCutCopyPasteAgent), "copyAgent");
+                GridUndoAgent undo = (GridUndoAgent)host.CreateComponent(typeof(GridUndoAgent), "undoAgent");
+                Design.GridAgentOrganizer organizer = (Design.GridAgentOrganizer)host.CreateComponent(typeof(Design.GridAgentOrganizer), "organizer");
+                DesignerVerb configure = host.GetDesigner(organizer).Verbs.Cast<DesignerVerb>().Single(verb => verb.Text == "Configure Grid...");
+
+                ArrayList seen = TestGridForm.Answering(dialog =>
+                {
+                    Func<string, Control> find = name => dialog.Controls.Find(name, true).Single();
+                    ((ComboBox)find("GridCombo")).SelectedItem = "itemsGrid";
+                    ((ComboBox)find("WorkingSetCombo")).SelectedItem = "workingSet1";
+                    find("BucketName").Text = "Items";
+                    CheckedListBox agents = (CheckedListBox)find("AgentList");
+                    agents.SetItemChecked(agents.Items.IndexOf("undoAgent"), true);
+                    ((Button)find("OK_Button")).PerformClick();
+                }, configure.Invoke);
+
+                Assert.That(seen.Cast<Form>().Select(f => f.GetType().Name), Is.EqualTo(new[] { "AgentOrganizerForm" }));
+                Assert.That(new object[] { organizer.Grid, organizer.GridName, organizer.workingSet, organizer.BucketName, organizer.SettingsCoordinatorName }, Is.EqualTo(new object[] { grid, "itemsGrid", workingSet, "Items", "Items" }));
+                Assert.That(organizer.ActivationPipeline, Is.EqualTo(new object[] { undo }));
+                Assert.That(new[] { undo.Grid, copy.Grid }, Is.EqualTo(new[] { "itemsGrid", "Grid" }));
             }
         }
 
