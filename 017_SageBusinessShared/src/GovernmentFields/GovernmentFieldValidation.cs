@@ -50,9 +50,9 @@ namespace Sage.Business.Shared.GovernmentFields
 		{
 			try
 			{
-				// Convert.ToString drops leading zeros, so a routing number that begins with 0
-				// comes through with 8 characters and fails the length check.
-				return IsValidBankRoutingNumber( Convert.ToString( routingNumber ) );
+				// Convert.ToString drops leading zeros; padding gives a routing number that begins
+				// with 0 its 9 digits back.
+				return IsValidBankRoutingNumber( Convert.ToString( routingNumber ).PadLeft( 9, '0' ) );
 			}
 			catch( Exception e )
 			{
@@ -73,7 +73,7 @@ namespace Sage.Business.Shared.GovernmentFields
 		{
 			try
 			{
-				return IsValidBankRoutingNumber( Convert.ToString( routingNumber ) );
+				return IsValidBankRoutingNumber( Convert.ToString( routingNumber ).PadLeft( 9, '0' ) );
 			}
 			catch( Exception e )
 			{

@@ -33,8 +33,7 @@ namespace Sage.Business.Shared.Tests
         [Test]
         public void TestValidBankRoutingNumberString()
         {
-            // The last entry keeps leading zeros, which only a string can carry; the long and
-            // double lists leave it out.
+            // The last entry has leading zeros; the long and double lists hold it as a number.
             string[] validValues = new string[] { 
                                                     "123456780",
                                                     "409358926",
@@ -113,8 +112,7 @@ namespace Sage.Business.Shared.Tests
         [Test]
         public void TestValidBankRoutingNumberLong()
         {
-            // Same nine-digit values as the string test, minus the one with leading zeros, which a
-            // long cannot keep.
+            // Same nine-digit values as the string test; the last one loses its leading zeros.
             long[] validValues = new long[] { 
                                                     123456780,
                                                     409358926,
@@ -122,7 +120,8 @@ namespace Sage.Business.Shared.Tests
                                                     985168627,
                                                     149854531,
                                                     543245898,
-                                                    576523215  
+                                                    576523215,
+                                                    3388402
                                                 };
             GovernmentFieldValidation gfv = new GovernmentFieldValidation();
             foreach (long val in validValues)
@@ -187,7 +186,8 @@ namespace Sage.Business.Shared.Tests
                                                     985168627,
                                                     149854531,
                                                     543245898,
-                                                    576523215  
+                                                    576523215,
+                                                    3388402
                                                 };
             GovernmentFieldValidation gfv = new GovernmentFieldValidation();
             foreach (double val in validValues)
