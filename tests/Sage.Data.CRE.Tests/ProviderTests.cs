@@ -26,7 +26,7 @@ namespace Sage.Data.CRE
 		public void SelectsWithFiltersAreReadAndFilled()
 		{
 			tsDbCommand command = _connection.CreateCommand();
-			command.CommandText = "SELECT CODE, AMOUNT FROM " + TestDataFolder.CostCodes + " WHERE AMOUNT > @least AND STATUS = 'Open'";
+			command.CommandText = "SELECT CODE, AMOUNT FROM " + TestDataFolder.CostCodes + " WHERE AMOUNT > @least AND STATUS = 'Open' ORDER BY AMOUNT DESC";
 			command.Parameters.Add(new tsDbDataParameter("@least", 1000.0));
 			List<string> read = new List<string>();
 			using (IDataReader reader = command.ExecuteReader())
@@ -37,7 +37,7 @@ namespace Sage.Data.CRE
 				}
 				Assert.AreEqual("Cost code", reader.GetSchemaTable().Rows[0]["ColumnDescription"]);
 			}
-			Assert.AreEqual(new string[] { "100:1500.5", "200:2200" }, read);
+			Assert.AreEqual(new string[] { "200:2200", "100:1500.5" }, read);
 
 			DataSet filled = new DataSet();
 			Adapter("SELECT * FROM " + TestDataFolder.CostCodes + " WHERE DESCRIPTION LIKE 'c%'").Fill(filled);
