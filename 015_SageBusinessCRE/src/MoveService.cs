@@ -53,6 +53,7 @@ namespace Sage.Business.CRE
 			DataAccessor source = new DataAccessor(moveData.Source);
 			DataAccessor destination = new DataAccessor(moveData.Destination);
 			TableReader reader = new TableReader(source, TableMetaData.CommandType.Source, metaData, failures);
+			ValidationFailureHelper refusals = new ValidationFailureHelper(failures);
 
 			Report(MoveAction.Reading, 0, 0, started);
 			DataTable primary;
@@ -65,23 +66,32 @@ namespace Sage.Business.CRE
 				Report(MoveAction.Moving, primary.Rows.Count, done + 1, started);
 				DataSet inserts = new DataSet();
 				DataSet deletes = new DataSet();
-				if (reader.ReadAndValidateRelatedTables(primaryData, primary.Rows[done], inserts, deletes))
+				try
 				{
-					// Children go into the sets before their parents.
-					for (int i = inserts.Tables.Count - 1; i >= 0; i--)
+					if (reader.ReadAndValidateRelatedTables(primaryData, primary.Rows[done], inserts, deletes))
 					{
-						Update(destination, metaData, inserts.Tables[i], TableMetaData.CommandType.Destination);
-					}
-					foreach (DataTable table in deletes.Tables)
-					{
-						foreach (DataRow row in table.Rows)
+						// Children go into the sets before their parents.
+						for (int i = inserts.Tables.Count - 1; i >= 0; i--)
 						{
-							row.Delete();
+							Update(destination, metaData, inserts.Tables[i], TableMetaData.CommandType.Destination);
 						}
-						Update(source, metaData, table, TableMetaData.CommandType.Source);
+						foreach (DataTable table in deletes.Tables)
+						{
+							foreach (DataRow row in table.Rows)
+							{
+								row.Delete();
+							}
+							Update(source, metaData, table, TableMetaData.CommandType.Source);
+						}
+						Activate(metaData.CleanupAgent, primary.Rows[done], moveData);
+						moved++;
 					}
-					Activate(metaData.CleanupAgent, primary.Rows[done], moveData);
-					moved++;
+				}
+				catch (Exception e)
+				{
+					// A refused write or a failing agent keeps the record; the journal says why.
+					string description = reader.GetDescription(primaryData, primary.Rows[done]);
+					refusals.AddFailure(e.GetBaseException().Message, description.Length > 0 ? description : Convert.ToString(primary.Rows[done][0]));
 				}
 			}
 			Report(MoveAction.Cleanup, primary.Rows.Count, done, started);

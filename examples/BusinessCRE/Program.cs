@@ -101,11 +101,14 @@ namespace BusinessCRE
 			{
 				if (!e.RunDone) Console.WriteLine("   {0} {1} of {2}", e.CurrentMoveAction, e.ProgressBarCurrentValue, e.ProgressBarMaximumValue);
 			};
-			Console.WriteLine("6. move of the company's jobs into ARCHIVE.JCM:");
-			Try("the move", delegate { move.Move(new JobMove(company, company, "ARCHIVE"), journal); });
-
 			string folder = Path.Combine(Path.GetTempPath(), "business-cre-example");
 			Directory.CreateDirectory(folder);
+			journal.FilePath = Path.Combine(folder, "company-journal.txt");
+			Console.WriteLine("6. move of the company's jobs into ARCHIVE.JCM:");
+			move.Move(new JobMove(company, company, "ARCHIVE"), journal);
+			Console.WriteLine("   {0}\n   journal ({1}, {2}):", move.MoveSummary(), journal.FilePath, journal.Status);
+			Console.Write(File.ReadAllText(journal.FilePath));
+
 			FileConnectionInfo jobs = JobMove.Jobs(Path.Combine(folder, "jobs.db"), true);
 			FileConnectionInfo archive = JobMove.Jobs(Path.Combine(folder, "archive.db"), false);
 			journal.FilePath = Path.Combine(folder, "journal.txt");

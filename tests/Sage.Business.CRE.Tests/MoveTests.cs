@@ -156,6 +156,25 @@ namespace Sage.Business.CRE.Tests
 			Assert.AreEqual("Job 03-002 was not moved: the job is still open", lines[lines.Length - 1]);
 		}
 
+		[Test]
+		public void AFailedWriteIsJournalledAsThatRecordsFailure()
+		{
+			new DataAccessor(_archive).ExecuteNonQueryCommand(DataAccessor.RawCommandsGroup, "DROP TABLE Jobs");
+			Journal journal = new Journal();
+			journal.Title = "Job archive";
+			journal.DataType = "job";
+			journal.FilePath = Path.Combine(Path.GetTempPath(), "move-journal-" + Guid.NewGuid().ToString("N") + ".txt");
+			MoveService service = new MoveService();
+
+			Assert.IsFalse(service.Move(new JobMove(_company, _archive), journal));
+			Assert.AreEqual(JournalStatus.SuccessfullySaved, journal.Status);
+			string journalText = File.ReadAllText(journal.FilePath);
+			File.Delete(journal.FilePath);
+			StringAssert.Contains("Job 03-001 was not moved: SQLite error", journalText);
+			StringAssert.Contains("no such table: Jobs", journalText);
+			Assert.AreEqual("03-001; 03-002; 04-001", Rows(_company, "SELECT JOB FROM Jobs ORDER BY JOB"));
+		}
+
 		private class Mover : Sage.Threading.ThreadManager
 		{
 			public Mover() : base(null) {}
