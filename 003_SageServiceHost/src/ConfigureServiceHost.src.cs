@@ -118,9 +118,10 @@ namespace Sage.ServiceHost {
               // ping & wait for no more than 5-sec with 1 packet
               const int count = 1;
               const int timeoutMilliseconds = 5000;
-              // This builds, for example, "-n 1 -w 5000 SRV01". Exit code 0 means a reply came
-              // back.
-              ProcessStartInfo pingStartInfo = new ProcessStartInfo("ping", string.Format(System.Globalization.CultureInfo.InvariantCulture, "-n {0} -w {1} {2}", count, timeoutMilliseconds, serverName));
+              // This builds, for example, "-n 1 -w 5000 SRV01", on Unix "-c 1 -W 5 SRV01" (the
+              // timeout in seconds). Exit code 0 means a reply came back.
+              bool unix = Environment.OSVersion.Platform == PlatformID.Unix;
+              ProcessStartInfo pingStartInfo = new ProcessStartInfo("ping", string.Format(System.Globalization.CultureInfo.InvariantCulture, unix ? "-c {0} -W {1} {2}" : "-n {0} -w {1} {2}", count, unix ? timeoutMilliseconds / 1000 : timeoutMilliseconds, serverName));
               pingStartInfo.WindowStyle = ProcessWindowStyle.Hidden;
               pingStartInfo.RedirectStandardOutput = true;
               pingStartInfo.UseShellExecute = false;

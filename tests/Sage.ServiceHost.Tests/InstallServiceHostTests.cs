@@ -63,6 +63,10 @@ namespace Sage.ServiceHost.Tests
 			IConfigureServiceHost configuration = new ConfigureServiceHost();
 			Assert.AreEqual(OperationModes.Workstation, configuration.OperationModes);
 			Assert.AreEqual("ACCTSRV", configuration.ServerName);
+			Assert.AreEqual(WorkstationConnectedState.Disconnected, configuration.WorkstationConnectedState);
+			// A server that answers the ping: this machine by another name.
+			Install("Client", @"\\localhost\Accounting\System");
+			Assert.AreEqual(WorkstationConnectedState.Connected, ((IConfigureServiceHost)new ConfigureServiceHost()).WorkstationConnectedState);
 
 			((IInstallServiceHost)new InstallServiceHost()).AfterUninstall(TextWriter.Null, new Hashtable(), new Hashtable());
 			Assert.IsNull(Registry.LocalMachine.OpenSubKey(ServiceHostKey));
