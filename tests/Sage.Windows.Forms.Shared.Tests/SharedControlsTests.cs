@@ -28,11 +28,14 @@ namespace Sage.Windows.Forms.Shared.Tests
 			Assert.AreEqual(DialogResult.Yes, message.DisplayDialog(null, true, "Delete the job?", "Don't ask again", SystemIcons.Question, "Jobs"));
 			Assert.IsTrue(message.OptionChecked);
 
+			Exception thrown = null;
+			Application.ThreadException += delegate(object o, System.Threading.ThreadExceptionEventArgs e) { thrown = e.Exception; };
 			string name = "PersistTest" + Guid.NewGuid().ToString("N");
 			Form form = new WindowStatePersistForm();
 			form.Name = name;
 			form.StartPosition = FormStartPosition.Manual;
 			form.Show();
+			Assert.IsNull(thrown, "first Show on a fresh store: " + thrown);
 			form.Location = new Point(123, 77);
 			form.Close();
 			form = new WindowStatePersistForm();
@@ -69,8 +72,6 @@ namespace Sage.Windows.Forms.Shared.Tests
 			string page = System.IO.Path.GetTempFileName() + ".html";
 			System.IO.File.WriteAllText(page, "<html><body>Closed jobs only</body></html>");
 			text.BrowserMode = true;
-			Exception thrown = null;
-			Application.ThreadException += delegate(object o, System.Threading.ThreadExceptionEventArgs e) { thrown = e.Exception; };
 			text.SetHtmlFileSource(page);
 			for (int i = 0; i < 5; i++) { Application.DoEvents(); Thread.Sleep(50); }
 			Assert.IsNull(thrown, thrown == null ? "" : thrown.ToString());

@@ -37,11 +37,11 @@ namespace Sage.Configuration
 		}
 
 		/// <summary>
-		/// The value of the property, null when it was never written.
+		/// The value of the property, empty when it was never written.
 		/// </summary>
 		public string ReadProperty(string name)
 		{
-			return (string)_properties[name];
+			return (string)_properties[name] ?? string.Empty;
 		}
 
 		public void WriteProperty(string name, string value)
