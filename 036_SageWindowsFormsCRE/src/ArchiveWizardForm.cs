@@ -129,6 +129,8 @@ namespace Sage.Windows.Forms.CRE
         /// </summary>
         private void OnFinishClicked(object sender, System.ComponentModel.CancelEventArgs e)
         {
+            // ArchiveWizard.ShowDialog counts only OK as finished.
+            DialogResult = DialogResult.OK;
             Close();
         }
 

@@ -44,7 +44,7 @@ namespace Sage.Windows.Forms.CRE.Tests
 			timer.Interval = 300;
 			timer.Tick += new EventHandler(Click);
 			timer.Start();
-			Assert.AreEqual(0, wizard.ShowDialog(IntPtr.Zero));
+			Assert.AreEqual(1, wizard.ShowDialog(IntPtr.Zero));
 			timer.Stop();
 
 			// One data type: no Select Data page; no journal page shown.
