@@ -261,6 +261,8 @@ namespace WizardComponent
     {
         public FinishPage(object workingSet) : base(workingSet, "Click Finish to set up the company.", "")
         {
+            // The summary shows the company's name: an "&" in it is no mnemonic.
+            text.UseMnemonic = false;
         }
 
         public override bool OnElementActivate()

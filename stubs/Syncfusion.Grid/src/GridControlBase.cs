@@ -714,7 +714,7 @@ namespace Syncfusion.Windows.Forms.Grid
             GridCellRendererBase hosting = row > 0 && col > 0 ? GetCellRenderer(style.CellModel, row, col) : null;
             if (hosting != null && hosting.HostsControl)
             {
-                e.Paint(e.ClipBounds, e.PaintParts);
+                PaintCell(e, e.PaintParts);
                 e.Handled = true;
                 hosting.Draw(e.Graphics, GridCellLayout.ClientOf(e.CellBounds), row, col, style);
                 return;
@@ -723,16 +723,14 @@ namespace Syncfusion.Windows.Forms.Grid
             GridBorder right = style.Borders.Right;
             bool hasBorder = right != null && !right.IsEmpty;
             Image background = row > 0 && col > 0 ? style.BackgroundImage : null;
-            if (!hasImage && !hasBorder && background == null)
-                return;
             if (background != null)
             {
                 e.PaintBackground(e.ClipBounds, true);
                 e.Graphics.DrawImage(background, e.CellBounds.Location);
-                e.PaintContent(e.ClipBounds);
+                PaintCell(e, DataGridViewPaintParts.ContentBackground | DataGridViewPaintParts.ContentForeground);
             }
             else
-                e.Paint(e.ClipBounds, e.PaintParts);
+                PaintCell(e, e.PaintParts);
             if (hasImage)
             {
                 Size size = style.ImageList.ImageSize;
@@ -752,6 +750,32 @@ namespace Syncfusion.Windows.Forms.Grid
                 }
             }
             e.Handled = true;
+        }
+
+        // Paints the cell's parts as the DataGridView does, but a data cell's text without prefix
+        // processing: Mono's text cell would take an "&" in the data for a mnemonic.
+        private void PaintCell(DataGridViewCellPaintingEventArgs e, DataGridViewPaintParts parts)
+        {
+            string text = e.FormattedValue as string;
+            if (text == null || e.RowIndex < 0 || e.ColumnIndex < 0 || (parts & DataGridViewPaintParts.ContentForeground) == 0
+                || (IsCurrentCellInEditMode && CurrentCellAddress == new Point(e.ColumnIndex, e.RowIndex)))
+            {
+                e.Paint(e.ClipBounds, parts);
+                return;
+            }
+            e.Paint(e.ClipBounds, parts & ~DataGridViewPaintParts.ContentForeground);
+            // Where Mono's text cell puts it: inside the right and bottom borders and the padding.
+            Padding padding = e.CellStyle.Padding;
+            Rectangle bounds = new Rectangle(e.CellBounds.X + padding.Left, e.CellBounds.Y + padding.Top + 1,
+                e.CellBounds.Width - padding.Horizontal - 3, e.CellBounds.Height - padding.Vertical - 4);
+            // Alignment 1 << (row * 4 + column) is TextFormatFlags row * 4 + column (HorizontalCenter 1,
+            // Right 2, VerticalCenter 4, Bottom 8).
+            int place = 0;
+            for (int a = (int)e.CellStyle.Alignment; a > 1; a >>= 1)
+                place++;
+            TextRenderer.DrawText(e.Graphics, text, e.CellStyle.Font, bounds,
+                (e.State & DataGridViewElementStates.Selected) != 0 ? e.CellStyle.SelectionForeColor : e.CellStyle.ForeColor,
+                (TextFormatFlags)place | TextFormatFlags.EndEllipsis | TextFormatFlags.TextBoxControl | TextFormatFlags.NoPrefix);
         }
 
         // A cell whose view style is read-only, disabled or static takes no edit.
