@@ -6,7 +6,8 @@
 # the master) may follow the folder; they run on the master before the disks are made.
 # Usage: make-databases.sh DIR [master-data.sql ...]   (AppName HMDA, year 2012)
 # With APPNAME=PMIC the master is DIR/PMICRAW12/PMICRAW12.sdf and holds the lar_data_<state>
-# tables itself (PMIC has no disk databases); all extra files run on it.
+# tables itself (PMIC has no disk databases) and every state in region 1, as CDCount 1 needs;
+# all extra files run on it.
 set -e
 here="$(cd "$(dirname "$0")" && pwd)"
 dir="$1"; shift
@@ -15,7 +16,7 @@ mkdir -p "$dir"
 rm -f "$dir/$name.sdf" "$dir/temp_snapshot.sdf"
 if [ "$APPNAME" = PMIC ]; then
   mkdir -p "$dir/$name"; rm -f "$dir/$name/$name.sdf"
-  cat "$here/master.sql" "$here/states.sql" | sqlite3 "$dir/$name/$name.sdf"
+  { cat "$here/master.sql" "$here/states.sql"; echo "UPDATE raw_data_state SET region_code = 1;"; } | sqlite3 "$dir/$name/$name.sdf"
   for state in $(sqlite3 "$dir/$name/$name.sdf" "SELECT state_code FROM raw_data_state"); do
     sed "s/CREATE TABLE lar_data /CREATE TABLE lar_data_$state /" "$here/lar_data.sql"
   done | cat - "$@" | sqlite3 "$dir/$name/$name.sdf"

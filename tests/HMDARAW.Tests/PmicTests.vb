@@ -5,6 +5,7 @@ Public Class PmicTests
     Public Class PmicRun
         Inherits JobScript
         Protected Overrides Function Run(ByVal frame As HMDARAW.frmFrame, ByVal log As Text.StringBuilder) As Boolean
+            Dim search As HMDARAW.frmLarSearch = HMDARAW.classReferenceManager._frmLarSearch
             Select Case Stage
                 Case 0
                     log.AppendLine("TITLE " & frame.Text)
@@ -28,8 +29,20 @@ Public Class PmicTests
                 Case 4
                     Return AnswerFileDialog("pmic.txt")
                 Case 5
-                    Return LastMessage.Contains("completed!")
+                    If Not LastMessage.Contains("completed!") Then Return False
+                    ' Display LAR of Virginia; choosing it counts its rows, which may end in a message.
+                    search.BeginInvoke(New MethodInvoker(Sub()
+                                                             search._ucSearch.cbxState.Focus()
+                                                             search._ucSearch.cbxState.SelectedValue = 51
+                                                         End Sub))
                 Case 6
+                    LastMessage = ""
+                    search.BeginInvoke(New MethodInvoker(AddressOf search.btnDisplayLAR.PerformClick))
+                Case 7
+                    ' Ended: its status is set, or a message stopped it.
+                    If (search.lblStatus.Text = "" AndAlso LastMessage = "") OrElse ProgramRunner.FindForm("frmProgress") IsNot Nothing Then Return False
+                    log.AppendLine("DISPLAYED " & search.GetDataGridRecordCount & " | " & search.lblStatus.Text)
+                Case 8
                     Return Finish(frame)
             End Select
             Return True
@@ -57,6 +70,7 @@ Public Class PmicTests
         StringAssert.Contains("RSSD OPTION False", log)
         StringAssert.Contains("LAR Code Sheet (PMIC): Loan Type | 1 - Insured Conventional", log)
         StringAssert.Contains("Export of LAR Database completed!", log)
+        StringAssert.Contains("DISPLAYED 9 | Status: Processing Complete", log)
         ' Every state's rows, without the preapproval field (the 9th).
         Dim lines As String() = File.ReadAllLines(Path.Combine(dir, "pmic.txt"))
         Assert.AreEqual(29, lines.Length)
