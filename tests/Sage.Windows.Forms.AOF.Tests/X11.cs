@@ -7,8 +7,8 @@ namespace Sage.Windows.Forms.AOF.Tests
 {
     /// <summary>
     /// What a window manager and a user do on the Xvfb display: give a form the input focus
-    /// (which makes it Form.ActiveForm), press keys and move the pointer; and the message loop
-    /// that lets the program take them in.
+    /// (which makes it Form.ActiveForm), press keys, move the pointer and click; and the message
+    /// loop that lets the program take them in.
     /// </summary>
     public static class X11
     {
@@ -47,6 +47,9 @@ namespace Sage.Windows.Forms.AOF.Tests
         private static extern byte XKeysymToKeycode(IntPtr display, IntPtr keysym);
 
         [DllImport("libX11")]
+        private static extern bool XTranslateCoordinates(IntPtr display, IntPtr source, IntPtr destination, int x, int y, out int destinationX, out int destinationY, out IntPtr child);
+
+        [DllImport("libX11")]
         private static extern int XSendEvent(IntPtr display, IntPtr window, bool propagate, IntPtr eventMask, ref XKeyEvent e);
 
         [DllImport("libX11")]
@@ -82,6 +85,24 @@ namespace Sage.Windows.Forms.AOF.Tests
         public static void MovePointer(Point screen)
         {
             XWarpPointer(Display, IntPtr.Zero, XDefaultRootWindow(Display), 0, 0, 0, 0, screen.X, screen.Y);
+            XSync(Display, false);
+        }
+
+        // Moves the pointer to a point on the screen and clicks the left button on the window
+        // there, a second apart from the last click (a button event has the key event's layout,
+        // the button in place of the keycode).
+        public static void Click(Point screen)
+        {
+            MovePointer(screen);
+            IntPtr root = XDefaultRootWindow(Display), window = root, child;
+            int x, y;
+            while (XTranslateCoordinates(Display, root, window, screen.X, screen.Y, out x, out y, out child) && child != IntPtr.Zero)
+                window = child;
+            for (int type = 4; type <= 5; type++)
+            {
+                XKeyEvent e = new XKeyEvent { type = type, display = Display, window = window, root = root, time = (IntPtr)(_time += type == 4 ? 1000 : 10), x = x, y = y, x_root = screen.X, y_root = screen.Y, state = type == 5 ? 256u : 0u, keycode = 1, same_screen = 1, pad = new byte[100] };
+                XSendEvent(Display, window, true, (IntPtr)(type == 4 ? 4 : 8), ref e);
+            }
             XSync(Display, false);
         }
 

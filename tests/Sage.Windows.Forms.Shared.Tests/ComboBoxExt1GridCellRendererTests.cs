@@ -4,13 +4,15 @@ using NUnit.Framework;
 using Sage.AOF;
 using Sage.Windows.Forms.AOF.Tests;
 using Syncfusion.Windows.Forms.Grid;
+using Syncfusion.Windows.Forms.Tools;
 
 namespace Sage.Windows.Forms.Shared.Tests
 {
 	/// <summary>
 	/// A grid cell of the ComboBoxExt1 cell model is edited in a combo shown over it, listing the
-	/// provider's rows: the chosen row's value is saved to the cell when the edit ends; an exclusive
-	/// list takes no text outside the list, and Escape puts the cell's value back.
+	/// provider's rows: the chosen row's value is saved to the cell when the edit ends; a click on
+	/// the cell's button opens the list where a click activates the cell; an exclusive list takes no
+	/// text outside the list, and Escape puts the cell's value back.
 	/// </summary>
 	[TestFixture]
 	public class ComboBoxExt1GridCellRendererTests
@@ -67,6 +69,29 @@ namespace Sage.Windows.Forms.Shared.Tests
 			Assert.IsTrue(_grid.CurrentCell.EndEdit());
 			Assert.AreEqual("C", _grid.Model[1, 1].CellValue);
 			Assert.IsFalse(combo.Visible);
+		}
+
+		[Test]
+		public void TheCellsButtonOpensTheListOnAnActivatingClickAndAClickedRowBecomesTheValue()
+		{
+			_grid.CurrentCell.MoveTo(1, 1);
+			Rectangle cell = _grid.GetCellDisplayRectangle(0, 0, false);
+			Point button = _grid.PointToScreen(new Point(cell.Right - 5, cell.Y + cell.Height / 2));
+			X11.Click(button);
+			X11.Pump(delegate { return false; }, 1);
+			Assert.IsFalse(_grid.CurrentCell.IsEditing, "one click is no activating click by default");
+
+			_grid.Model.Options.ActivateCurrentCellBehavior = GridCellActivateAction.ClickOnCell;
+			X11.Click(button);
+			ComboBoxExt1 combo = (ComboBoxExt1)_grid.CurrentCell.Renderer.Control;
+			Assert.IsTrue(X11.Pump(delegate { return combo.PopupContainer.IsShowing(); }));
+			GridControl list = ((GridListControl)combo.ListControl).Grid;
+			Rectangle row = list.GetCellDisplayRectangle(0, 0, false);
+			X11.Click(list.PointToScreen(new Point(row.X + 5, row.Y + row.Height / 2)));
+			X11.Pump(delegate { return !combo.PopupContainer.IsShowing(); });
+			Assert.AreEqual("A", combo.Text);
+			Assert.IsTrue(_grid.CurrentCell.EndEdit());
+			Assert.AreEqual("A", _grid.Model[1, 1].CellValue);
 		}
 
 		[Test]

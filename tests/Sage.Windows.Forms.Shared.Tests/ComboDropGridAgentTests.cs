@@ -3,17 +3,19 @@ using System.Collections;
 using System.Collections.Specialized;
 using System.ComponentModel;
 using System.Data;
+using System.Drawing;
 using System.Windows.Forms;
 using NUnit.Framework;
 using Sage.AOF;
+using Sage.Windows.Forms.AOF.Tests;
 using Syncfusion.Windows.Forms.Grid;
 
 namespace Sage.Windows.Forms.Shared.Tests
 {
 	/// <summary>
 	/// The combo drop grid agent gives a combo a grid list of its provider's rows, sorted by the
-	/// first column, with the provider's headings, and keeps the combo's value when the provider
-	/// requeries.
+	/// first column, with the provider's headings, sorts it again by a clicked heading, and keeps
+	/// the combo's value when the provider requeries.
 	/// </summary>
 	[TestFixture]
 	public class ComboDropGridAgentTests
@@ -71,6 +73,28 @@ namespace Sage.Windows.Forms.Shared.Tests
 			Assert.AreEqual("0", gridList.Grid[1, 1].Text);
 			Assert.AreEqual("B", combo.Text);
 			Assert.AreEqual("B", combo.SelectedValue);
+			form.Dispose();
+		}
+
+		[Test]
+		public void AClickOnTheSortedHeadingTurnsTheOrder()
+		{
+			Form form = new Form();
+			ComboBoxExt1 combo = new ComboBoxExt1();
+			form.Controls.Add(combo);
+			form.Show();
+			ComboDropGridAgent agent = new ComboDropGridAgent();
+			agent.SetDataProvider(combo, new JobsProvider());
+			agent.Activate(new WorkingSet());
+			GridControl list = ((GridListControl)combo.ListControl).Grid;
+			combo.DroppedDown = true;
+			X11.Pump(delegate { return combo.PopupContainer.IsShowing(); });
+			Rectangle heading = list.GetCellDisplayRectangle(0, -1, false);
+			X11.Click(list.PointToScreen(new Point(heading.X + 10, heading.Y + heading.Height / 2)));
+			X11.Pump(delegate { return list[1, 1].Text == "C"; });
+			Assert.AreEqual(new string[] { "C", "B", "A" }, new string[] { list[1, 1].Text, list[2, 1].Text, list[3, 1].Text });
+			Assert.IsTrue(combo.PopupContainer.IsShowing());
+			combo.PopupContainer.HidePopup(Syncfusion.Windows.Forms.PopupCloseType.Canceled);
 			form.Dispose();
 		}
 	}

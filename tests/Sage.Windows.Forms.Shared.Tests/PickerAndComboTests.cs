@@ -1,12 +1,14 @@
 using System;
 using System.Windows.Forms;
 using NUnit.Framework;
+using Sage.Windows.Forms.AOF.Tests;
 
 namespace Sage.Windows.Forms.Shared.Tests
 {
 	/// <summary>
 	/// The date picker allows an empty date, shown as a space, and shows dates short; the combo
-	/// swallows typing once its text is at MaxLength and finds items from the top of the list.
+	/// shows typed text, swallows typing once its text is at MaxLength and finds items from the top
+	/// of the list.
 	/// </summary>
 	[TestFixture]
 	public class PickerAndComboTests
@@ -36,6 +38,23 @@ namespace Sage.Windows.Forms.Shared.Tests
 			Assert.AreEqual(new DateTime(2024, 3, 9).ToShortDateString(), picker.Text);
 			picker.IsNullDate = true;
 			Assert.AreEqual(" ", picker.Text);
+			form.Dispose();
+		}
+
+		[Test]
+		public void ComboShowsTypedText()
+		{
+			Form form = new Form();
+			ComboBoxAdv1 combo = new ComboBoxAdv1();
+			combo.Items.AddRange(new object[] { "Cladding", "Electrical" });
+			form.Controls.Add(combo);
+			form.Show();
+			X11.Activate(form);
+			combo.Focus();
+			X11.Pump(delegate { return combo.ContainsFocus; });
+			X11.Type(form, "Elec");
+			X11.Pump(delegate { return combo.Text == "Elec"; });
+			Assert.AreEqual("Elec", combo.Text);
 			form.Dispose();
 		}
 

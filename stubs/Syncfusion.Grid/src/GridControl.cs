@@ -1,7 +1,7 @@
 // Stand-in for Syncfusion.Windows.Forms.Grid.GridControl and GridListControl (Syncfusion.Grid): an
 // unbound grid whose model keeps the cells (RowCount, ColCount, Model[row, col]), shown by a
 // DataGridView in virtual mode; and a list of a data source's items shown in such a grid, one
-// column per field, with a selected item.
+// column per field (no row headers), with a selected item.
 using System;
 using System.Collections;
 using System.ComponentModel;
@@ -93,7 +93,7 @@ namespace Syncfusion.Windows.Forms.Grid
 
         public GridListControl()
         {
-            Grid = new GridControl { Dock = DockStyle.Fill, ReadOnly = true, ListBoxMode = true };
+            Grid = new GridControl { Dock = DockStyle.Fill, ReadOnly = true, ListBoxMode = true, RowHeadersVisible = false };
             Grid.AllowSelection = GridSelectionFlags.Row;
             Controls.Add(Grid);
         }

@@ -29,7 +29,9 @@ namespace Syncfusion.Windows.Forms.Grid
         private GridResizeCellsBehavior _resizeRowsBehavior = GridResizeCellsBehavior.ResizeSingle;
         private int _minResizeColSize = 5;
         private bool _movingCurrentCell;
+        private bool _clicking;
         private readonly Dictionary<GridCellModelBase, GridCellRendererBase> _renderers = new Dictionary<GridCellModelBase, GridCellRendererBase>();
+        private readonly HashSet<GridCellModelBase> _building = new HashSet<GridCellModelBase>();
         private GridCellRendererBase _editingRenderer;
         private Control _editingControl;
         private object _editOldValue;
@@ -235,7 +237,12 @@ namespace Syncfusion.Windows.Forms.Grid
             GridCellRendererBase renderer;
             if (!_renderers.TryGetValue(cellModel, out renderer))
             {
+                // A renderer that paints the grid while it is built (showing its control) finds
+                // none yet: that paint draws the model's cells as the DataGridView does.
+                if (!_building.Add(cellModel))
+                    return null;
                 renderer = cellModel.CreateRenderer(this);
+                _building.Remove(cellModel);
                 _renderers[cellModel] = renderer;
             }
             // A renderer set up for the current cell stays there.
@@ -642,6 +649,18 @@ namespace Syncfusion.Windows.Forms.Grid
         protected override void OnCellMouseClick(DataGridViewCellMouseEventArgs e)
         {
             base.OnCellMouseClick(e);
+            RaiseCellClick(e);
+        }
+
+        // Mono raises ColumnHeaderMouseClick, not CellMouseClick, for a click on a column header.
+        protected override void OnColumnHeaderMouseClick(DataGridViewCellMouseEventArgs e)
+        {
+            base.OnColumnHeaderMouseClick(e);
+            RaiseCellClick(e);
+        }
+
+        private void RaiseCellClick(DataGridViewCellMouseEventArgs e)
+        {
             var args = new GridCellClickEventArgs(e.RowIndex + 1, e.ColumnIndex >= 0 ? GridColumnOf(e.ColumnIndex) : 0, new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta));
             CellClick?.Invoke(this, args);
             ClickHosted(e, args, false);
@@ -659,16 +678,16 @@ namespace Syncfusion.Windows.Forms.Grid
                 SortByHeader(args.ColIndex);
         }
 
-        // A click on a cell whose renderer hosts a control goes to the renderer (at the point in
-        // the grid's client coordinates).
+        // A click on a cell whose renderer hosts a control goes to the renderer (at the pointer, in
+        // the grid's client coordinates: Mono gives a double click the cell's corner).
         private void ClickHosted(DataGridViewCellMouseEventArgs e, GridCellClickEventArgs args, bool twice)
         {
             if (e.RowIndex < 0 || e.ColumnIndex < 0)
                 return;
             GridCellRendererBase renderer = GetCellRenderer(args.RowIndex, args.ColIndex);
-            Rectangle cell = GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, false);
+            Point pointer = PointToClient(MousePosition);
             if (renderer.HostsControl)
-                renderer.RaiseClick(args.RowIndex, args.ColIndex, new MouseEventArgs(e.Button, e.Clicks, cell.X + e.X, cell.Y + e.Y, e.Delta), twice);
+                renderer.RaiseClick(args.RowIndex, args.ColIndex, new MouseEventArgs(e.Button, e.Clicks, pointer.X, pointer.Y, e.Delta), twice);
         }
 
         // Sorts the rows by a header click; the data-bound grid sorts its list.
@@ -762,8 +781,11 @@ namespace Syncfusion.Windows.Forms.Grid
             // A renderer hosting its own control edits the cell itself.
             if (GetCellRenderer(row, col).HostsControl)
             {
+                // A click begins it only as the renderer's OnClick decides (by the
+                // ActivateCurrentCellBehavior), not as the DataGridView's click on its current cell.
                 e.Cancel = true;
-                CurrentCell.BeginEdit();
+                if (!_clicking)
+                    CurrentCell.BeginEdit();
             }
             else if (!MayEdit(row, col))
                 e.Cancel = true;
@@ -1018,7 +1040,9 @@ namespace Syncfusion.Windows.Forms.Grid
                 return false;
             if (rowIndex != CurrentCellAddress.Y && CurrentCellAddress.Y >= 0 && rowIndex >= 0 && rowIndex < CurrentCellAddress.Y)
                 OnLeavingRow(CurrentCellAddress.Y + 1);
+            _clicking = throughMouseClick;
             bool moved = base.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick);
+            _clicking = false;
             if (moved)
             {
                 CurrentCell.ClearPosition();

@@ -2,7 +2,8 @@
 // ComboBoxBaseDataBound (Syncfusion.Tools): combo boxes. ComboBoxBase is a Windows Forms ComboBox
 // (it is its own ListControl) that may show another control (PopupControl, such as a
 // GridListControl) as its drop-down, may be read-only, and cuts its selected text; ComboDropDown has the text box's MaxLength and TextAlign;
-// ComboBoxBaseDataBound lists a data source's items; ComboBoxAdv finds items by typed text.
+// ComboBoxBaseDataBound lists a data source's items; ComboBoxAdv finds items by typed text and
+// takes up to 32767 typed characters.
 // PopupControlContainer is the drop-down window.
 using System.Windows.Forms;
 
@@ -187,9 +188,14 @@ namespace Syncfusion.Windows.Forms.Tools
             Close();
         }
 
+        // Mono gives a shown drop-down all the keys until it is dismissed, not only closed: closed,
+        // it lets them go.
+        private static readonly System.Reflection.PropertyInfo KeyboardActive = typeof(ToolStrip).GetProperty("KeyboardActive", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic);
+
         protected override void OnClosed(ToolStripDropDownClosedEventArgs e)
         {
             base.OnClosed(e);
+            KeyboardActive?.SetValue(this, false, null);
             CloseUp?.Invoke(this, new PopupClosedEventArgs(_closeType));
         }
     }
@@ -213,6 +219,12 @@ namespace Syncfusion.Windows.Forms.Tools
     // A combo of its own items whose typed text selects the first item starting with it.
     public class ComboBoxAdv : ComboBoxBase
     {
+        // Typed text may be as long as its edit box takes by default.
+        public ComboBoxAdv()
+        {
+            MaxLength = 32767;
+        }
+
         protected override void OnTextChanged(System.EventArgs e)
         {
             base.OnTextChanged(e);
