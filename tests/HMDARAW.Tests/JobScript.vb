@@ -56,7 +56,7 @@ Public MustInherit Class JobScript
             End If
         Next
         _done = True
-        frame.BeginInvoke(New MethodInvoker(AddressOf frame.Close))
+        ProgramRunner.CloseFrame(frame)
         Return True
     End Function
 

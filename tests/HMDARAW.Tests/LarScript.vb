@@ -38,7 +38,7 @@ Public MustInherit Class LarScript
     ''' <summary>Closes the frame, which ends Main.</summary>
     Protected Function Finish() As Boolean
         _done = True
-        Frame.BeginInvoke(New MethodInvoker(AddressOf Frame.Close))
+        ProgramRunner.CloseFrame(Frame)
         Return True
     End Function
 

@@ -91,6 +91,28 @@ Public Class ProgramRunner
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Closes the frame, which ends Main, from the program's message loop, not from within an
+    ''' Application.DoEvents of the program (Mono's DoEvents would take the quit message, and Main
+    ''' would run on).
+    ''' </summary>
+    Public Shared Sub CloseFrame(ByVal frame As Form)
+        Dim later As New Timer With {.Interval = 50}
+        AddHandler later.Tick, Sub()
+                                   If InDoEvents() Then Return
+                                   later.Dispose()
+                                   frame.Close()
+                               End Sub
+        later.Start()
+    End Sub
+
+    ''' <summary>True when the innermost message loop is an Application.DoEvents inside the program's loop.</summary>
+    Private Shared Function InDoEvents() As Boolean
+        Dim names As String() = (From f In New StackTrace().GetFrames Select f.GetMethod.Name).ToArray
+        Dim doEvents As Integer = Array.IndexOf(names, "DoEvents")
+        Return doEvents >= 0 AndAlso doEvents < Array.IndexOf(names, "RunLoop")
+    End Function
+
     ''' <summary>The first open form whose type name is given, or Nothing.</summary>
     Public Shared Function FindForm(ByVal typeName As String) As Form
         For Each f As Form In Application.OpenForms

@@ -26,7 +26,7 @@ Public Class StartTests
                 log.AppendLine("CHILD " & (search.MdiParent Is frame AndAlso search.Visible).ToString)
                 log.AppendLine("COUNT " & search.lblTotalCount.Text)
                 log.AppendLine("ROWS " & search.LarRowCollection.Count)
-                frame.BeginInvoke(New MethodInvoker(AddressOf frame.Close))
+                ProgramRunner.CloseFrame(frame)
             End If
         End Sub
     End Class
