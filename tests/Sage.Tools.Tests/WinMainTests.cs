@@ -17,22 +17,38 @@ namespace Sage.Tools.Tests
     public class WinMainTests
     {
         private string _systemDirectory;
+        private object _systemDirectoryBefore;
+        private byte[] _manifestBefore;
 
+        // The user's System Directory and product manifest are put back after each test.
         [SetUp]
         public void SetUp()
         {
             _systemDirectory = Path.Combine(Path.GetTempPath(), "SageToolsTest" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(_systemDirectory, "WinInst"));
+            _manifestBefore = File.Exists(ProductManifest.GetFileName()) ? File.ReadAllBytes(ProductManifest.GetFileName()) : null;
             using (RegistryKey key = Registry.LocalMachine.CreateSubKey(@"Software\Solvinor\General"))
+            {
+                _systemDirectoryBefore = key.GetValue("System Directory");
                 key.SetValue("System Directory", _systemDirectory);
+            }
         }
 
         [TearDown]
         public void TearDown()
         {
-            Registry.LocalMachine.DeleteSubKeyTree(@"Software\Solvinor");
+            using (RegistryKey key = Registry.LocalMachine.CreateSubKey(@"Software\Solvinor\General"))
+            {
+                if (_systemDirectoryBefore == null)
+                    key.DeleteValue("System Directory", false);
+                else
+                    key.SetValue("System Directory", _systemDirectoryBefore);
+            }
             Directory.Delete(_systemDirectory, true);
-            File.Delete(ProductManifest.GetFileName());
+            if (_manifestBefore == null)
+                File.Delete(ProductManifest.GetFileName());
+            else
+                File.WriteAllBytes(ProductManifest.GetFileName(), _manifestBefore);
         }
 
         private void WriteActivation()

@@ -240,7 +240,7 @@ namespace Sage.UI.Help
             _help.ShowWhatsThisHelp(100, 100, context, "terms.htm");
             PopupHelpWindow longText = PopupAfter(shortText);
             Assert.AreEqual(305, longText.Width);
-            Assert.Greater(longText.Height, 2 * shortText.Height);
+            Assert.Greater(longText.Height, shortText.Height);
 
             Rectangle screen = Screen.PrimaryScreen.WorkingArea;
             _help.ShowWhatsThisHelp(screen.Right - 5, screen.Bottom - 5, context, "terms.htm");

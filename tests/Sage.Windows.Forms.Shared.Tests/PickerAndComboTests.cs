@@ -6,7 +6,8 @@ using Sage.Windows.Forms.AOF.Tests;
 namespace Sage.Windows.Forms.Shared.Tests
 {
 	/// <summary>
-	/// The date picker allows an empty date, shown as a space, and shows dates short; the combo
+	/// The date picker empties on Delete, shown as a space, a digit typed next gives it a date
+	/// again, and it shows dates short; the combo
 	/// shows typed text, swallows typing once its text is at MaxLength and finds items from the top
 	/// of the list.
 	/// </summary>
@@ -36,8 +37,15 @@ namespace Sage.Windows.Forms.Shared.Tests
 			form.Show();
 			picker.Value = new DateTime(2024, 3, 9);
 			Assert.AreEqual(new DateTime(2024, 3, 9).ToShortDateString(), picker.Text);
-			picker.IsNullDate = true;
+			X11.Activate(form);
+			picker.Focus();
+			X11.Pump(delegate { return picker.Focused; });
+			X11.Press(form, Keys.Delete);
+			X11.Pump(delegate { return picker.IsNullDate; });
 			Assert.AreEqual(" ", picker.Text);
+			X11.Type(form, "5");
+			X11.Pump(delegate { return !picker.IsNullDate; });
+			Assert.IsFalse(picker.IsNullDate);
 			form.Dispose();
 		}
 

@@ -71,10 +71,15 @@ namespace Syncfusion.Windows.Forms.Grid
                 return;
             }
             // A header shows its view style (PrepareViewStyleInfo may change its text and cell
-            // type), drawn by its cell type's renderer over the painted header.
+            // type), drawn by its cell type's renderer over the painted header; a changed text is
+            // painted again (this paint has the old one).
             int col = GridColumnOf(e.ColumnIndex);
             GridStyleInfo style = GetViewStyle(0, col);
-            Columns[e.ColumnIndex].HeaderText = style.Text;
+            if (Columns[e.ColumnIndex].HeaderText != style.Text)
+            {
+                Columns[e.ColumnIndex].HeaderText = style.Text;
+                InvalidateCell(e.ColumnIndex, -1);
+            }
             base.OnCellPainting(e);
             if (!e.Handled)
                 e.Paint(e.ClipBounds, e.PaintParts);

@@ -121,16 +121,14 @@ namespace Syncfusion.Windows.Forms.Tools
             base.OnValueChanged(eventargs);
         }
 
+        // Mono makes the picker's window anew when its format changes; a focused picker keeps the focus.
         private void ShowFormat()
         {
-            if (_isNullDate)
-            {
-                base.Format = DateTimePickerFormat.Custom;
-                base.CustomFormat = "'" + NullString.Replace("'", "''") + "'";
-                return;
-            }
-            base.Format = _format;
-            base.CustomFormat = _customFormat;
+            bool focused = Focused;
+            base.Format = _isNullDate ? DateTimePickerFormat.Custom : _format;
+            base.CustomFormat = _isNullDate ? "'" + NullString.Replace("'", "''") + "'" : _customFormat;
+            if (focused && !Focused)
+                Focus();
         }
     }
 
