@@ -108,8 +108,14 @@ namespace Sage.Windows.Forms.Shared.Tests
 			X11.Activate(_form);
 			combo.Focus();
 			X11.Pump(delegate { return combo.ContainsFocus; });
+			bool escapeTyped = false;
+			combo.KeyPress += delegate(object sender, KeyPressEventArgs e) { escapeTyped |= e.KeyChar == (char)Keys.Escape; };
 			X11.Press(_form, Keys.Escape);
 			X11.Pump(delegate { return !_grid.CurrentCell.IsEditing; });
+			// Mono turns Escape into a key press only through an X input method, which it leaves out at
+			// random ("Could not set X locale modifiers": it takes XSetLocaleModifiers' pointer as a bool).
+			if (!escapeTyped)
+				Assert.Inconclusive("Mono gave no key press for Escape: no X input method in this process");
 			Assert.IsFalse(_grid.CurrentCell.IsEditing);
 			Assert.AreEqual("B", _grid.Model[1, 1].CellValue);
 			Assert.AreEqual("B", combo.SelectedValue);
