@@ -30,15 +30,20 @@ namespace Sage.LiveCode.CodeSpace
 			double sum = 0.0;
             if (dataTable.Rows.Count != 0)
             {
+                int count = 0;
                 foreach (DataRow row in dataTable.Rows)
                 {
-                    // DBNull cannot be converted to double, so a null value makes this throw.
+                    // DBNull cannot be converted to double, so null values are skipped.
+                    if (row.IsNull(fieldName))
+                        continue;
                     double d = (double)Convert.ChangeType(row[fieldName], typeof(double));
                     sum += d;
+                    count++;
                 }
-                // The mean divides by every row in the table. For values 2, 4 and 9 it is 15 / 3 =
+                // The mean divides by the rows that hold a value. For values 2, 4 and 9 it is 15 / 3 =
                 // 5.
-                sum = sum / dataTable.Rows.Count;
+                if (count != 0)
+                    sum = sum / count;
             }
 			UpdateDataSetWithValue(dataSet, "AVG_RESULTS", typeof(double), sum);
 		}
@@ -67,6 +72,8 @@ namespace Sage.LiveCode.CodeSpace
 			double sum = 0.0;
 			foreach(DataRow row in dataTable.Rows)
 			{
+				if(row.IsNull(fieldName))
+					continue;
 				double d = (double)Convert.ChangeType(row[fieldName], typeof(double));
 				sum +=d;
 			}
@@ -163,9 +170,10 @@ namespace Sage.LiveCode.CodeSpace
 		private static bool IsNumberType(Type t)
 		{
 			bool isnumber = false ;
-			// Decimal is not listed, so AVG and SUM return 0 for decimal columns. Char is counted
+			// Char is counted
 			// as a number.
 			if(t == typeof(double)
+                || t == typeof(decimal)
                 || t == typeof(uint)
                 || t == typeof(int)
                 || t == typeof(ushort)
