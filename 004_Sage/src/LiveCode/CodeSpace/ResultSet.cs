@@ -106,15 +106,20 @@ namespace Sage.LiveCode.CodeSpace
 
 			if (table.Rows.Count != 0)
 			{
+				int count = 0;
 				foreach (DataRow row in table.Rows)
 				{
+					if (row.IsNull(fieldName))
+						continue;
 					double val = (double)Convert.ChangeType(row[fieldName], typeof(double));
 					sum += val;
+					count++;
 				}
-				// This divides by the row count only when there are rows, so an empty table
+				// This divides by the count of non-null values only when there is one, so an empty table
 				// averages to 0 rather than dividing by zero. For values 2, 4 and 9 the sum is 15
 				// and the average is 15 / 3 = 5.
-				sum /= table.Rows.Count;
+				if (count != 0)
+					sum /= count;
 			}
 			
 			UpdateDataSetWithValue(dataSet, "AVG_RESULTS", typeof(double), sum);
@@ -147,6 +152,8 @@ namespace Sage.LiveCode.CodeSpace
 
 			foreach (DataRow row in table.Rows)
 			{
+				if (row.IsNull(fieldName))
+					continue;
 				double val = (double)Convert.ChangeType(row[fieldName], typeof(double));
 				sum += val;
 			}
@@ -195,7 +202,8 @@ namespace Sage.LiveCode.CodeSpace
 
 			foreach (DataRow row in table.Rows)
 			{
-				arr.Add(row[selectField]);
+				if (!row.IsNull(selectField))
+					arr.Add(row[selectField]);
 			}
 
 
@@ -232,7 +240,8 @@ namespace Sage.LiveCode.CodeSpace
 
 			foreach (DataRow row in table.Rows)
 			{
-				arr.Add(row[selectField]);
+				if (!row.IsNull(selectField))
+					arr.Add(row[selectField]);
 			}
 
 
@@ -270,7 +279,8 @@ namespace Sage.LiveCode.CodeSpace
 				t == typeof(long) ||
 				t == typeof(float) ||
 				t == typeof(byte) ||
-				t == typeof(char) )
+				t == typeof(decimal) ||
+				t == typeof(sbyte) )
 				isNumberType = true;
 
 			return isNumberType;
