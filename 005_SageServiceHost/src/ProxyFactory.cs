@@ -38,6 +38,11 @@ namespace Sage.ServiceHost
 		private static System.Collections.Hashtable _clientProxies;
 
 		/// <summary>
+		/// <see cref="Object"/>.  Guards initialization, cleanup and the shared tables.
+		/// </summary>
+		private static readonly object _syncRoot = new object();
+
+		/// <summary>
 		/// Default private constructor.
 		/// </summary>
 		private ProxyFactory()
@@ -49,23 +54,26 @@ namespace Sage.ServiceHost
 		/// </summary>
 		public static void Cleanup()
 		{
-			// Does nothing unless initialized, so repeated calls are harmless until
-			// InternalCreateInstance initializes again.
-			if (_initialized)
+			lock (_syncRoot)
 			{
-				// Cleared first, so the next InternalCreateInstance rebuilds the registry and
-				// registers the pipe channels again.
-				_initialized = false;
+				// Does nothing unless initialized, so repeated calls are harmless until
+				// InternalCreateInstance initializes again.
+				if (_initialized)
+				{
+					// Cleared first, so the next InternalCreateInstance rebuilds the registry and
+					// registers the pipe channels again.
+					_initialized = false;
 
-				ChannelRegistrar.UnregisterPipe();
+					ChannelRegistrar.UnregisterPipe();
 
-				// Dropping cached proxies discards their lazily created channels; new ones are
-				// built after reinitialization.
-				_clientProxies.Clear();
-				_clientProxies = null;
+					// Dropping cached proxies discards their lazily created channels; new ones are
+					// built after reinitialization.
+					_clientProxies.Clear();
+					_clientProxies = null;
 
-				_typeRegistry.Clear();
-				_typeRegistry = null;
+					_typeRegistry.Clear();
+					_typeRegistry = null;
+				}
 			}
 		}
 
@@ -159,54 +167,57 @@ namespace Sage.ServiceHost
 		{
 			ArgumentValidator.ValidateNonEmptyString(key, "key", "Sage.ServiceHost.ProxyFactory");
 
-			// Runs on first use and again after Cleanup.
-			if (!_initialized)
+			lock (_syncRoot)
 			{
-				// Standard type registry.
-				PopulateTypeRegistry();
+				// Runs on first use and again after Cleanup.
+				if (!_initialized)
+				{
+					// Standard type registry.
+					PopulateTypeRegistry();
 
-				// Proxy server registration.
-				ChannelRegistrar remotingClient = new ChannelRegistrar();
-				remotingClient.RegisterClient(ChannelType.Pipe);
+					// Proxy server registration.
+					ChannelRegistrar remotingClient = new ChannelRegistrar();
+					remotingClient.RegisterClient(ChannelType.Pipe);
 
-				ListDictionary channelProperties = new ListDictionary();
-				// Channel name and pipe name are both the per-process name, so server pipes in
-				// different processes do not collide.
-				channelProperties.Add("name", Config.ProxyServerPipeName);
-				channelProperties.Add("pipe", Config.ProxyServerPipeName);
+					ListDictionary channelProperties = new ListDictionary();
+					// Channel name and pipe name are both the per-process name, so server pipes in
+					// different processes do not collide.
+					channelProperties.Add("name", Config.ProxyServerPipeName);
+					channelProperties.Add("pipe", Config.ProxyServerPipeName);
 
-				ChannelRegistrar remotingServer = new ChannelRegistrar();
-				remotingServer.RegisterServer(ChannelType.Pipe, channelProperties);
+					ChannelRegistrar remotingServer = new ChannelRegistrar();
+					remotingServer.RegisterServer(ChannelType.Pipe, channelProperties);
 
-				// Set only after every registration has succeeded; if one throws, the next call
-				// starts over from PopulateTypeRegistry.
-				_initialized = true;
+					// Set only after every registration has succeeded; if one throws, the next call
+					// starts over from PopulateTypeRegistry.
+					_initialized = true;
+				}
+
+				// Verify the key is configured.
+				if (!_typeRegistry.ContainsKey(key))
+				{
+					// Unknown keys are traced and rejected before any service check is made.
+					string errorMessage = string.Format(CultureInfo.InvariantCulture, "Type not registered with specified key:  '{0}'", key);
+					ErrorTrace.WriteLine(null, errorMessage);
+					throw new ArgumentException(errorMessage, "key");
+				}
+
+				TypeRegistryEntry typeRegistryEntry = (TypeRegistryEntry)_typeRegistry[key];
+
+				// Verify the key is not a private type.
+				if (!allowNonPublic && !typeRegistryEntry.IsPublic)
+				{
+					string errorMessage = string.Format(CultureInfo.InvariantCulture, "Type specified by key '{0}' is not public.", key);
+					ErrorTrace.WriteLine(null, errorMessage);
+					throw new ArgumentException(errorMessage, "key");
+				}
+
+				// Runs on every creation, not only the first: each time the service is checked,
+				// started or resumed if needed, and the ready event awaited.
+				VerifyWorkstationRunning(true);
+
+				return typeRegistryEntry.CreateInstance();
 			}
-
-			// Verify the key is configured.
-			if (!_typeRegistry.ContainsKey(key))
-			{
-				// Unknown keys are traced and rejected before any service check is made.
-				string errorMessage = string.Format(CultureInfo.InvariantCulture, "Type not registered with specified key:  '{0}'", key);
-				ErrorTrace.WriteLine(null, errorMessage);
-				throw new ArgumentException(errorMessage, "key");
-			}
-
-			TypeRegistryEntry typeRegistryEntry = (TypeRegistryEntry)_typeRegistry[key];
-
-			// Verify the key is not a private type.
-			if (!allowNonPublic && !typeRegistryEntry.IsPublic)
-			{
-				string errorMessage = string.Format(CultureInfo.InvariantCulture, "Type specified by key '{0}' is not public.", key);
-				ErrorTrace.WriteLine(null, errorMessage);
-				throw new ArgumentException(errorMessage, "key");
-			}
-
-			// Runs on every creation, not only the first: each time the service is checked,
-			// started or resumed if needed, and the ready event awaited.
-			VerifyWorkstationRunning(true);
-
-			return typeRegistryEntry.CreateInstance();
 		}
 
 		/// <summary>
