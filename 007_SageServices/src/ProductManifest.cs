@@ -208,9 +208,16 @@ namespace Sage.Services
 
                 xmlReader = new XmlTextReader(reader);
                 xmlReader.XmlResolver = null;
-                Object o = serializer.Deserialize(xmlReader);
-                if (o != null && o is ProductManifest)
-                    productManifest = (ProductManifest)o;
+                try
+                {
+                    Object o = serializer.Deserialize(xmlReader);
+                    if (o != null && o is ProductManifest)
+                        productManifest = (ProductManifest)o;
+                }
+                catch (InvalidOperationException)
+                {
+                    productManifest = null;
+                }
 
                 if (xmlReader != null)
                     xmlReader.Close();
@@ -255,10 +262,13 @@ namespace Sage.Services
             else if (e.ChangeType ==  WatcherChangeTypes.Changed)
             {
                 ProductManifest newpm = Load();
-                // Load returns null if the file vanished, so Copy and Dispose here would throw on
-                // the watcher thread in that case.
-                Copy(newpm);
-                newpm.Dispose();
+                // Load returns null if the file vanished, so Copy and Dispose are skipped in that
+                // case.
+                if (newpm != null)
+                {
+                    Copy(newpm);
+                    newpm.Dispose();
+                }
             }
         }
         #endregion
