@@ -32,8 +32,8 @@ namespace Sage.Services
         #region private methods
         /// <summary>
         /// With no unique properties every pair compares equal, so only the first Add succeeds. A
-        /// null property value on the new item throws NullReferenceException, and a missing
-        /// property name throws as well.
+        /// null property value compares equal only to another null, and a missing
+        /// property name throws.
         /// </summary>
         private bool Compare(Object one, Object two)
         {
@@ -42,7 +42,7 @@ namespace Sage.Services
             {
                 Object objone = one.GetType().GetProperty(prop).GetValue(one, null);
                 Object objtwo = two.GetType().GetProperty(prop).GetValue(two, null);
-                if (!objone.Equals(objtwo))
+                if (!Object.Equals(objone, objtwo))
                     returnValue = false;
             }
             return returnValue;
