@@ -252,7 +252,7 @@ namespace Sage.AOF
 						// The property selection matches SerializeAgentProperties, so the same
 						// culture-formatted strings read back. A value that does not convert
 						// throws.
-						propInfo.SetValue( agent, Convert.ChangeType( valueToSet, propInfo.PropertyType, Thread.CurrentThread.CurrentCulture ), null );
+						propInfo.SetValue( agent, propInfo.PropertyType.IsEnum ? Enum.Parse( propInfo.PropertyType, valueToSet ) : Convert.ChangeType( valueToSet, propInfo.PropertyType, Thread.CurrentThread.CurrentCulture ), null );
 					}
 				}
 			}
