@@ -76,7 +76,15 @@ public class SortableDataView :
         _sortProperty = null;
         _listSortDirection = direction;
         _sorted = true;
-        Sort();
+        try
+        {
+            Sort();
+        }
+        catch
+        {
+            RemoveSort();
+            throw;
+        }
     }
 
     public void SetComparer(string columnName, IComparer comparer)
@@ -186,7 +194,15 @@ public class SortableDataView :
         // Sorting is done by column name, so the descriptor's Name has to match a table column.
         _sortColumn = property.Name;
         _listSortDirection = direction;
-        Sort();
+        try
+        {
+            Sort();
+        }
+        catch
+        {
+            RemoveSort();
+            throw;
+        }
     }
 
     public PropertyDescriptor SortProperty
