@@ -125,7 +125,10 @@ namespace Sage.AOF
 			// other scope, because the duplicate check looks only at the scope being inserted
 			// into.
 			Hashtable list = (scope == WorkingSetScope.AppDomain) ? _AppDomainValues : _localValues;
-			list.Add(key, newValue);
+			lock(_AppDomainValues)
+			{
+				list.Add(key, newValue);
+			}
 		}
 
         /// <summary>
@@ -417,7 +420,9 @@ namespace Sage.AOF
 
             MakeSureTheValueIsNotATrasparentProxy(newValue);
 
-            // The write below modifies the AppDomain table without taking its lock.
+            // The lookup and the write below hold the AppDomain table's lock.
+            lock(_AppDomainValues)
+            {
             if (list == null)
 			{
 				list = GetListWithKey(key);
@@ -443,6 +448,7 @@ namespace Sage.AOF
             list[key] = newValue;
 
             return oldValue;
+            }
         }
 
 		/// <summary>
@@ -458,6 +464,8 @@ namespace Sage.AOF
 
             // A null list means the key is removed from whichever scope holds it, with Local
             // searched first.
+            lock(_AppDomainValues)
+            {
             if (list == null)
 			{
 				list = GetListWithKey(key);
@@ -480,6 +488,7 @@ namespace Sage.AOF
 			Object oldValue = list[key];
 			list.Remove(key);
 			return oldValue;
+            }
 		}
 
 		/// <summary>
