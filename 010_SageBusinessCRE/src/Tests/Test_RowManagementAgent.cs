@@ -27,9 +27,14 @@ namespace Sage.Business.CRE.Tests
 			}
 			catch (System.Exception e)
 			{
-				// An exception without an inner exception is not rethrown. One with an inner
+				// The "NO" marker is rethrown; any other exception without an inner exception is
+				// not. One with an inner
 				// exception passes only if that is a DataException with the message "Table Not
 				// Found".
+				if(e.Message == "NO")
+				{
+					throw e;
+				}
 				if(e.InnerException != null)
 				{
 					if(e.InnerException.GetType() != typeof(System.Data.DataException) ||
