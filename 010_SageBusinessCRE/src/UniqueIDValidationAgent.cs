@@ -265,6 +265,10 @@ namespace Sage.Business.CRE
 			}
 			else
 			{
+				// The database takes no IS NULL, so an empty value is compared with the type's
+				// default, as an empty string is with ''.
+				if (value == DBNull.Value || value == null)
+					value = Activator.CreateInstance(currentRow.Table.Columns[keySeg].DataType);
 				whereClause = string.Format(nonStringFormat, keySeg, value);
 			}
 			return whereClause;
