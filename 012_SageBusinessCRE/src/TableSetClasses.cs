@@ -129,9 +129,9 @@ namespace Sage.Business.CRE
                 isPrenamed   = (bool)dictionaryRow["PRENAMED_ONLY"];
                 askName      = (bool)dictionaryRow["NAMED_ONLY"];
 
-                // The location setting overrides NAMED_ONLY only when names are not fixed in
-                // advance or naming is requested.
-                if (!isPrenamed || askName)
+                // The location setting decides naming only when names are neither fixed in
+                // advance nor already required by NAMED_ONLY.
+                if (!isPrenamed && !askName)
                 {
                     DataTable locationTable = accountingDb.GetDataTable(string.Format(LocationQuery, QuoteLiteral(dictionary)));
                     if (locationTable.Rows.Count == 1)
