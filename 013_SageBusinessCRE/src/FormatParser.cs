@@ -167,9 +167,9 @@ namespace Sage.Business.CRE
             
                 if (tempString.Length > 1)
                 {
-                    // Replace rewrites every occurrence of the same token, not just this one. The
+                    // Only this occurrence of the token is bracketed. The
                     // following Remove then deletes the '%' just after the inserted '['.
-                    text = text.Replace(tempString, String.Format("[{0}]", tempString));
+                    text = text.Remove(firstPercent, tempString.Length).Insert(firstPercent, String.Format("[{0}]", tempString));
                     //remove the %
                     text = text.Remove(firstPercent+1, 1);
                 }
