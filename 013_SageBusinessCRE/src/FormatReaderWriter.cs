@@ -471,6 +471,10 @@ namespace Sage.Business.CRE
 						case GL.GL9_PREFIX_A:  desc = desc + " Prefix A"; break;
 						case GL.GL9_PREFIX_B:  desc = desc + " Prefix B"; break;
 						case GL.GL9_PREFIX_C:  desc = desc + " Prefix C"; break;
+						case GL.GL9_BASE:      desc = desc + " Base"; break;
+						case GL.GL9_SUFFIX:    desc = desc + " Suffix"; break;
+						case GL.GL9_FULL_PREFIX: desc = desc + " Full Prefix"; break;
+						case GL.GL9_BASE_SUFFIX: desc = desc + " Base + Suffix"; break;
 						case GL.GL9_PREFIX_AB: desc = desc + " Prefix AB"; break;
 						case GL.GL9_PREFIX_ABC: desc = desc + " Prefix ABC"; break;
 						case GL.GL9_PREFIX_BC: desc = desc + " Prefix BC"; break;
