@@ -78,10 +78,10 @@ namespace Sage.Business.CRE
 				return input;
 			}
 
-			string workingString = "";
+			string workingString = input;
 			// Each pass fills one token and then rescans the result. A value that itself holds a
 			// #...# pair is treated as a token too.
-			while (m.Success)
+			while (m.Success && _replacementStrings.Count > 0)
 			{
 				try 
 				{
