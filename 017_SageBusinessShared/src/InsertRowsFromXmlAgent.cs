@@ -51,8 +51,11 @@ namespace Sage.Business.Shared
 						// conversion.
 						newRow[child.Name] = child.InnerText;
 					} 
-					catch (ArgumentException)
+					catch (ArgumentException ex)
 					{
+						// An empty element leaves the column's default value.
+						if (child.InnerText.Length != 0)
+							throw new ArgumentException(string.Format("The value for column '{0}' could not be converted to {1}.", child.Name, table.Columns[child.Name].DataType), ex);
 						
 					}
 				}
