@@ -186,7 +186,7 @@ namespace Sage.Business.Shared
 				Hashtable serviceResult = service.ExecuteAndReturn( "SharedBusinessCommands:UpdateRowsFromXml" + this.CommandSuffix, inputParams, new string[] { "XmlNodesProcessed" } );
 				if( serviceResult.Contains( "XmlNodesProcessed" ) )
 				{
-					nodesProcessed = ( string ) serviceResult[ "XmlNodesProcessed" ];
+					nodesProcessed += ( string ) serviceResult[ "XmlNodesProcessed" ];
 				}
 			}
 
@@ -241,7 +241,7 @@ namespace Sage.Business.Shared
 				Hashtable serviceResult = service.ExecuteAndReturn( "SharedBusinessCommands:InsertRowsFromXml" + this.CommandSuffix, inputParams, new string[] { "XmlNodesProcessed" } );
 				if( serviceResult.Contains( "XmlNodesProcessed" ) )
 				{
-					nodesProcessed = ( string ) serviceResult[ "XmlNodesProcessed" ];
+					nodesProcessed += ( string ) serviceResult[ "XmlNodesProcessed" ];
 				}
 			}
 
