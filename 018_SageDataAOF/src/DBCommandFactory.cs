@@ -91,9 +91,9 @@ namespace Sage.Data.AOF
         {
             lock(_commandGroups)
             {
-                foreach(string mapFile in Directory.GetFiles(
-                    CommandMapDirectory,
-                    "*.xml"))
+                foreach(string mapFile in Directory.Exists(CommandMapDirectory) ?
+                    Directory.GetFiles(CommandMapDirectory, "*.xml") :
+                    new string[0])
                 {
                     XPathNavigator navCommandMap = LoadCommandMapFile(mapFile);
 
@@ -153,7 +153,7 @@ namespace Sage.Data.AOF
                                 commandsPerDbType.Add(dbType,providerFactory);
                             }
                         }
-                        _commandGroups.Add(commandGroupName, commandsPerDbType);
+                        _commandGroups[commandGroupName] = commandsPerDbType;
                     }
                 }
             }
