@@ -417,7 +417,7 @@ namespace Sage.Data.AOF
             foreach(ParameterInfo parmInfo in parms)
             {
                 boundCommandText = boundCommandText.Replace(parmInfo.Token,
-                    Convert.ToString(parameters.GetValue(parmInfo.Name), Thread.CurrentThread.CurrentCulture));
+                    Convert.ToString(parameters.GetValue(parmInfo.Name), Thread.CurrentThread.CurrentCulture).Replace("'", "''"));
             }
 
             return boundCommandText;
