@@ -405,9 +405,15 @@ namespace Sage.Data.AOF
                     // the set matches the culture the caller is running under.
                     dSet.Locale = Thread.CurrentThread.CurrentCulture;
                     dSet.Tables.Add (dataTable);
-                    adapter.Update (dSet);
-                    dSet.Tables.Remove(dataTable);
-                    this.Provider.EndUpdate(connection);
+                    try
+                    {
+                        adapter.Update (dSet);
+                    }
+                    finally
+                    {
+                        dSet.Tables.Remove(dataTable);
+                        this.Provider.EndUpdate(connection);
+                    }
                 }
                 else
                 {
@@ -794,20 +800,29 @@ namespace Sage.Data.AOF
             ArgumentValidator.ValidateNonEmptyString(commandGroup, "commandGroup", this.GetType().Name);
 
             IDbConnection connection = this.Provider.GetConnection();
-            IDbCommand command = connection.CreateCommand();
-
-            if (workingSet == null)
+            IDataReader theReader;
+            try
             {
-                this.Provider.ApplyCommandInfo(command, this.CommandFactory.Commands(commandGroup).Command(commandName));
-            }
-            else
-            {
-                this.Provider.ApplyCommandInfo(command, this.CommandFactory.Commands(commandGroup).Command(commandName), workingSet);
-            }
+                IDbCommand command = connection.CreateCommand();
 
-            // The connection is deliberately not released here. It stays held until ReleaseReader
-            // is called with this reader.
-            IDataReader theReader = command.ExecuteReader(readerBehavior);
+                if (workingSet == null)
+                {
+                    this.Provider.ApplyCommandInfo(command, this.CommandFactory.Commands(commandGroup).Command(commandName));
+                }
+                else
+                {
+                    this.Provider.ApplyCommandInfo(command, this.CommandFactory.Commands(commandGroup).Command(commandName), workingSet);
+                }
+
+                // On success the connection is deliberately not released here. It stays held until
+                // ReleaseReader is called with this reader.
+                theReader = command.ExecuteReader(readerBehavior);
+            }
+            catch
+            {
+                this.Provider.ReleaseConnection(connection);
+                throw;
+            }
 
             // keep track of the Reader/Connection relationship
             if (this._readerConnections == null)
