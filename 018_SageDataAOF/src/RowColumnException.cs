@@ -180,7 +180,7 @@ namespace Sage.Data.AOF
         private RowColumnException(SerializationInfo info, StreamingContext context) : base(info, context)
 		{
             _rowInError     = info.GetInt32("RowInError");
-            _message        = info.GetString("Message");
+            _message        = info.GetString("RowColumnMessage");
             _action         = (DataRowAction)info.GetValue("Action",typeof(DataRowAction));
             _columnInError  = info.GetString("BadColumnName");
             _row            = (DataRow)info.GetValue("Row",typeof(DataRow));
@@ -321,9 +321,10 @@ namespace Sage.Data.AOF
 		{
 			info.AddValue("RowInError",_rowInError);
 			info.AddValue("Action",_action);
-			info.AddValue("Message",_message);
+			info.AddValue("RowColumnMessage",_message);
 			info.AddValue("BadColumnName",_columnInError);
-			info.AddValue("Row",_row);
+			// DataRow is not serializable, so the row stays behind and Row reads null after transport.
+			info.AddValue("Row",null);
 			info.AddValue("MessageType",_messageType);
 			info.AddValue("MessageHint",_messageHint);
 
