@@ -123,6 +123,7 @@ namespace Sage.Data.AOF
         public ColumnChangeHandler ColumnChangingHandlers(string columnName)
         {
             ValidateColumn(columnName);
+            columnName = _table.Columns[columnName].ColumnName;
 
             ColumnChangeHandler columnChangingHandlers = null;
             if (_registeredChangingHandlers.Contains(columnName))
@@ -149,6 +150,7 @@ namespace Sage.Data.AOF
         public ColumnChangeHandler ColumnChangedHandlers(string columnName)
         {
             ValidateColumn(columnName);
+            columnName = _table.Columns[columnName].ColumnName;
 
             ColumnChangeHandler columnChangedHandlers = null;
 
