@@ -23,9 +23,11 @@ namespace  Sage.Data.AOF {
     /// </summary>
     /// <param name="transactionId">transaction Id of target transaction</param>
     public static bool Contains(int transactionId) {
-      // This read takes no lock, unlike the other members, even though SortedList is not safe for
+      // This read takes the same lock as the other members, since SortedList is not safe for
       // a read during a concurrent write.
-      return _pool.Contains(transactionId);
+      lock(typeof(TransactionPool)) {
+        return _pool.Contains(transactionId);
+      }
     }
 
     /// <summary>
@@ -119,11 +121,19 @@ namespace  Sage.Data.AOF {
             // while enumerating its Values throws.
             removalSet.Add(info.Id);
 
-            // An exception from Rollback or ReleaseConnection escapes the timer callback, leaving
-            // later entries unchecked and this pass's removals not applied.
-            info.Transaction.Rollback();
-            // Connection is read after Rollback, which ADO.NET providers may leave as null.
-            info.Provider.ReleaseConnection(info.Transaction.Connection);
+            // An exception from Rollback or ReleaseConnection is logged so that later entries are
+            // still checked and this pass's removals are applied.
+            // Connection is read before Rollback, which ADO.NET providers may leave as null.
+            IDbConnection connection = info.Transaction.Connection;
+            try {
+              try {
+                info.Transaction.Rollback();
+              } finally {
+                info.Provider.ReleaseConnection(connection);
+              }
+            } catch (Exception ex) {
+              EventLogger.WriteMessage("Transaction Pool", ex.Message, MessageType.Warning);
+            }
 
             String messageFormat = StringTable.GetString("TransactionTimeoutFormat");
             String message = String.Format(CultureInfo.CurrentCulture, messageFormat, info.Creator, info.LastAccessed);
