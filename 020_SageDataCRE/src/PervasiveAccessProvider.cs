@@ -26,8 +26,8 @@ namespace Sage.Data.CRE
     {
       IDbConnection connection = _connectionPool.GetConnection(connectionString);
 
-      // Handlers are added on every CreateConnection, so a pooled connection handed out again
-      // gains another subscription and raises these events more than once.
+      // Handlers are added on every CreateConnection; tsDbConnection ignores a handler it already
+      // holds, so a pooled connection handed out again raises these events once.
       if (connection is tsDbConnection)
       {
         ((tsDbConnection) connection).ConnectionRefreshed += new ConnectionRefreshedHandler(tsDbConnection_ConnectionRefreshed);
