@@ -50,7 +50,23 @@ namespace Sage.Data.CRE {
 	/// and a record was previously found to not have any data value differences, but now
 	/// does when compared to the newest version of said record.
 	/// </summary>
+	[Serializable]		//  Must be serializable for .NET Remoting.
 	public class DataConflictException : DataBridgeBaseException {
+		protected DataConflictException( SerializationInfo si , 
+			StreamingContext sc ) : base(si,sc){
+			_currentValues = (System.Collections.Hashtable)si.GetValue("CurrentValues", typeof(System.Collections.Hashtable));
+			_newValues = (System.Collections.Hashtable)si.GetValue("NewValues", typeof(System.Collections.Hashtable));
+			_primaryKeyValues = (System.Collections.Hashtable)si.GetValue("PrimaryKeyValues", typeof(System.Collections.Hashtable));
+			_message = si.GetString("ConflictMessage");
+		}
+
+		public override void GetObjectData(SerializationInfo info, StreamingContext context) {
+			base.GetObjectData(info, context);
+			info.AddValue("CurrentValues", _currentValues, typeof(System.Collections.Hashtable));
+			info.AddValue("NewValues", _newValues, typeof(System.Collections.Hashtable));
+			info.AddValue("PrimaryKeyValues", _primaryKeyValues, typeof(System.Collections.Hashtable));
+			info.AddValue("ConflictMessage", _message);
+		}
 		/// <summary>
 		/// These start as empty tables but are replaced by the constructor arguments, so a null
 		/// argument leaves the property null.
@@ -89,9 +105,10 @@ namespace Sage.Data.CRE {
 			// is hidden by the Message override.
 			_message = str;
 
-			// Unlike the base constructors, this call is not wrapped in try/catch, so a logging
-			// failure escapes from the constructor.
-			EventLogger.LogException(this); //Log the error
+			// As in the base constructors, a logging failure does not escape the constructor.
+			try {
+				EventLogger.LogException(this); //Log the error
+			}catch{}		//	Suppress error logging failure...
 		}//public DataConflictException(System.Collections.Hashtable currentValues)  
 
 
