@@ -103,15 +103,16 @@ namespace Sage.Data.CRE.Transactional
 
         public bool FetchCurrent(bool doLock)
         {
-            // The filter judges the buffer before the header is read, and a rejection returns
-            // false with no call to the file.
+            short status = Module.tsio_rd_header((short)m_fileNum, (short)m_recNum, (short)(doLock ? 1 : 0));
+            if (!HandleError(status, "FetchCurrent"))
+                return false;
+            // The filter judges the header just read, and a rejection returns false.
             if (m_filterManager.InUse())
             {
                 if (!m_filterManager.EvaluateRecord(this))
                     return false;
             }
-            short status = Module.tsio_rd_header((short)m_fileNum, (short)m_recNum, (short)(doLock ? 1 : 0));
-            return HandleError(status, "FetchCurrent");
+            return true;
         }
 
         public void ReleaseCurrent()
