@@ -77,7 +77,14 @@ namespace Sage.Data.CRE.Transactional
         /// </summary>
         ~XioDictionaryFile()
         {
-            Close();
+            try
+            {
+                Close();
+            }
+            catch (Exception)
+            {
+                // Errors from the native close cannot be reported during finalization.
+            }
             __dtor();
         }
 
