@@ -111,15 +111,16 @@ namespace Sage.Data.CRE.Transactional
 
         public unsafe bool FetchCurrent(bool doLock)
         {
-            // The filter runs before the fetch, so it judges the buffer as it stands, and a
-            // rejected header returns false without calling the file.
-            if (m_filterManager.InUse())
+            // The filter runs after the fetch, so it judges the freshly read buffer, and a
+            // rejected header returns false.
+            int status = Module.lk(this.DataFolder, (short)m_fileNum, (short)m_recNum, doLock);
+            bool result = HandleError(status, "FetchCurrent");
+            if (result && m_filterManager.InUse())
             {
                 if (!m_filterManager.EvaluateRecord(this))
                     return false;
             }
-            int status = Module.lk(this.DataFolder, (short)m_fileNum, (short)m_recNum, doLock);
-            return HandleError(status, "FetchCurrent");
+            return result;
         }
 
         public unsafe void ReleaseCurrent()
