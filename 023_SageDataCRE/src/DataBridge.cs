@@ -967,20 +967,21 @@ namespace Sage.Data.CRE
 		/// <returns>An open <see cref="IDataCursor"/></returns>
 		private IDataCursor GetCursor(string tableName)
 		{
-			// A cached cursor keeps the read or write mode it was created with. CreateCursor picks
-			// that mode from the action in progress when the cursor was first made.
+			// A cached cursor keeps the read or write mode it was created with, so cursors are
+			// cached per table and mode. CreateCursor picks that mode from the action in progress.
 			IDataCursor cursor = null;
+			string cacheKey = tableName + ((_action == ActionType.SELECT) ? ":R" : ":W");
 			// get cached cursor if caching.
 			if( _caching )
 			{
-				cursor = _cachedTableCursors[tableName] as IDataCursor;
+				cursor = _cachedTableCursors[cacheKey] as IDataCursor;
 			}
 			if (cursor == null)
 			{
 				cursor = CreateCursor(tableName);
 				// if caching, store cursor.
 				if( _caching )
-					_cachedTableCursors.Add(tableName, cursor);
+					_cachedTableCursors.Add(cacheKey, cursor);
 			}
 			return cursor;		
 		}
@@ -1053,7 +1054,7 @@ namespace Sage.Data.CRE
 		private void SetupSelectFields(IDataCursor cursor, DataTable dataTable, StringCollection selectFields)
 		{
 			// Create column definitions
-			if (selectFields != null && selectFields.Count > 0 )
+			if (!AllColumns(selectFields))
 			{
 				Hashtable tablefields = GetFieldHash(cursor, dataTable.TableName);
 				foreach (string field in selectFields)
@@ -1162,7 +1163,7 @@ namespace Sage.Data.CRE
 
 		private void RemoveExtraColumns(DataTable table, StringCollection selectFields)
 		{
-			if (selectFields != null && selectFields.Count > 0 )
+			if (!AllColumns(selectFields))
 			{
 				ArrayList deletedColumns = new ArrayList();
 				foreach (DataColumn column in table.Columns)
@@ -1464,7 +1465,7 @@ namespace Sage.Data.CRE
 			foreach (string alias in aliasHash.Keys)
 			{
 				string tablename = aliasHash[alias].ToString();
-				tablename = (_parameterHash.Contains(tablename) == true) ? _parameterHash[tablename].ToString() : tablename;
+				tablename = (_parameterHash != null && _parameterHash.Contains(tablename) == true) ? _parameterHash[tablename].ToString() : tablename;
 				if (string.Compare(table.TableName, tablename, true) == 0)
 				{
 					table.TableName = alias;
