@@ -76,10 +76,11 @@ namespace Sage.Data.CRE
             //a method is called.
             DataSchemaBuilder.AddToCache(bridge);
 
-            // This key has no DataFolder prefix, so FlushCache never removes it, and the first
-            // list built is served to every connection.
-            if (_metaDataTables.Contains(DATA_TABLE_NAMES))
-                return (DataTable)_metaDataTables[DATA_TABLE_NAMES];
+            // This key has the DataFolder prefix, so FlushCache removes it with the folder's
+            // other entries.
+            string key = string.Format("{0}_{1}", bridge.DataFolder, DATA_TABLE_NAMES);
+            if (_metaDataTables.Contains(key))
+                return (DataTable)_metaDataTables[key];
 
             if (!bridge.ValidTableName(SYSTEM_DCT_FILE_DEFS))
                 throw new SystemStoredProcedureException("Must be on a system connection to use this stored procedure.");
@@ -147,7 +148,7 @@ namespace Sage.Data.CRE
 
             newNode.DefaultView.Sort = "TableNames";
 
-            DataSchemaBuilder._metaDataTables.Add(DataSchemaBuilder.DATA_TABLE_NAMES, newNode);
+            DataSchemaBuilder._metaDataTables.Add(key, newNode);
 
             return newNode;
         }
@@ -623,6 +624,8 @@ namespace Sage.Data.CRE
                 //Cannot pass bytes, not defined in DbTypes.
                 if (type.CompareTo("Char") == 0)
                     type = "Byte";
+                else if (type.CompareTo("Byte[]") == 0)
+                    type = "Binary";
 
                 return (DbType)(dbTypes.GetField(type).GetValue(dbTypes));
             }
