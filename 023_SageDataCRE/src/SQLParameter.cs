@@ -38,11 +38,13 @@ namespace Sage.Data.CRE
 				_originalType = match.Groups[ "paramType" ].Value.Trim();
 				_type = GetType( _originalType );
 
-				// An unresolved type is an error here; Initialize otherwise always returns true,
-				// even when the pattern fails to match.
+				// An unresolved type is an error here; Initialize returns false when the pattern
+				// fails to match.
 				if ( _type == null )
 					throw new xSQLParserException( string.Format( "Unknown or unsupported type: {0} for parameter: {1}.", _originalType, _name ) );
 			}
+			else
+				result = false;
 
 			return result;
 		}
@@ -169,7 +171,7 @@ namespace Sage.Data.CRE
 				try
 				{
 					// Walk through the database types to translate.
-					result = System.Type.GetType( "System." + type.ToString() ).ToString();
+					result = System.Type.GetType( "System." + type.ToString(), true, true ).ToString();
 				}
 				catch ( Exception )
 				{
@@ -189,7 +191,7 @@ namespace Sage.Data.CRE
 							result = "System.DateTime";
 							break;
 						case "BINARY":
-							result = "System.Byte";
+							result = "System.Byte[]";
 							break;
 						case "VARNUMERIC":
 							result = "System.Int32";
