@@ -512,6 +512,7 @@ namespace Sage.Data.CRE.Transactional
             // running stay, and only new paths get one.
             _db.ClearAll();
             _df.Refresh();
+            _corruptFiles = new CorruptDataFilesTable(TableName_FileScan_CorruptData);
             OpenInitialization();
             UpdateWatchList();
             if (ConnectionRefreshed != null)
@@ -527,9 +528,10 @@ namespace Sage.Data.CRE.Transactional
             ClearCacheManagementSystem();
 
             // If the control file is missing, the updater watches nothing.
-            _cacheWatchListManager = new CacheCoherencyManagementUpdater(Path.Combine(_dbq, @"pvdata\ts_ctl\CTL_R1.MKD"), this);
-            _cacheCoherencyManagers.Add(new CacheCoherencyManager(_dbq, this));
-            _watchList.Add(_dbq.ToLower());
+            string root = PathRegistrar.ResolveUrl(_dbq);
+            _cacheWatchListManager = new CacheCoherencyManagementUpdater(Path.Combine(root, @"pvdata\ts_ctl\CTL_R1.MKD"), this);
+            _cacheCoherencyManagers.Add(new CacheCoherencyManager(root, this));
+            _watchList.Add(root.ToLower());
             // prime the system
             UpdateWatchList();
         }
