@@ -69,9 +69,9 @@ namespace Sage.Data.CRE.Transactional
                     throw new CorruptDataFileException(CorruptionStatus.NoPVData);
                 }
 
-                // Substring(1) drops the dot; a file with no extension throws
-                // ArgumentOutOfRangeException, which this catch does not handle.
-                string cut = Path.GetExtension(fileName).Substring(1);
+                // TrimStart drops the dot; a file with no extension gives an empty name, so its
+                // dictionary is not found and the file is rejected.
+                string cut = Path.GetExtension(fileName).TrimStart('.');
                 // The dictionary is named after the extension, so a\X.AR needs
                 // a\PVData\X_AR\AR.dct.
                 string dictionary = Path.Combine(pvData, string.Format("{0}.dct", cut));
