@@ -2,6 +2,7 @@ using System;
 using System.Text;
 using System.Data;
 using System.Collections;
+using System.Globalization;
 
 using Sage.Data.CRE;
 
@@ -270,10 +271,10 @@ namespace Sage.Data.CRE.Transactional {
               sfilter.AppendFormat("'{0}'", filter.Value.ToString().Replace("'", "''"));
               break;
             case ("System.DateTime"):
-              sfilter.AppendFormat("#{0}#", filter.Value);
+              sfilter.AppendFormat(CultureInfo.InvariantCulture, "#{0}#", filter.Value);
               break;
             default:
-              sfilter.Append(filter.Value);
+              sfilter.AppendFormat(CultureInfo.InvariantCulture, "{0}", filter.Value);
               break;
           }
         // The connector joins this term to the next one. Terms are not grouped, so AND binds
