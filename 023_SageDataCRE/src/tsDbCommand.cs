@@ -368,6 +368,8 @@ namespace Sage.Data.CRE
 			// statements with parameters are built every time.
 			if (query == _cachedStatement)
 			{
+				_storedProcedureContainer = _storedProcedure.spClass;
+				_storedProcedureName = "sp";
 				return;
 			}
 
@@ -466,6 +468,10 @@ namespace Sage.Data.CRE
 				if (instance != null)
 				{
 					info = instance.GetType().GetMethod(_storedProcedureName);
+					if (info != null)
+					{
+						_storedProcedureContainer = instance;
+					}
 				}
 			}
 
