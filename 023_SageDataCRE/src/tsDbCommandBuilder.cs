@@ -363,7 +363,8 @@ namespace Sage.Data.CRE
 
 		/// <summary>
 		/// Reads the procedure's declared parameters from the database and adds one parameter per
-		/// entry to the command. sp, when present, maps fields back to select aliases.
+		/// entry the command does not have yet. sp, when present, maps fields back to select
+		/// aliases.
 		/// </summary>
 		private void AddParameters(tsDbCommand command, StoredProcedure sp)
 		{
@@ -383,6 +384,11 @@ namespace Sage.Data.CRE
 			foreach (DataRow row in ds.Tables[0].Rows)
 			{
 				string paramName = (string) row["ParameterName"];
+				// A parameter the command already has keeps its value and is not added twice.
+				if (command.Parameters.Contains(paramName))
+				{
+					continue;
+				}
 				string paramType = (string) row[DATATYPE];
 				string field = paramName.Replace("@","").Replace(DOT_REPLACEMENT,".");
 				DataRowVersion version = DataRowVersion.Current;
