@@ -204,7 +204,7 @@ namespace Sage.Data.CRE
 			{
 				StringBuilder sb = new StringBuilder();
 				// Keys come back lower-cased and in no fixed order. Values are not escaped, so a
-				// value with ';' or '=' breaks a later parse.
+				// value with ';' breaks a later parse.
 				foreach (System.Collections.DictionaryEntry de in dict)
 				{
 					if (sb.Length > 0)
@@ -248,7 +248,7 @@ namespace Sage.Data.CRE
 			{
 				if (pair.Length > 0)
 				{
-					string[] nameVal = pair.Split('=');
+					string[] nameVal = pair.Split(new char[] { '=' }, 2);
 					string name = nameVal[0].Trim();
 
 					if (name.Length > 0)
@@ -259,7 +259,7 @@ namespace Sage.Data.CRE
 							val = nameVal[1];
 						}
 
-						if( name == DBQ )
+						if( string.Compare(name, DBQ, true) == 0 )
 						{
 							// un-escape the database name
 							dict[name] = ConnectionStringPathEscapeTool.DescapePath( val );
