@@ -279,6 +279,10 @@ namespace Sage.Data.CRE
 			{
 				ITSFieldInfo fieldInfoObj = GetVerifiedFieldInfo(_sourceProcedure.FieldNames[i].ToString());
 				string fieldVal = _sourceProcedure.FieldValues[i].ToString();
+				if (fieldVal.StartsWith("'"))
+				{
+					fieldVal = fieldVal.Replace(@"\", @"\\").Replace("\"", "\\\"");
+				}
 				if (fieldVal.Length > 0)
 				{				
 					// Turns a SQL string literal into a C# one. For example, 'O''Neil' becomes
@@ -340,6 +344,10 @@ namespace Sage.Data.CRE
 
 				string fieldVal = _sourceProcedure.FieldValues[i].ToString();
 				bool fieldIsField = false;
+				if (fieldVal.StartsWith("'"))
+				{
+					fieldVal = fieldVal.Replace(@"\", @"\\").Replace("\"", "\\\"");
+				}
 				if (fieldVal.Length > 0)
 				{				
 					if (fieldVal[0] == '\'')
