@@ -93,7 +93,7 @@ namespace Sage.Data.CRE
 			{
 				// On errors, all messages are gathered with their line and column in the combined
 				// source, including any prepended attribute lines.
-				if (compile.Errors.Count != 0)
+				if (compile.Errors.HasErrors)
 				{
 					string errors = "";
 					foreach (CompilerError e in compile.Errors)
