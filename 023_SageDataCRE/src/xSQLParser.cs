@@ -127,8 +127,8 @@ namespace Sage.Data.CRE
 
 		private void GetParameters(StoredProcedure rawProc)
 		{
-			// Greedy: spans from the first "(" to the last ")" that is followed by AS.
-			Regex r = new Regex(@"(?i)\((.*)\)[ ]*AS");
+			// Lazy: spans from the first "(" to the first ")" that is followed by AS.
+			Regex r = new Regex(@"(?i)\((.*?)\)[ ]*AS");
 
 			Match m = r.Match(rawProc.RawText);
 
@@ -282,7 +282,7 @@ namespace Sage.Data.CRE
 		{
 			// Three forms: SELECT ... FROM ... followed by WHERE or ORDER BY, SELECT ... FROM, and
 			// UNLOCK table. An UNLOCK match is also recorded as a SELECT query.
-			Regex r = new Regex(@"(?i)([ ]+|)(?'lock'SELECT AND LOCK |SELECT )[ ]*(?'distinct'DISTINCT |)[ ]*(?'selectfields'.*)[ ]+FROM[ ]+(?'tables'[@<>a-zA-Z0-9_/'\|\' ,]*)(?'ending'WHERE |ORDER BY )|(?i)([ ]+|)(?'lock'SELECT AND LOCK |SELECT )[ ]*(?'distinct'DISTINCT |)[ ]*(?'selectfields'.*)[ ]+FROM[ ]+(?'tables'[@<>a-zA-Z0-9_/'\|\' ,]*)|(?i)([ ]+|)(?'lock'UNLOCK)[ ]+(?'tables'[@<>a-zA-Z0-9_/'\|\']*)");
+			Regex r = new Regex(@"(?i)([ ]+|)(?'lock'SELECT AND LOCK |SELECT )[ ]*(?'distinct'DISTINCT |)[ ]*(?'selectfields'.*)[ ]+FROM[ ]+(?'tables'[@<>a-zA-Z0-9_/'\|\' ,]*?)(?'ending'WHERE |ORDER BY )|(?i)([ ]+|)(?'lock'SELECT AND LOCK |SELECT )[ ]*(?'distinct'DISTINCT |)[ ]*(?'selectfields'.*)[ ]+FROM[ ]+(?'tables'[@<>a-zA-Z0-9_/'\|\' ,]*)|(?i)([ ]+|)(?'lock'UNLOCK)[ ]+(?'tables'[@<>a-zA-Z0-9_/'\|\']*)");
 
 			Match m = r.Match(rawProc.RawText);
 
