@@ -92,14 +92,19 @@ namespace Sage.LiveCode.CodeSpace
 			double fieldTotal = 0.0; 
 			if(table.Rows.Count > 0)
 			{
+				int valueCount = 0;
 				foreach(DataRow row in table.Rows)
 				{
+					if(row[fieldName] == DBNull.Value)
+						continue;
 					double aFieldValue = (double)System.Convert.ChangeType(row[fieldName], typeof(double));
                     fieldTotal += aFieldValue;
+					valueCount++;
 				}
-                // This divides by the row count only when there are rows. For example, values 2, 4
+                // This divides by the count of non-null values only when there are any. For example, values 2, 4
                 // and 9 give 15 / 3 = 5. An empty table gives 0.
-                fieldTotal /= table.Rows.Count;
+                if(valueCount > 0)
+                    fieldTotal /= valueCount;
 			}
 
             UpdateDataSetWithValue(dataSet, "AVG_RESULTS", typeof(double), fieldTotal);
@@ -131,6 +136,8 @@ namespace Sage.LiveCode.CodeSpace
 			// An empty table leaves the total at 0.0.
 			foreach(DataRow row in table.Rows)
 			{
+			        if(row[fieldName] == DBNull.Value)
+			            continue;
 			        double aFieldValue = (double)System.Convert.ChangeType(row[fieldName], typeof(double));
                     fieldTotal += aFieldValue;
 			}
@@ -172,7 +179,8 @@ namespace Sage.LiveCode.CodeSpace
 			ArrayList colList = new ArrayList();
 			foreach(DataRow row in table.Rows)
 			{
-				colList.Add(row[selectField]);
+				if(row[selectField] != DBNull.Value)
+					colList.Add(row[selectField]);
 			}
 			// The sort uses each value's default comparison, so the column values must be mutually
 			// comparable. For example, 7, 3 and 5 sort to 3, 5, 7, so MIN reports 3.
@@ -209,7 +217,8 @@ namespace Sage.LiveCode.CodeSpace
 			ArrayList colList = new ArrayList();
 			foreach(DataRow row in table.Rows)
 			{
-				colList.Add(row[selectField]);
+				if(row[selectField] != DBNull.Value)
+					colList.Add(row[selectField]);
 			}
 			colList.Sort();
 			if(colList.Count > 0)
