@@ -59,16 +59,20 @@ namespace Sage.Data.Sql
                 {
                     // The source column is the parameter name without its first character. For
                     // example, "@CustomerId" maps to column "CustomerId". TYPE_NAME is parsed
-                    // case-insensitively into SqlDbType, so a type name that is not an enum member
-                    // throws. PRECISION is passed as the size.
-                    command.Parameters.Add(
-                        new SqlParameter(
-                            row["COLUMN_NAME"].ToString(),
-                            (SqlDbType)Enum.Parse(typeof(SqlDbType), row["TYPE_NAME"].ToString(), true),
-                            Convert.ToInt32(row["PRECISION"]),
-                            row["COLUMN_NAME"].ToString().Remove(0, 1)
-                        )
-                    );
+                    // case-insensitively into SqlDbType; a type name that is not an enum member
+                    // leaves the type to be inferred from the value. PRECISION is passed as the size.
+                    SqlParameter parameter = new SqlParameter();
+                    parameter.ParameterName = row["COLUMN_NAME"].ToString();
+                    try
+                    {
+                        parameter.SqlDbType = (SqlDbType)Enum.Parse(typeof(SqlDbType), row["TYPE_NAME"].ToString(), true);
+                    }
+                    catch (ArgumentException)
+                    {
+                    }
+                    parameter.Size = Convert.ToInt32(row["PRECISION"]);
+                    parameter.SourceColumn = row["COLUMN_NAME"].ToString().Remove(0, 1);
+                    command.Parameters.Add(parameter);
                 }
             }
         }
