@@ -168,13 +168,17 @@ namespace Sage.Windows.Forms.AOF
 			// nothing new is added.
 			this._sourceComponent.GridHelp = this.GridHelpName.Text;
 
-			// Nothing is created when the container already holds a component named exactly with
-			// the typed help name.
-			if ( this._sourceComponent.Site.Container.Components[ this.GridHelpName.Text ] == null ) 
+			// Nothing is created when the container already holds a component named with
+			// the typed help name followed by the grid name.
+			if ( this._sourceComponent.Site.Container.Components[ this.GridHelpName.Text + "_" + this._sourceComponent.Grid ] == null ) 
 			{
 				GridHelp gridHelp = new GridHelp();
 				// The agent's Grid must name a GridDataBoundGrid in this same container.
 				GridDataBoundGrid grid = (GridDataBoundGrid)this._sourceComponent.Site.Container.Components[ this._sourceComponent.Grid ];
+				if ( grid == null )
+				{
+					return;
+				}
 
 				ArrayList arrayList = new ArrayList();
 				
