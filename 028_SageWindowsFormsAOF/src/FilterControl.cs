@@ -201,6 +201,8 @@ namespace Sage.Windows.Forms.AOF
                 throw new ArgumentException(StringTable.GetString("FilterControlNeedsSettingsCoordinator"));
 
             _filters = (Filters)_settingsCoordinator.Load(_fileName, typeof(Filters), true);
+            if (_filters == null)
+                _filters = new Filters();
             UpdateList();
         }
 
@@ -273,6 +275,8 @@ namespace Sage.Windows.Forms.AOF
         {
             if ( disposing )
             {
+                Filters.FiltersChanged -= new Filters.FiltersChangedHandler(Filters_FiltersChanged);
+                Filters.FilterApplied -= new Filters.FilterAppliedHandler(Filters_FilterApplied);
                 if (components != null)
                 {
                     components.Dispose();
@@ -286,7 +290,8 @@ namespace Sage.Windows.Forms.AOF
             if (this._targetGrid == null)
                 return;
 
-            if (this._targetGrid.Binder.DataSource != null && !(this._targetGrid.Binder.DataSource is DataTable))
+            if (this._targetGrid.Binder.DataSource != null && !(this._targetGrid.Binder.DataSource is DataTable)
+                && !(this._targetGrid.Binder.DataSource is DataView) && !(this._targetGrid.Binder.DataSource is Sage.AOF.SortableDataView))
                 throw new ArgumentException(StringTable.GetString("BadGridType"));
 
             // An empty RowFilter shows every row.
