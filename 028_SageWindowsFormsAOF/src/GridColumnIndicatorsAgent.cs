@@ -287,8 +287,10 @@ namespace Sage.Windows.Forms.AOF
 						// the right edge of the column just before the hidden run; every hidden
 						// column in a run marks the same column.
 						int j = i-1;
-						while(hiddenColumns[j])
+						while(j >= 0 && hiddenColumns[j])
 							j--;
+						if(j < 0)
+							continue;
 						_grid.Model.ColStyles[j].Borders.Right = new GridBorder(GridBorderStyle.Dash, _hiddenColor, GridBorderWeight.Thick);
 						// Column 1 and the row header also get the border through the base styles,
 						// so the marker shows even when the column style alone is not used for
