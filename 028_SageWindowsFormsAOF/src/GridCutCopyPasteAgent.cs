@@ -373,6 +373,7 @@ namespace Sage.Windows.Forms.AOF
                     if (s != null)
                     {
                         bool hasError = false;
+                        bool updateBegun = false;
                         int rowCount = 0;
                         int colCount = 0;
 
@@ -425,6 +426,7 @@ namespace Sage.Windows.Forms.AOF
                             // the grid always starts repainting again after any exit from this
                             // point on.
                             _grid.Model.BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate);
+                            updateBegun = true;
 
                             // The active cell editor is closed and pending changes are confirmed
                             // before writing cell values. Otherwise a half-edited value could
@@ -577,35 +579,38 @@ namespace Sage.Windows.Forms.AOF
                             }
                             
                             feedback.Close();
-                            // After appending rows, the current cell moves to the last row. After
-                            // a multi-row paste over existing rows, it moves to the last row
-                            // pasted, counted from the row remembered in Model_ClipboardCanPaste.
-                            // Example: _lastRow 4 and 3 rows give row 6.
-                            if (_newRowsPasted > 0)
+                            if (updateBegun)
                             {
-                                _newRow = _grid.Model.RowCount - 1;
-                            }
-                            else if (rowCount > 1)
-                            {
-                                _newRow = _lastRow + rowCount - 1;
-                            }
-
-                            _grid.CurrentCell.SetCurrentCellNoActivate(_newRow, _lastColumn);
-                            _grid.Model.RaiseSelectionChanged(new GridSelectionChangedEventArgs(GridRangeInfo.Empty, null, GridSelectionReason.SetCurrentCell));
-                            _grid.Refresh();
-
-                            
-                            try
-                            {
-                                // Multi-Row paste always ends edit, just like a single-cell paste
-                                if (rowCount > 1 && !hasError && _grid.Binder.IsEditing)
+                                // After appending rows, the current cell moves to the last row. After
+                                // a multi-row paste over existing rows, it moves to the last row
+                                // pasted, counted from the row remembered in Model_ClipboardCanPaste.
+                                // Example: _lastRow 4 and 3 rows give row 6.
+                                if (_newRowsPasted > 0)
                                 {
-                                    _grid.Binder.EndEdit();
+                                    _newRow = _grid.Model.RowCount - 1;
                                 }
-                            }
-                            finally
-                            {
-                                _grid.Model.EndUpdate();
+                                else if (rowCount > 1)
+                                {
+                                    _newRow = _lastRow + rowCount - 1;
+                                }
+
+                                _grid.CurrentCell.SetCurrentCellNoActivate(_newRow, _lastColumn);
+                                _grid.Model.RaiseSelectionChanged(new GridSelectionChangedEventArgs(GridRangeInfo.Empty, null, GridSelectionReason.SetCurrentCell));
+                                _grid.Refresh();
+
+                                
+                                try
+                                {
+                                    // Multi-Row paste always ends edit, just like a single-cell paste
+                                    if (rowCount > 1 && !hasError && _grid.Binder.IsEditing)
+                                    {
+                                        _grid.Binder.EndEdit();
+                                    }
+                                }
+                                finally
+                                {
+                                    _grid.Model.EndUpdate();
+                                }
                             }
                         }
                     }
