@@ -464,9 +464,9 @@ namespace Sage.Windows.Forms.AOF
 							//if this happens, we donot enable "show hidden columns"
 							int totalHiddenCells = 0;
 							int totalHiddenControlCells = 0;
-							// The loop runs while col differs from right, so the column at index
-							// right is not counted.
-							for(int col=left;col != right;col++)
+							// The loop runs from left through right, so the column at index
+							// right is counted too.
+							for(int col=left;col <= right;col++)
 							{
 								if((bool)columnsList[col - left] == true && _gridUtility.IsInCollection(col, _controlColumns))
 								{
