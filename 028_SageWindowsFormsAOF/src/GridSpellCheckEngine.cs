@@ -493,15 +493,21 @@ namespace Sage.Windows.Forms.AOF
 		{
 			CorrectWord(word, newWord);
 			
-			// Hashtable.Add throws ArgumentException if this misspelling already has an
-			// auto-correction.
-			this._autoCorrectList.Add(word.Word, newWord);
+			// An existing auto-correction for this misspelling is replaced.
+			this._autoCorrectList[word.Word] = newWord;
 		}
 		#endregion
 
 		#region public void Dispose()
 		public void Dispose()
 		{
+			// Stop the timer and detach event handlers
+			_spellCheckTimer.Stop();
+			_spellCheckTimer.Tick -= new EventHandler(_spellCheckTimer_Tick);
+			_spellCheckTimer.Dispose();
+			((GridModel)_grid.DataBoundGridModel).SaveCellInfo -= new GridSaveCellInfoEventHandler(DataBoundGridModel_SaveCellInfo);
+			_spellCheckerCache.RefreshDictionary -= new SpellCheckerCache.RefreshDictionaryHandler(spellCheckerCache_OnRefreshDictionary);
+
 			// Unload all of the extra lexicons
 			foreach(short lexid in this._lexIds)
 			{
