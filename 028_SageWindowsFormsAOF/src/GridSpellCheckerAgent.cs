@@ -139,6 +139,13 @@ namespace Sage.Windows.Forms.AOF
 					// the list to the engine.
 					this.CheckOnlyTheseColumns = restored.CheckOnlyTheseColumns;
 					this.CheckOnlyTheseCellTypes = restored.CheckOnlyTheseCellTypes;
+
+					if(BackgroundCheckEnabled && _spellCheckEngine == null)
+					{
+						_spellCheckEngine = new GridSpellCheckEngine(_grid, _spellCheckerCache);
+						_spellCheckEngine.CheckTheseColumns = this._checkOnlyTheseColumns;
+						_spellCheckEngine.CheckTheseCellTypes = this._checkOnlyTheseCellTypes;
+					}
 				}
 			}
 			catch(Exception e)
