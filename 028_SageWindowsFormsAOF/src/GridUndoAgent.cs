@@ -859,7 +859,7 @@ namespace Sage.Windows.Forms.AOF
                 {
                     // Otherwise we pop off the top until we reach the element that was there when we
                     // started edit mode
-                    while (_undoOnCancelStack.Peek() != null && _undoOnCancelStack.Peek() != _undoOnCancelStackTop)
+                    while (_undoOnCancelStack.Count > 0 && _undoOnCancelStack.Peek() != null && _undoOnCancelStack.Peek() != _undoOnCancelStackTop)
                     {
                         _undoOnCancelStack.Pop();
                     }
