@@ -339,7 +339,7 @@ namespace Sage.Windows.Forms.AOF
 			}
 
 			ArrayList indexes = new ArrayList();
-			bool[] hidden = this._grid.Model.HideCols.GetRange(1, this._grid.Model.ColCount + 1);
+			bool[] hidden = this._grid.Model.HideCols.GetRange(1, this._grid.Model.ColCount);
 			for (int i = 0; i < hidden.Length; i++)
 			{
 				if (!hidden[i])
