@@ -177,12 +177,24 @@ namespace Sage.Windows.Forms.AOF
 		/// <param name="container">a container to connect to</param>
 		private void ConnectToControls(ContainerControl container)
 		{
-			// Only ContainerControl descendants are walked into. Children of other parent controls
-			// are not subscribed.
+			// Every control that has children is walked into, including panels and group boxes.
 			foreach (Control control in container.Controls)
 			{
 				control.HelpRequested += new HelpEventHandler(c_HelpRequested);
-				if (control is ContainerControl) ConnectToControls((ContainerControl)control);
+				if (control.HasChildren) ConnectToChildControls(control);
+			}
+		}
+
+		/// <summary>
+		/// recursively connect to every child control of the given parent
+		/// </summary>
+		/// <param name="parent">a control whose children are connected to</param>
+		private void ConnectToChildControls(Control parent)
+		{
+			foreach (Control control in parent.Controls)
+			{
+				control.HelpRequested += new HelpEventHandler(c_HelpRequested);
+				if (control.HasChildren) ConnectToChildControls(control);
 			}
 		}
 
