@@ -47,7 +47,7 @@ namespace Sage.Windows.Forms.AOF
         {
             string originalText = text;
             if (!DoCheck(styleInfo, text, originalText, -1, -1, false))
-                text = GetFormattedDouble(text, styleInfo);
+                text = GetFormattedDouble(text, styleInfo).Replace(styleInfo.CultureInfo.NumberFormat.NumberGroupSeparator, "");
             return text;
         }
 
