@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Specialized;
 using System.Drawing;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using Syncfusion.Windows.Forms.Grid;
 using Sage.AOF;
@@ -127,6 +128,8 @@ namespace Sage.Windows.Forms.AOF
         {
             if (disposing)
             {
+                _updateButtonsTimer.Stop();
+                _updateButtonsTimer.Dispose();
                 if (components != null)
                 {
                     components.Dispose();
@@ -558,19 +561,20 @@ namespace Sage.Windows.Forms.AOF
                 // Check to see if the text in the grid is equal first.
                 if (MatchCombo.Text == StringTable.GetString("WholeField"))
                 {
-                    // Whole-field replace compares with ==, which is ordinal and case-sensitive
-                    // whatever MatchCase says.
-                    if (_grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text == FindTextBox.Text)
+                    // Whole-field replace compares ignoring case unless MatchCase is checked.
+                    if (string.Compare(_grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text, FindTextBox.Text, !MatchCase.Checked) == 0)
                     {
                         _grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text = ReplaceText.Text;
                     }
                 }
                 else
                 {
-                    // String.Replace is ordinal and replaces every occurrence in the cell, e.g.
-                    // "abab" with "ab" to "x" gives "xx". The current cell is changed before Find
-                    // moves on.
-                    _grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text = _grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text.Replace (FindTextBox.Text, ReplaceText.Text);
+                    // Replaces every occurrence in the cell, ignoring case unless MatchCase is
+                    // checked, e.g. "abab" with "ab" to "x" gives "xx". The current cell is changed
+                    // before Find moves on.
+                    _grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text = MatchCase.Checked
+                        ? _grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text.Replace (FindTextBox.Text, ReplaceText.Text)
+                        : Regex.Replace(_grid.Model[_grid.CurrentCell.RowIndex, _grid.CurrentCell.ColIndex].Text, Regex.Escape(FindTextBox.Text), ReplaceText.Text.Replace("$", "$$"), RegexOptions.IgnoreCase);
                 }
 
                 _findEngine.Find(new GridFindReplaceEventArgs(FindTextBox.Text, ReplaceText.Text, flags, null));
@@ -604,14 +608,16 @@ namespace Sage.Windows.Forms.AOF
                 // If I have a select grid area, I must do one at a time...
                 if (LookinCombo.Text == StringTable.GetString("Selection"))
                 {
-                    Prepare();
-                    // Complete advances _currentRange only when it sees a repeated cell, so each
-                    // pass works the range Prepare or Complete placed in the grid selection.
-                    while (_currentRange + 1 < _list.Count)
+                    // Each pass places one range from _list in the grid selection through Prepare.
+                    for (_currentRange = 0; _currentRange < _list.Count; _currentRange++)
                     {
+                        _seenThese.Clear();
+                        Prepare();
                         _findEngine.ReplaceAll (new GridFindReplaceEventArgs(FindTextBox.Text, ReplaceText.Text, flags, null));
-                        Complete();
                     }
+                    _currentRange = 0;
+                    _seenThese.Clear();
+                    _looped = -1;
                 }
                 else
                 {
