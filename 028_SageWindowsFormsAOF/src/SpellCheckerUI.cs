@@ -388,9 +388,11 @@ namespace Sage.Windows.Forms.AOF
 		private void ChangeAllButton_Click(object sender, EventArgs e)
 		{
 			string change = ((string)SuggestionList.SelectedItem);
-			// string.Replace matches substrings, so the word is also changed inside longer words
-			// in this cell.
-			_cellText = _cellText.Replace(_currentWord, change);
+			// Only the word at _cursor is changed here, not parts of longer words in this cell. Go
+			// changes the word's other occurrences, as the spell checker finds them, through
+			// _corrections.
+			_cellText = _cellText.Remove(_cursor, _currentWord.Length);
+			_cellText = _cellText.Insert(_cursor, change);
 			_grid.Model[_row, _col].Text = _cellText;
 			// Hashtable.Add throws on a duplicate key. Go replaces words already in _corrections
 			// before showing them to the user.
@@ -418,8 +420,8 @@ namespace Sage.Windows.Forms.AOF
 			if (_currentCellOnly)
 			{
 				// Just spell check the one cell.
-				rowCount = beginRow;
-				colCount = beginCol;
+				rowCount = beginRow + 1;
+				colCount = beginCol + 1;
 			}
 
 			// _row and _col are left at the cell showing the misspelled word, so the next call to
@@ -439,7 +441,7 @@ namespace Sage.Windows.Forms.AOF
 						{
 							// Process the current cell
 							Application.DoEvents();
-							object o   = null;
+							object o   = (_ignoreOnce && _row == beginRow && _col == beginCol) ? (object)_cursor.ToString() : null;
 							object o2  = null;
 							object o3  = null;
 							bool retry = false;
@@ -475,9 +477,11 @@ namespace Sage.Windows.Forms.AOF
 									}
 									else if (_corrections.Contains(o2))
 									{
-										// A word chosen for Change All earlier is replaced in
-										// every later cell without asking.
-										tmp = tmp.Replace((string)o2, (string)(_corrections[o2]));
+										// A word chosen for Change All earlier is replaced, where
+										// the spell checker found it, in every later cell without
+										// asking.
+										int position = (int)Convert.ChangeType(o, typeof(int));
+										tmp = tmp.Remove(position, ((string)o2).Length).Insert(position, (string)(_corrections[o2]));
 										_grid.Model[_row, _col].Text = tmp;
 										_grid.Refresh();
 										retry = false;
@@ -521,8 +525,10 @@ namespace Sage.Windows.Forms.AOF
 					MessageBoxDefaultButton.Button1);
 				if (toAll == DialogResult.Yes)
 				{
-					// Continues over the whole grid from the current position.
+					// Continues over the whole grid from the cell after the one just checked.
 					_currentCellOnly = false;
+					_row = beginRow;
+					_col = beginCol + 1;
 					Go();
 				}
 			}
@@ -618,6 +624,7 @@ namespace Sage.Windows.Forms.AOF
 
 		private void SpellCheckerUI_Closed(object sender, EventArgs e)
 		{
+			_spellCheckerCache.RefreshDictionary -= new SpellCheckerCache.RefreshDictionaryHandler(_spellCheckerCache_OnRefreshDictionary);
 			// The dictionaries are closed before their session, and the temporary page is removed
 			// last.
 			foreach (short lexId in _lexIds)
