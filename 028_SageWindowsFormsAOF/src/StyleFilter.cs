@@ -75,7 +75,7 @@ namespace Sage.Windows.Forms.AOF
 	/// <summary>
 	/// Holds a list of criteria whose corresponding style will overrid the base style.
 	/// </summary>
-	internal class StyleFilters
+	public class StyleFilters
 	{
 		private ArrayList _filters = new ArrayList();
 
