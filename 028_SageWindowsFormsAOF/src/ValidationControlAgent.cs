@@ -573,7 +573,9 @@ namespace Sage.Windows.Forms.AOF
 				}
 			}
 			catch
-			{}
+			{
+				result = false;
+			}
 			
 			_validating =  false;
 
