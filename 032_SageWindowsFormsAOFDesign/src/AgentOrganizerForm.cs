@@ -641,7 +641,7 @@ namespace Sage.Windows.Forms.AOF.Design
 			// An empty stored name falls back to one derived from the component's site name.
 			if (BucketName.Text.Length == 0)
 			{
-				BucketName.Text	= TypeDescriptor.GetComponentName(_sourceComponent.Site.Name);
+				BucketName.Text	= _sourceComponent.Site.Name;
 			}
       
       ControlColumnsName.Text = _sourceComponent.ControlColumnsName;
