@@ -48,7 +48,7 @@ namespace Sage.Windows.Forms.AOF.Design
                 // A drop-down is used only when ListData holds a first table with at least one
                 // row; otherwise the data type chooses the cell type.
                 if (row.Table.Columns.Contains("ListData") &&
-                    row["ListData"] != null &&
+                    row["ListData"] != null && !(row["ListData"] is System.DBNull) &&
                     ((DataSet)row["ListData"]).Tables.Count > 0 &&
                     ((DataSet)row["ListData"]).Tables[0].Rows.Count > 0) {
                     bound.StyleInfo.CellType = "ComboBox";
