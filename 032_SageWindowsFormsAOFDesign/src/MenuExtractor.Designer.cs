@@ -267,13 +267,17 @@ namespace Sage.Windows.Forms.AOF.Design
 				}
 			}
 
-			foreach(IComponent comp in commandList)
+			foreach(IComponent comp in commandList.ToArray())
 			{
 				//Add the commands to the designer container
 				object existingComp = _sourceComponent.Site.Container.Components[((BarItem) comp).ID];
 				if(existingComp == null)
 				{
 					_sourceComponent.Site.Container.Add(comp, ((BarItem) comp).ID);
+				}
+				else
+				{
+					commandList.Remove(comp);
 				}
 			}
 
