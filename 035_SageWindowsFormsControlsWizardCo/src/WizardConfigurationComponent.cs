@@ -611,9 +611,13 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 			// visible, closing is allowed.
 			System.ComponentModel.CancelEventArgs e = new System.ComponentModel.CancelEventArgs();
 
-            // _refFrameControls must already exist; it is created only when the FrameControls
-            // property has been read, as InitializeLayoutAreas does when the host shows the frame
-            // control area.
+            // _refFrameControls exists only when the FrameControls property has been read, as
+            // InitializeLayoutAreas does when the host shows the frame control area; without it,
+            // closing is allowed.
+            if (this._refFrameControls == null)
+            {
+                return true;
+            }
             if (this._refFrameControls.CancelButtonContainer.Visible)
             {
                 _refFrameControls.SimulateClickCancel(e);
@@ -1175,11 +1179,9 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 			}
 
 			//Activate the new element
-			if (result)
+			if (result && nIndex >= 0)
 			{   
-				// When the scan found nothing, nIndex is -1, so the index is clamped to 0.
-				// Example: on page 2 with pages 0 and 1 disabled, the wizard moves to 0 even
-				// though page 0 was never activated here.
+				// When the scan found nothing, nIndex is -1 and the current page is kept.
 				if (nIndex > 0) 
 				{
 					CurrentElementIndex = nIndex;
@@ -1423,10 +1425,13 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 	
 		private void NavigationLinkClicked(int NavLinkIndex)
         {
-            // Focus is moved to the button frame before switching pages, so that the page being
-            // left loses focus first.
-            this._refFrameControls.Focus();
-            this._refFrameControls.Select();
+            // Focus is moved to the button frame, when it exists, before switching pages, so that
+            // the page being left loses focus first.
+            if (this._refFrameControls != null)
+            {
+                this._refFrameControls.Focus();
+                this._refFrameControls.Select();
+            }
 
             if (NavLinkIndex >= 0)
             {
