@@ -22,7 +22,7 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 		public WizardConfigurationStorage( string sAbbr, string sConfigPath)
 		{
 			_setupAbbr = sAbbr;
-			_userName = SystemInformation.UserName;
+			_userName = XmlConvert.EncodeLocalName( SystemInformation.UserName);
 			_sFileName = sConfigPath + CONFIGFILENAME;
 
 			// A missing file starts from an empty SetupConfiguration root; an existing file is
