@@ -10,13 +10,20 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 	public class WizardElementPropertiesCollection : System.Windows.Forms.BaseCollection, IList, ICollection, IEnumerable
 	{
 		/// <summary>
-		/// Backing list; BaseCollection's own List is not used, so every member must go through
+		/// Backing list; BaseCollection's List is overridden to return it, so every member goes through
 		/// _elementList.
 		/// </summary>
 		private ArrayList  _elementList;
 		public WizardElementPropertiesCollection()
 		{
 			_elementList = new ArrayList();
+		}
+		protected override ArrayList List
+		{
+			get
+			{
+				return _elementList;
+			}
 		}
 		public WizardElementProperties this[ int index ]
 		{
