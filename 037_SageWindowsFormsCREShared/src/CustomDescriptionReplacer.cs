@@ -102,9 +102,9 @@ namespace Sage.Windows.Forms.CRE.Shared
             // this handles the root or lone control case
             c.Text = Formatter.ReplaceDescriptions( c.Text );
 
-            // Only ContainerControl descendants are searched. Children of plain containers such as
-            // a Panel or GroupBox are not visited.
-            ContainerControl cc = c as ContainerControl;
+            // Children of every container, including plain containers such as a Panel or
+            // GroupBox, are searched.
+            Control cc = c;
             if( cc != null )
             {
                 foreach( Control childControl in cc.Controls )
