@@ -149,10 +149,13 @@ namespace Sage.Windows.Forms.Shared
                 case (Keys.Alt | Keys.U):
                     return false;
                 default:
-                    // At MaxLength with nothing selected, the key is swallowed so the text cannot
-                    // grow. With a selection, typing replaces it instead. For example, MaxLength
+                    // At MaxLength with nothing selected, a key that could add text is swallowed so
+                    // the text cannot grow. With a selection, typing replaces it instead. For example, MaxLength
                     // 10 with 10 characters and no selection swallows the key.
-                    if (this.Text.Length >= this.MaxLength && this.TextBox.SelectionLength <= 0)
+                    if (this.Text.Length >= this.MaxLength && this.TextBox.SelectionLength <= 0
+                        && (key & (Keys.Control | Keys.Alt)) == 0
+                        && !((key & Keys.KeyCode) >= Keys.F1 && (key & Keys.KeyCode) <= Keys.F24)
+                        && (key & Keys.KeyCode) != Keys.PageUp && (key & Keys.KeyCode) != Keys.PageDown)
                         return true;
                     else if (ProcessKeyEncapViolator != null)
                         return (bool)ProcessKeyEncapViolator.Invoke(this, new object[] { key });
