@@ -261,6 +261,8 @@ namespace Sage.Windows.Forms.Shared
 		/// </summary>
 		public bool ValidateAllControls()
 		{
+			bool bDeferred = _displayErrorOnActivate;
+			_displayErrorOnActivate = false;
 			foreach (Control ctrl in _collectionRequiredControls)
 			{
 				// Hidden controls are included here and no message is shown; the message waits for
@@ -272,6 +274,7 @@ namespace Sage.Windows.Forms.Shared
 					return false;
 				}
 			}
+			_displayErrorOnActivate = bDeferred;
 			return true;
 		}
 		#endregion ValidateAllControls()
@@ -384,7 +387,8 @@ namespace Sage.Windows.Forms.Shared
 			ctrl.Enabled						 = true;	// Set Enabled=true
 			// These defaults are shared by all required controls, so the last control set or
 			// recolored decides the untinted color for every one of them.
-			_defaultEnabledTintingColor = ctrl.BackColor;	// Remember this color in the Enabled state case
+			if (ctrl.BackColor != _requiredTintingColor)
+				_defaultEnabledTintingColor = ctrl.BackColor;	// Remember this color in the Enabled state case
 			ctrl.Enabled						 = false;	// Set Enabled=false
 			_defaultDisabledTintingColor= ctrl.BackColor;	// Remember this color in the Disabled state case
 			ctrl.Enabled						 = bOriginalEnabledState;
