@@ -28,7 +28,10 @@ namespace Sage.Windows.Forms.Shared
 		{
 			// Focus is taken before the base handles the mnemonic so the required extender sees
 			// this button as focused during the validation the click starts.
-			Focus();
+			if (UseMnemonic && IsMnemonic(charCode, Text))
+			{
+				Focus();
+			}
 			return base.ProcessMnemonic (charCode);
 		}
 	}
