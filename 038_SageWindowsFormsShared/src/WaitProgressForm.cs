@@ -196,9 +196,9 @@ namespace Sage.Windows.Forms.Shared
 				// It could close the dialog in it's thread...
 				finally
 				{
-					// Close runs on the worker thread in every outcome, which is what ends the
+					// Close is marshalled to the UI thread in every outcome, which is what ends the
 					// modal ShowDialog; with a null worker the dialog is never closed.
-					Close();
+					BeginInvoke(new MethodInvoker(Close));
 				}
 			}
 		}
