@@ -179,6 +179,7 @@ namespace Syncfusion.Windows.Forms.Tools
 				else
 				{
 					boundsList[tabRenderer] = RectangleF.Empty;
+					((ArrayList)(multiLineTabs[currentLine])).Add( tabRenderers[i] );
 				}
 			}
 
