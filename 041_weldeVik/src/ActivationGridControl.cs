@@ -151,6 +151,9 @@ namespace weldeVik
 
 		public void RefreshGridFromData()
 		{
+			if(null == _config)
+				return;
+
 			// The binding manager is refreshed so edits made in the data show in the grid before
 			// validation runs again.
 			if(this.BindingContext[_config.AccountingApps] is CurrencyManager)
