@@ -36,7 +36,7 @@ namespace Sage.Data.File
 				pwtName.Extension = ".PWT";
 				// A sibling is added only when it exists on disk. A missing sibling is not
 				// created.
-				if (System.IO.File.Exists(pwtName.FullName))
+				if (System.IO.File.Exists(pwtName.FullName) && !ContainsName(pwts, pwtName))
 				{
 					// Whether Add gives back an existing node when the sibling is already in the
 					// set is decided by FileSet.
@@ -49,7 +49,7 @@ namespace Sage.Data.File
 			{
 				FileSystemName peeName = node.Name.Clone();
 				peeName.Extension = ".PEE";
-				if (System.IO.File.Exists(peeName.FullName))
+				if (System.IO.File.Exists(peeName.FullName) && !ContainsName(pees, peeName))
 				{
 					IFileSystemNode addedNode = files.Add(peeName);
 					addedList.Add(addedNode);
@@ -58,6 +58,16 @@ namespace Sage.Data.File
 			
 			// An empty array results when no siblings exist.
 			return addedList.ToArray(typeof(IFileSystemNode)) as IFileSystemNode[];
+		}
+
+		private static bool ContainsName(IFileSystemNode[] nodes, FileSystemName name)
+		{
+			foreach (IFileSystemNode n in nodes)
+			{
+				if (string.Compare(n.Name.FullName, name.FullName, true) == 0)
+					return true;
+			}
+			return false;
 		}
 	}
 }
