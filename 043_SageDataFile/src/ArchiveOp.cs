@@ -156,6 +156,7 @@ namespace Sage.Data.File {
 
          // The walk locks every file it collects, so all selected files are held before the
          // archive is touched.
+         try {
          Files.Walk(nodes[0].Name.Volume, tv);
 
          // With nothing collected the method returns before the archive is opened or created.
@@ -211,8 +212,17 @@ namespace Sage.Data.File {
                   // Both lists are unlocked whatever happened; only the file locks report
                   // progress, over 95-100%.
                   UnlockAll(tv.FileLocks, 95, 100);
+
+                  tv.DataLocks.Clear();
+                  tv.FileLocks.Clear();
                }
             }
+         }
+         }
+         catch {
+            UnlockAll(tv.DataLocks);
+            UnlockAll(tv.FileLocks);
+            throw;
          }
       }
 
