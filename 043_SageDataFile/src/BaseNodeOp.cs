@@ -177,6 +177,8 @@ namespace Sage.Data.File
             DoBeforeDirOp( dNode, honorSkip );
             foreach( IFileSystemNode child in dNode )
             {
+                if( honorSkip && child.FlagAttribute( AttributeKeys.SkipFlag ) )
+                    continue;
                 if( child is DirectoryNode )
                 {
                     DirectoryOp( (DirectoryNode)child, honorSkip );
@@ -334,7 +336,7 @@ namespace Sage.Data.File
             IFileSystemNode dest = dNode.Attributes[ AttributeKeys.Destination ] as IFileSystemNode;
             if( dest != null )
             {
-                Directory.CreateDirectory( dest.Name.Path );
+                Directory.CreateDirectory( dest.Name.FullName );
             }
         }
     }
