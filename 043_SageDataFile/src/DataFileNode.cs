@@ -45,7 +45,7 @@ namespace Sage.Data.File
                         break;
                     }
                 }
-                if( index != -1 )
+                if( index != -1 && index + 1 < dirs.Length )
                 {
                     string tmpPath = Path.Combine( dirs[index], dirs[index + 1] );
                     FileSystemName tmpName = FileSystemName.CreateDirectoryName( tmpPath );
