@@ -190,9 +190,9 @@ namespace Sage.Data.File
         // Handle '$' in back of replacmenet
         pattern.Replace(@"\*\*", tempSS);
         // remove \*
-        pattern.Replace(string.Format(@"{0}\*", sep), string.Format(@"{0}[^{0}]+", sep), pattern.Length - 5, 5);
+        pattern.Replace(string.Format(@"{0}\*", sep), string.Format(@"{0}[^{0}]+", sep), Math.Max(0, pattern.Length - 5), Math.Min(5, pattern.Length));
         // remove <<ss>>
-        pattern.Replace(string.Format(@"{0}{1}", sep, tempSS), string.Format(@"{0}.+", sep), pattern.Length - 10, 10);
+        pattern.Replace(string.Format(@"{0}{1}", sep, tempSS), string.Format(@"{0}.+", sep), Math.Max(0, pattern.Length - 10), Math.Min(10, pattern.Length));
         // A single "*" stays within one path segment, and "?" matches at most one non-separator
         // character.
         pattern.Replace(@"\*", string.Format(@"[^{0}]*", sep));
