@@ -170,7 +170,9 @@ namespace Sage.Data.File
 
     protected override void DoAfterDataFileOp(DataFileNode dfNode)
     {
-      _processingDataFile = false;
+      // A data file nested in another data file's directories leaves the flag set, so the
+      // directories that follow it are still counted.
+      _processingDataFile = (_processingDataFileDir > 0);
     }
 
     protected override void DoBeforeDirOp(DirectoryNode dNode, bool honorSkip)
@@ -185,9 +187,11 @@ namespace Sage.Data.File
     protected override void DoAfterDirOp(DirectoryNode dNode, bool honorSkip)
     {
       base.DoAfterDirOp(dNode, honorSkip);
-      // The decrement runs for every directory, so outside a data file the counter goes below
-      // zero, and the check above is then false.
-      --_processingDataFileDir;
+      // The decrement only undoes a counted directory, so the counter never goes below zero.
+      if (_processingDataFileDir > 0)
+      {
+        --_processingDataFileDir;
+      }
     }
     #endregion
   }
