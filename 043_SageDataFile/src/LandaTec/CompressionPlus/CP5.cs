@@ -148,14 +148,24 @@ namespace LandaTec.CompressionPlus {
 				// Registration must precede any native call that reports progress, because
 				// callbacks find this Zip by archive file name. Opening the same name twice throws
 				// from Hashtable.Add.
-				_cp.AddZip (_filename, this);
-				_entries = new ArrayList ();
-				_stale = true;
+				bool added = false;
+				try {
+					_cp.AddZip (_filename, this);
+					added = true;
+					_entries = new ArrayList ();
+					_stale = true;
 
-				// A newly created archive has no central directory to read yet; its entry list
-				// stays stale and is read on first enumeration.
-				if (mode != OpenMode.OpenCreate) {
-					ReadEntries ();
+					// A newly created archive has no central directory to read yet; its entry list
+					// stays stale and is read on first enumeration.
+					if (mode != OpenMode.OpenCreate) {
+						ReadEntries ();
+					}
+				} catch {
+					if (added) {
+						_cp.RemoveZip (_filename);
+					}
+					Et5ZipClose ((IntPtr)cpInfo, ref _zip);
+					throw;
 				}
 			
 				_progress = new ProgressEventArgs ();
@@ -165,9 +175,9 @@ namespace LandaTec.CompressionPlus {
 				_entries.Clear ();
 				CENTRALDIRREC cdr = new CENTRALDIRREC ();
 				StringBuilder filename = new StringBuilder (260);
-				// The extra field is never captured: the buffer has zero length even though the
-				// declared capacity passed beside it is 65535.
-				Byte[] extra = new Byte[0];
+				// The extra field is not kept per entry; the buffer holds the full 65535 bytes
+				// declared beside it.
+				Byte[] extra = new Byte[65535];
 				StringBuilder comment = new StringBuilder (1024);
 
 				HandleRef cpInfo = new HandleRef (_cp, _cp.Info);
