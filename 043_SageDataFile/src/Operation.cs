@@ -706,11 +706,13 @@ namespace Sage.Data.File
 
         protected virtual bool DoValidateCorruptData(bool revalidate)
         {
-            // Corruption is not rechecked on revalidation, so this condition clears once
-            // Revalidate runs.
+            // Corruption is not rechecked on revalidation. The condition stays while any data file
+            // that is not skipped is still flagged as corrupt.
             if (revalidate)
             {
-                return false;
+                return Files.Match(new FileContextMatch[] { Match.DataFileNode,
+                                                            Match.CorruptDataCondition,
+                                                            Match.NoSkip }).Length > 0;
             }
 
             OnProgress("Checking data files for corruption...", 0, 100, 0);
