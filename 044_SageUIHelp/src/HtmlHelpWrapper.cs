@@ -53,7 +53,7 @@ namespace Sage.UI.Help
 		/// </summary>
 		public static void Uninitialize()
 		{
-            HtmlHelp(IntPtr.Zero, null, HH_UNINITIALIZE, ref Cookie);
+            HtmlHelp(IntPtr.Zero, null, HH_UNINITIALIZE, new IntPtr(Cookie));
         }
 		#endregion
 
@@ -74,6 +74,13 @@ namespace Sage.UI.Help
 			[MarshalAs(UnmanagedType.LPTStr)] string pszFile,
 			int uCommand,
 			ref long dwData);
+
+		[DllImport("hhctrl.ocx", CharSet = CharSet.Auto)]
+		private static extern int HtmlHelp(
+			IntPtr hwndCaller,
+			[MarshalAs(UnmanagedType.LPTStr)] string pszFile,
+			int uCommand,
+			IntPtr dwData);
 #endif
 
         #endregion
