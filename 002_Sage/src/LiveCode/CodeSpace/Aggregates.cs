@@ -110,10 +110,11 @@ namespace Sage.LiveCode.CodeSpace
 			ArrayList arraylist = new ArrayList();
 			foreach(DataRow row in dataTable.Rows)
 			{
-				arraylist.Add(row[selectField]);
+				if(!row.IsNull(selectField))
+					arraylist.Add(row[selectField]);
 			}
 			// ArrayList.Sort uses each element's IComparable, so the column values must be
-			// mutually comparable. A DBNull mixed in with other values makes it throw.
+			// mutually comparable. Null values are left out, as DBNull cannot be compared.
 			arraylist.Sort();
 			if(arraylist.Count > 0)
 			{
@@ -143,7 +144,8 @@ namespace Sage.LiveCode.CodeSpace
 			ArrayList arraylist = new ArrayList();
 			foreach(DataRow row in dataTable.Rows)
 			{
-				arraylist.Add(row[selectField]);
+				if(!row.IsNull(selectField))
+					arraylist.Add(row[selectField]);
 			}
 			arraylist.Sort();
 			if(arraylist.Count > 0)
@@ -170,8 +172,6 @@ namespace Sage.LiveCode.CodeSpace
 		private static bool IsNumberType(Type t)
 		{
 			bool isnumber = false ;
-			// Char is counted
-			// as a number.
 			if(t == typeof(double)
                 || t == typeof(decimal)
                 || t == typeof(uint)
@@ -182,7 +182,7 @@ namespace Sage.LiveCode.CodeSpace
                 || t == typeof(long)
                 || t == typeof(float)
                 || t == typeof(byte)
-                || t == typeof(char)
+                || t == typeof(sbyte)
 				)
 			{
 				isnumber = true;

@@ -82,7 +82,6 @@ namespace Sage.LiveCode.CodeSpace
 				return;
 			}
 			
-			// decimal is not in the accepted list, so a decimal column averages to 0.
 			if(! IsNumberType(column.DataType))
 			{
 				UpdateDataSetWithValue(dataSet, "AVG_RESULTS", typeof(double), 0);
@@ -250,10 +249,9 @@ namespace Sage.LiveCode.CodeSpace
 		private static bool IsNumberType(Type t)
 		{
 			bool isNumber = false;
-			// char is counted as a number here, while decimal and sbyte are not.
 			if( t == typeof(double) || t == typeof(uint) || t == typeof(int) || t == typeof(ushort) || 
 				t == typeof(ulong) || t == typeof(short) || t == typeof(long) || t == typeof(float) ||
-				t == typeof(byte) || t == typeof(char) )
+				t == typeof(byte) || t == typeof(decimal) || t == typeof(sbyte) )
 			{
 				isNumber = true;
 			}
