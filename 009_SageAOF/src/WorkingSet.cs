@@ -150,12 +150,15 @@ namespace Sage.AOF
 		/// <param name="scope">The desired scope</param>
         public void SetValue(String key, Object newValue, WorkingSetScope scope)
         {
-            // The check and the following update or add are separate steps with no lock held
-            // across them, so another thread can change the AppDomain table in between.
-            if(this.Contains(key, scope) == true)
-                this.UpdateValue(key, newValue, scope);
-            else
-                this.AddValue(key, newValue, scope);
+            // The AppDomain table's lock is held across the check and the following update or
+            // add, so another thread cannot change the table in between.
+            lock(_AppDomainValues)
+            {
+                if(this.Contains(key, scope) == true)
+                    this.UpdateValue(key, newValue, scope);
+                else
+                    this.AddValue(key, newValue, scope);
+            }
         }
         
         /// <summary>
@@ -167,10 +170,13 @@ namespace Sage.AOF
         {
             // Contains looks in both scopes, but AddValue inserts into Local. A key held only at
             // AppDomain scope is therefore updated there rather than added locally.
-            if (this.Contains(key) == true)
-                this.UpdateValue(key, newValue);
-            else
-                this.AddValue(key, newValue);
+            lock(_AppDomainValues)
+            {
+                if (this.Contains(key) == true)
+                    this.UpdateValue(key, newValue);
+                else
+                    this.AddValue(key, newValue);
+            }
         }
 
         /// <summary>
@@ -305,8 +311,11 @@ namespace Sage.AOF
 			else
 			{
 				// The AppDomain table is static, so this clears it for every WorkingSet in the
-				// AppDomain and does so without taking its lock.
-				_AppDomainValues.Clear();
+				// AppDomain, under its lock.
+				lock(_AppDomainValues)
+				{
+					_AppDomainValues.Clear();
+				}
 			}
         }        
 
@@ -318,7 +327,10 @@ namespace Sage.AOF
             _localValues.Clear();
 			// This also wipes the static AppDomain table that all instances share, not only this
 			// instance's values.
-			_AppDomainValues.Clear();
+			lock(_AppDomainValues)
+			{
+				_AppDomainValues.Clear();
+			}
         }
 
         /// <summary>
