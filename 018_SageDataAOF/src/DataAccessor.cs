@@ -426,10 +426,10 @@ namespace Sage.Data.AOF
                         // constraints. Only the source table "Table", mapped to this table's name,
                         // is written.
                         adapter.Update(dataTable.DataSet);
-                        this.Provider.EndUpdate(connection);
                     }
                     finally
                     {
+                        this.Provider.EndUpdate(connection);
                         // The working set is cleared so the adapter does not keep a reference to
                         // the caller's parameter values after this call.
                         if (adapter is IDataAdapterExtensions)
@@ -525,9 +525,15 @@ namespace Sage.Data.AOF
                     DataSet dSet = new DataSet();
                     dSet.Locale = Thread.CurrentThread.CurrentCulture;
                     dSet.Tables.Add(dataTable);
-                    da.Update(dSet);
-                    dSet.Tables.Remove(dataTable);
-                    this.Provider.EndUpdate(connection);
+                    try
+                    {
+                        da.Update(dSet);
+                    }
+                    finally
+                    {
+                        dSet.Tables.Remove(dataTable);
+                        this.Provider.EndUpdate(connection);
+                    }
                 }
                 else
                 {
@@ -539,10 +545,10 @@ namespace Sage.Data.AOF
                         // The existing set is passed whole to keep its constraints, and the
                         // mapping limits the write to this table.
                         da.Update(dataTable.DataSet);
-                        this.Provider.EndUpdate(connection);
                     }
                     finally
                     {
+                        this.Provider.EndUpdate(connection);
                         if (da is IDataAdapterExtensions)
                         {
                             // be sure to clear the working set once we are done come kind
