@@ -111,7 +111,14 @@ namespace Sage.Data.CRE.Transactional
     /// </summary>
     ~TsioDataFile()
     {
-      Close();
+      try
+      {
+        Close();
+      }
+      catch (Exception)
+      {
+        // Errors from the native close cannot be reported during finalization.
+      }
       this.__dtor();
     }
 

@@ -72,7 +72,14 @@ namespace Sage.Data.CRE.Transactional
 		/// </summary>
 		~TsioDictionaryFile()
 		{
-			Close();
+			try
+			{
+				Close();
+			}
+			catch (Exception)
+			{
+				// Errors from the native close cannot be reported during finalization.
+			}
 			__dtor();
 		}
 

@@ -119,7 +119,14 @@ namespace Sage.Data.CRE.Transactional
         /// </summary>
         ~XioDataFile()
         {
-            Close();
+            try
+            {
+                Close();
+            }
+            catch (Exception)
+            {
+                // Errors from the native close cannot be reported during finalization.
+            }
             this.__dtor();
         }
 
