@@ -49,6 +49,22 @@ namespace Sage.AOF.Tests
 		}
 
 		[Test]
+		public void SortableDataViewThatCannotSortStaysUnsorted()
+		{
+			DataTable table = new DataTable();
+			table.Columns.Add("name", typeof(string));
+			table.Rows.Add("pear");
+			table.Rows.Add("fig");
+			SortableDataView view = new SortableDataView(table.DefaultView);
+			table.Columns.Add("qty", typeof(int));
+
+			Assert.Throws<Exception>(delegate { view.Sort("qty", ListSortDirection.Ascending); });
+			Assert.IsFalse(view.IsSorted);
+			Assert.AreEqual("pear,fig", Names(view));
+			Assert.AreEqual("fig", ((DataRowView)view[1])["name"]);
+		}
+
+		[Test]
 		public void MergeSortIsStable()
 		{
 			ArrayList list = new ArrayList();

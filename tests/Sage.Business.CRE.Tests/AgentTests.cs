@@ -124,6 +124,36 @@ namespace Sage.Business.CRE.Tests
 		}
 
 		[Test]
+		public void SerializedAgentReadsBackItsEnumProperty()
+		{
+			RowManagementAgent agent = new RowManagementAgent();
+			agent.ManageRowDeletion = RowManagementAgent.RowDeletionManagement.AllowNew;
+
+			RowManagementAgent copy = (RowManagementAgent)AgentSerializer.DeSerialize(AgentSerializer.Serialize(agent));
+			Assert.AreEqual(RowManagementAgent.RowDeletionManagement.AllowNew, copy.ManageRowDeletion);
+		}
+
+		[Test]
+		public void UniqueIdOfAKeyWithAnEmptyNumberIsCheckedInTheDatabase()
+		{
+			DataTable pay = new DataTable("PRM_MASTER_EMPLOYEE_PAY");
+			pay.Columns.Add("EPEMPID");
+			pay.Columns.Add("EPLIMIT", typeof(double));
+			WorkingSet ws = WorkingSetWithConnection();
+			ws.AddValue("Pay", pay);
+			UniqueIDValidationAgent agent = new UniqueIDValidationAgent();
+			agent.DataTableName = "Pay";
+			agent.SourceTableName = "PRM_MASTER_EMPLOYEE_PAY";
+			agent.KeySegments.AddRange(new string[] { "EPEMPID", "EPLIMIT" });
+			agent.Activate(ws);
+
+			DataRow row = pay.NewRow();
+			row["EPEMPID"] = "100";
+			Assert.AreEqual("100", row["EPEMPID"]);
+			Assert.Throws<RowColumnException>(delegate { row["EPLIMIT"] = 500.0; });
+		}
+
+		[Test]
 		public void FileExistsAgentAsksTheDataFolderConfigurationService()
 		{
 			WorkingSet ws = WorkingSetWithConnection();

@@ -50,6 +50,12 @@ namespace Sage.Business.CRE.Tests
 		}
 
 		[Test]
+		public void RawDescriptionTokenUsedTwiceIsReplacedTwice()
+		{
+			Assert.AreEqual("Base Account or Base Account", _service.ReplaceRawDescriptions("%9.4 or %9.4"));
+		}
+
+		[Test]
 		public void SectionsAndListsAreReadAndSavingIsRefusedWithoutTheDeveloperKey()
 		{
 			DataTable sections = _service.GetSectionsForFieldCode(9, 4);

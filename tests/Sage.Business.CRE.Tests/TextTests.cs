@@ -39,5 +39,12 @@ namespace Sage.Business.CRE.Tests
 			FieldReplacementService service = new FieldReplacementService(new string[] { "03-001", "12" });
 			Assert.AreEqual("Job 03-001 has 12 cost codes", service.ReplaceFields("Job #JOB# has #COUNT# cost codes"));
 		}
+
+		[Test]
+		public void FieldReplacementLeavesTheTokensItHasNoValueFor()
+		{
+			FieldReplacementService service = new FieldReplacementService(new string[] { "12" });
+			Assert.AreEqual("Job #JOB# has 12 cost codes", service.ReplaceFields("Job #JOB# has #COUNT# cost codes"));
+		}
 	}
 }

@@ -175,6 +175,20 @@ namespace Sage.Business.Shared.Tests
 		}
 
 		[Test]
+		public void InsertRowsFromXmlRefusesAValueTheColumnCannotHold()
+		{
+			WorkingSet ws = new WorkingSet();
+			DataTable items = ItemsTable();
+			ws.AddValue("Items", items);
+			XmlDocument node = new XmlDocument();
+			node.LoadXml("<InsertRows DataTableName='Items'><InsertRow><id>4</id><name>rivet</name><qty>a dozen</qty></InsertRow></InsertRows>");
+			ws.AddValue("InsertRowsNode", node.DocumentElement);
+
+			Assert.Catch(delegate { new InsertRowsFromXmlAgent().Activate(ws); });
+			Assert.AreEqual(3, items.Rows.Count);
+		}
+
+		[Test]
 		public void ServiceCallerImportsWhatTheServiceReturns()
 		{
 			WorkingSet ws = WorkingSetWithConnection();

@@ -49,6 +49,19 @@ namespace Sage.Data.AOF.Tests
 		}
 
 		[Test]
+		public void QuotesInATokenValueStayInsideTheLiteral()
+		{
+			DataAccessor accessor = new DataAccessor(Connection);
+			WorkingSet ws = new WorkingSet();
+			ws.AddValue("name", "nut's");
+
+			accessor.ExecuteNonQueryCommand(Raw, "UPDATE Items SET name = '[!String:name]' WHERE id = 2", ws);
+
+			Assert.AreEqual("bolt:40,nut's:25,washer:10", Names());
+			Assert.AreEqual(25, Convert.ToInt32(accessor.ExecuteScalarCommand(Raw, "SELECT qty FROM Items WHERE name = '[!String:name]'", ws)));
+		}
+
+		[Test]
 		public void StoredProcedureCallsGetParametersAndTheUpdateInsertDeleteConvention()
 		{
 			DataAccessProvider provider = (DataAccessProvider)new DataAccessor(Connection).Provider;
@@ -98,6 +111,22 @@ namespace Sage.Data.AOF.Tests
 		}
 
 		[Test]
+		public void AFailedUpdateLeavesAStandAloneTableOutsideAnyDataSet()
+		{
+			DataAccessor accessor = new DataAccessor(Connection);
+			DataTable items = new DataTable("Items");
+			items.Columns.Add("id", typeof(int));
+			items.Columns.Add("name", typeof(string));
+			items.Columns.Add("qty", typeof(int));
+			items.Rows.Add(1, "rivet", 100);
+
+			Assert.Catch(delegate { accessor.UpdateFromDataTable(Raw, SelectItems, items); });
+
+			Assert.IsNull(items.DataSet);
+			new DataSet().Tables.Add(items);
+		}
+
+		[Test]
 		public void TransactionsAreHeldInThePoolUntilCommittedOrRolledBack()
 		{
 			int kept = new DataAccessor(Connection).BeginTransaction();
@@ -113,6 +142,22 @@ namespace Sage.Data.AOF.Tests
 			new DataAccessor(Connection, dropped).RollbackTransaction();
 			Assert.AreEqual("nut:25,washer:10", Names());
 			Assert.Throws<DataException>(delegate { new DataAccessor(Connection, dropped).GetDataTable(Raw, SelectItems); });
+		}
+
+		[Test]
+		public void AFailedCommandSetUpdateLeavesAStandAloneTableOutsideAnyDataSet()
+		{
+			DataAccessor accessor = new DataAccessor(Connection);
+			DataTable items = new DataTable("Items");
+			items.Columns.Add("id", typeof(int));
+			items.Rows.Add(1);
+			Hashtable commands = new Hashtable();
+			commands["InsertCmd"] = "INSERT INTO Items (id, name, qty) VALUES (1, 'rivet', 100)";
+
+			Assert.Catch(delegate { accessor.UpdateFromDataTable(commands, items, null); });
+
+			Assert.IsNull(items.DataSet);
+			new DataSet().Tables.Add(items);
 		}
 
 		[Test]

@@ -132,5 +132,41 @@ namespace Sage.Data.AOF.Tests
 			Assert.AreSame(row, error.Row);
 			Assert.AreEqual("The table has no column price.", Assert.Throws<ArgumentException>(delegate { controller.ColumnChangedHandlers("price"); }).Message.Split('\n')[0].TrimEnd('\r'));
 		}
+
+		[Test]
+		public void ColumnHandlersNamedInAnotherCaseRunForTheColumn()
+		{
+			DataTable table = new DataTable("Items");
+			table.Columns.Add("qty", typeof(int));
+			DataTableEventController controller = new DataTableEventController(table);
+			int changing = 0, changed = 0;
+			controller.ColumnChangingHandlers("QTY").ColumnChangingOrChanged += delegate { changing++; };
+			controller.ColumnChangedHandlers("Qty").ColumnChangingOrChanged += delegate { changed++; };
+
+			DataRow row = table.Rows.Add(5);
+			row["qty"] = 6;
+
+			Assert.AreEqual(new int[] { 1, 1 }, new int[] { changing, changed });
+		}
+
+		[Test]
+		public void RowColumnExceptionSurvivesSerialization()
+		{
+			DataTable table = new DataTable("Items");
+			table.Columns.Add("qty", typeof(int));
+			DataRow row = table.Rows.Add(5);
+			RowColumnException error = new RowColumnException(row, "qty", "qty must not be negative", DataRowAction.Change, RowColumnException.MessageType.Warning);
+
+			System.IO.MemoryStream stream = new System.IO.MemoryStream();
+			System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+			formatter.Serialize(stream, error);
+			stream.Position = 0;
+			RowColumnException copy = (RowColumnException)formatter.Deserialize(stream);
+
+			Assert.AreEqual("qty must not be negative", copy.Message);
+			Assert.AreEqual("qty", copy.BadColumnName);
+			Assert.AreEqual(0, copy.RowInError);
+			Assert.AreEqual(RowColumnException.MessageType.Warning, copy.TypeOfMessage);
+		}
 	}
 }

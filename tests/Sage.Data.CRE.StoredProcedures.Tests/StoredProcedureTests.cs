@@ -71,6 +71,35 @@ namespace Sage.Data.CRE.Shared
         }
 
         [Test]
+        public void AggregatesLeaveOutNullValues()
+        {
+            DataTable values = Values(2, 9, 4);
+            values.Rows.Add(DBNull.Value);
+            Func<Action<DataSet, string>, object> run = aggregate =>
+            {
+                DataSet set = new DataSet { Tables = { values.Copy() } };
+                aggregate(set, "V");
+                return set.Tables[0].Rows[0][0];
+            };
+            Assert.AreEqual(15.0, run(Aggregates.SUM));
+            Assert.AreEqual(5.0, run(Aggregates.AVG));
+            Assert.AreEqual(2, run(Aggregates.MIN));
+            Assert.AreEqual(9, run(Aggregates.MAX));
+        }
+
+        [Test]
+        public void AggregatesSumAndAverageDecimalColumns()
+        {
+            DataSet sum = new DataSet { Tables = { Values(2.5m, 4.5m) } };
+            Aggregates.SUM(sum, "V");
+            DataSet avg = new DataSet { Tables = { Values(2.5m, 4.5m) } };
+            Aggregates.AVG(avg, "V");
+
+            Assert.AreEqual(7.0, sum.Tables[0].Rows[0][0]);
+            Assert.AreEqual(3.5, avg.Tables[0].Rows[0][0]);
+        }
+
+        [Test]
         public void CommandNamesMapToCallsIntoTheSharedFolder()
         {
             CommandProvider commands = new CommandProvider();

@@ -60,5 +60,27 @@ namespace Sage.Data.CRE
 				TestDataFolder.Remove(root);
 			}
 		}
+
+		[Test]
+		public void ConflictExceptionSurvivesSerialization()
+		{
+			Hashtable current = new Hashtable();
+			current["AMOUNT"] = 100.0;
+			Hashtable proposed = new Hashtable();
+			proposed["AMOUNT"] = 200.0;
+			Hashtable keys = new Hashtable();
+			keys["CODE"] = "100";
+			DataConflictException conflict = new DataConflictException(current, proposed, keys);
+
+			System.IO.MemoryStream stream = new System.IO.MemoryStream();
+			System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+			formatter.Serialize(stream, conflict);
+			stream.Position = 0;
+			DataConflictException copy = (DataConflictException)formatter.Deserialize(stream);
+
+			Assert.AreEqual(conflict.Message, copy.Message);
+			Assert.AreEqual(200.0, copy.NewValues["AMOUNT"]);
+			Assert.AreEqual("100", copy.PrimaryKeyValues["CODE"]);
+		}
 	}
 }

@@ -109,6 +109,42 @@ namespace Sage.Data.CRE.Transactional.Tests
 		}
 
 		[Test]
+		public void HeaderFilterJudgesTheHeaderJustRead()
+		{
+			XioDictionaryFile dct = new XioDictionaryFile(_folder);
+			dct.Create(Path.Combine(_dir, "SET.dct"), CursorMode.ReadWrite,
+				new FileDef { FileID = 2, FileDescription = "Settings", NumHeaders = 1, NumFields = 1 },
+				new HeadDef { FileID = 2, HeaderID = 1, HeaderDescription = "Settings", StartField = 1, NumFields = 1 },
+				new FieldDef { FileId = 2, FieldId = 1, FieldName = "NEXTNO", FieldType = "X_ALPHA", Bytes = 4 });
+			dct.Close();
+			XioDataFile xio = new XioDataFile(_folder);
+			xio.Create(Path.Combine(_dir, "MAIN.SET"), "SET.dct", 0, 8, 0, CursorMode.New);
+			TsioDataFile tsio = new TsioDataFile(_folder);
+			tsio.Open(Path.Combine(_dir, "MAIN.SET"), CursorMode.ReadWrite);
+			try
+			{
+				xio.Data.GetHeader(1).PutField(1, "C40");
+				xio.Data.GetHeader(1).Update();
+				ValueFilter saved = new ValueFilter();
+				saved._fieldNumber = 1;
+				saved._value = "C40";
+				foreach (IVirtualHeader header in new IVirtualHeader[] { xio.Data.GetHeader(1), tsio.Data.GetHeader(1) })
+				{
+					// An edit not yet written is dropped by the fetch; the filter sees the stored header.
+					header.PutField(1, "C41");
+					header.SetFilter(new System.Collections.ArrayList { saved }, false);
+					Assert.IsTrue(header.FetchCurrent(false), header.GetType().Name);
+					Assert.AreEqual("C40", header.GetField(1));
+				}
+			}
+			finally
+			{
+				tsio.Close();
+				xio.Close();
+			}
+		}
+
+		[Test]
 		public void DuplicatePrimaryKeyIsRefused()
 		{
 			TSMarshalDataException e = Assert.Throws<TSMarshalDataException>(() => Add("C10", "Other", 0));

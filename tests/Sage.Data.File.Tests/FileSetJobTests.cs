@@ -37,6 +37,15 @@ namespace Sage.Data.File
             return Path.Combine(_root, relative);
         }
 
+        private void Put(params string[] relatives)
+        {
+            foreach (string f in relatives)
+            {
+                Directory.CreateDirectory(Path.GetDirectoryName(At(f)));
+                System.IO.File.WriteAllText(At(f), "This is " + f);
+            }
+        }
+
         private static string[] Names(FileSet files)
         {
             IFileSystemNode[] nodes = files.Match(Match.Or(Match.FileNode, Match.DataFileNode));
@@ -73,6 +82,15 @@ namespace Sage.Data.File
             loaded.Execute(ref files);
 
             Assert.AreEqual(new string[] { At("src/a/one.txt"), At("src/a/two.txt"), At("src/b/three.txt") }, Names(files));
+        }
+
+        [Test]
+        public void ShortRootedSpec()
+        {
+            // "/x" is as short as "C:\x": the scan must take it, not throw.
+            FileSet files = null;
+            new FileSystemScanner(new string[] { At("src") + "/**/*.txt" }, new string[] { "/x" }).Execute(ref files);
+            Assert.AreEqual(4, Names(files).Length);
         }
 
         [Test]
@@ -124,6 +142,39 @@ namespace Sage.Data.File
         }
 
         [Test]
+        public void RenameDataFileHoldingDataFile()
+        {
+            // Folders of the data file that come after the data file nested in it keep their
+            // place under the new name; none is moved onto the renamed data file.
+            string[] data = { "apm.dct", "AttachedFiles/master.abm", "AttachedFiles/PVData/master_abm/abm.dct",
+                              "A/r.txt", "B/r.txt", "C/r.txt", "D/r.txt", "E/r.txt" };
+            Put("app/master.apm");
+            foreach (string f in data)
+            {
+                Put("app/PVData/master_apm/" + f);
+            }
+            RenameOp rename = new RenameOp();
+            rename.Source = At("app/master.apm");
+            rename.Destination = "second.apm";
+            Run(rename);
+            Assert.AreEqual("This is app/master.apm", System.IO.File.ReadAllText(At("app/second.apm")));
+            foreach (string f in data)
+            {
+                Assert.AreEqual("This is app/PVData/master_apm/" + f, System.IO.File.ReadAllText(At("app/PVData/second_apm/" + f)), f);
+            }
+        }
+
+        [Test]
+        public void DeleteInDataFolderKeepsDataFile()
+        {
+            Put("app/ledger.dat", "app/PVData/ledger_dat/old.tmp");
+            DeleteOp delete = new DeleteOp();
+            delete.Include.Add(At("app") + "/**/*.tmp");
+            Run(delete);
+            Assert.IsTrue(System.IO.File.Exists(At("app/ledger.dat")));
+        }
+
+        [Test]
         public void ArchiveAndExtract()
         {
             ArchiveOp archive = new ArchiveOp();
@@ -144,6 +195,21 @@ namespace Sage.Data.File
                 Assert.AreEqual(System.IO.File.ReadAllBytes(At("src/" + f)), System.IO.File.ReadAllBytes(At("restore/" + f)), f);
             }
             Assert.IsFalse(Directory.Exists(At("restore/skip")));
+        }
+
+        [Test]
+        public void FailedArchiveUnlocksFiles()
+        {
+            Directory.CreateDirectory(At("out"));
+            ArchiveOp archive = new ArchiveOp();
+            archive.Include.Add(At("src") + "/**");
+            archive.ArchiveName = At("out/backup.tsZip");
+            archive.Validate();
+            Assert.IsTrue(archive.Valid, archive.Journal.Detail);
+            Directory.Delete(At("out"));
+            archive.Execute();
+            StringAssert.Contains("The operation did not complete.", archive.Journal.Summary);
+            Assert.IsFalse(ValidateUtils.InUse(At("src/a/one.txt")));
         }
 
         [Test]

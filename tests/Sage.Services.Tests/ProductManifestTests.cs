@@ -87,5 +87,16 @@ namespace Sage.Services.Tests
             Assert.Throws<ArgumentException>(() => suite.GetProduct("GL").ApplyPatch(99));
             Assert.Throws<ArgumentException>(() => suite.ApplySuitePatch(99));
         }
+
+        [Test]
+        public void EmptyFileIsWrittenAgainAsAnEmptyManifest()
+        {
+            File.WriteAllText(ProductManifest.GetFileName(), "");
+
+            ProductManifest manifest = new ProductManifest(true);
+            Assert.AreEqual(0, manifest.Suites.Count);
+            Assert.AreEqual(0, new ProductManifest(File.ReadAllText(ProductManifest.GetFileName())).Suites.Count);
+            manifest.Dispose();
+        }
     }
 }

@@ -155,6 +155,27 @@ namespace Sage.Windows.Forms.AOF.Tests
             Assert.That(Grid.Model.ColStyles[Col("City")].Borders.Right.Style, Is.EqualTo(GridBorderStyle.None));
         }
 
+        // The column indicators start on a grid without row headers (its column 0 hidden), and
+        // the column before a hidden one still gets the dashed border.
+        [Test]
+        public void ColumnIndicatorsWithTheRowHeaderHidden()
+        {
+            _form = new TestGridForm(Items(), new IAgent[0], new[] { "Id" });
+            _form.Show();
+            Grid.Model.HideCols[0] = true;
+            GridColumnIndicatorsAgent agent = new GridColumnIndicatorsAgent();
+            try
+            {
+                agent.Activate(_form.WorkingSet);
+                Grid.Model.HideCols[Col("City")] = true;
+                Assert.That(Grid.Model.ColStyles[Col("Name")].Borders.Right.Style, Is.EqualTo(GridBorderStyle.Dash));
+            }
+            finally
+            {
+                agent.Dispose();
+            }
+        }
+
         // Job 14: the column layout (order, width, hidden, frozen) stored at the coordinator's
         // Save comes back on the next form with the same bucket.
         [Test]
@@ -455,6 +476,43 @@ namespace Sage.Windows.Forms.AOF.Tests
                 Assert.That(new object[] { organizer.Grid, organizer.GridName, organizer.workingSet, organizer.BucketName, organizer.SettingsCoordinatorName }, Is.EqualTo(new object[] { grid, "itemsGrid", workingSet, "Items", "Items" }));
                 Assert.That(organizer.ActivationPipeline, Is.EqualTo(new object[] { undo }));
                 Assert.That(new[] { undo.Grid, copy.Grid }, Is.EqualTo(new[] { "itemsGrid", "Grid" }));
+            }
+        }
+
+        // Add Grid Help... on the facilities agent adds a GridHelp named after the help and the
+        // grid, with a ColumnHelp per column; run again with the same name it adds nothing more,
+        // and for an agent whose grid is not in the container it adds nothing.
+        [Test]
+        public void AddGridHelpTwiceAndWithoutItsGrid()
+        {
+            System.ComponentModel.Container container = new System.ComponentModel.Container();
+            GridDataBoundGrid grid = new GridDataBoundGrid();
+            grid.GridBoundColumns.Add(new GridBoundColumn { MappingName = "Code" });
+            grid.GridBoundColumns.Add(new GridBoundColumn { MappingName = "Name" });
+            container.Add(grid, "itemsGrid");
+            GridFacilitiesAgent facilities = new GridFacilitiesAgent { Grid = "itemsGrid" };
+            container.Add(facilities, "facilities");
+            GridFacilitiesAgent other = new GridFacilitiesAgent { Grid = "ordersGrid" };
+            container.Add(other, "other");
+
+            AddGridHelp(facilities, "itemsHelp");
+            AddGridHelp(facilities, "itemsHelp");
+            AddGridHelp(other, "ordersHelp");
+            Assert.That(container.Components.Cast<System.ComponentModel.IComponent>().Select(c => c.Site.Name).Where(n => n.Contains("Help")),
+                Is.EquivalentTo(new[] { "columnHelp_itemsHelp_Code", "columnHelp_itemsHelp_Name", "itemsHelp_itemsGrid" }));
+            Assert.That(((GridHelp)container.Components["itemsHelp_itemsGrid"]).ColumnHelp.Cast<ColumnHelp>().Select(h => h.ColumnName), Is.EqualTo(new[] { "Code", "Name" }));
+            Assert.That(new[] { facilities.GridHelp, other.GridHelp }, Is.EqualTo(new[] { "itemsHelp", "ordersHelp" }));
+            container.Dispose();
+        }
+
+        // The Add Grid Help dialog of the agent, answered with the help name and OK.
+        private static void AddGridHelp(GridFacilitiesAgent agent, string name)
+        {
+            using (AddGridHelpDialog dialog = new AddGridHelpDialog(agent))
+            {
+                dialog.Show();
+                dialog.Controls.Find("GridHelpName", true).Single().Text = name;
+                ((Button)dialog.Controls.Find("OK_Button", true).Single()).PerformClick();
             }
         }
 

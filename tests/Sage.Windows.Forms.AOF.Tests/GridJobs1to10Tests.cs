@@ -345,6 +345,67 @@ namespace Sage.Windows.Forms.AOF.Tests
             Assert.That(_form.CellText(2, name), Is.EqualTo("Bolt"));
         }
 
+        // Show Hidden Columns on the table is offered when the hidden column is the last one
+        // (the control column Id aside).
+        [Test]
+        public void ShowHiddenColumnsCountsTheLastColumn()
+        {
+            Show(new GridShowHideColumnAgent());
+            Grid.Model.HideCols[Grid.NameToColIndex("City")] = true;
+            Select(GridRangeInfo.Table());
+            // Waits until the facilities agent has taken the table selection.
+            MenuItem("Show Hidden Columns");
+            string reply = _form.Send("ShowColumnsUpdateUI");
+            Assert.That(CommandStateExtractor.GetCommandState("ShowColumnsUpdateUI", reply).Enabled, Is.True);
+            Assert.That(MenuItem("Show Hidden Columns").Enabled, Is.True);
+        }
+
+        // FilterControl on a grid bound to a DataView: the saved filter chosen filters the view.
+        // When the filters change, a control whose location has none saved yet keeps offering
+        // "<<No Filter>>", and a control that was closed no longer filters.
+        [Test]
+        public void FilterControlFiltersADataViewAndFollowsChangedFilters()
+        {
+            DataTable table = TestGridForm.MakeTable(Columns,
+                new[] { "1", "A1", "Anvil", "Leeds" },
+                new[] { "2", "B2", "Bolt", "York" },
+                new[] { "3", "C3", "Chisel", "Leeds" });
+            DataView view = new DataView(table);
+            _form = new TestGridForm(table, new IAgent[] { new GridFacilitiesAgent() }, new[] { "Id" }, dataSource: view, bucket: "GridJobsTests");
+            _form.Show();
+            SettingsCoordinator coordinator = (SettingsCoordinator)_form.WorkingSet.GetValue("SettingsCoordinator");
+            string location = "FilterControl" + Guid.NewGuid().ToString("N");
+            Filter leeds = new Filter { Name = "Leeds only" };
+            leeds.FilterRows.Add(new FilterRow { ColumnName = "City", Test = "=", Value = "Leeds" });
+            Filters saved = new Filters();
+            saved.FilterList.Add(leeds);
+            coordinator.Store(location, saved, true);
+
+            FilterControl control = NewFilterControl(coordinator, location);
+            control.Controls.OfType<ComboBox>().Single().SelectedIndex = 1;
+            Assert.That(view.RowFilter, Is.EqualTo(" City = 'Leeds' "));
+            Assert.That(Grid.Rows.Count, Is.EqualTo(2));
+
+            FilterControl empty = NewFilterControl(coordinator, location + "New");
+            control.Dispose();
+            view.RowFilter = "";
+            Filters.FireFiltersChanged();
+            Assert.That(empty.Controls.OfType<ComboBox>().Single().Items.Cast<object>(), Is.EqualTo(new[] { Filters.NOFILTER }));
+            Assert.That(view.RowFilter, Is.EqualTo(""), "the closed control");
+        }
+
+        // A FilterControl as the designer makes it, on the form, over the grid, its saved filters at location.
+        private FilterControl NewFilterControl(SettingsCoordinator coordinator, string location)
+        {
+            FilterControl control = new FilterControl();
+            control.EndInit();
+            control.TargetGrid = Grid;
+            control.Coordinator = coordinator;
+            control.FilterLocation = location;
+            _form.Controls.Add(control);
+            return control;
+        }
+
         private static T Field<T>(Control owner, string name)
         {
             return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
