@@ -1246,11 +1246,9 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 			}
 			
 			//Activate the new element
-			if (result)
+			if (result && nIndex < count)
 			{
-				// If no display page follows, nIndex equals Count after the loop, so the index is
-				// clamped to the last element. Example: with 5 elements and no display page after
-				// index 2, the index becomes 4 even if that element is disabled.
+				// When no display page follows, nIndex equals Count and the current page is kept.
 				if (nIndex < ElementPropertyCollection.Count) 
 				{
 					CurrentElementIndex = nIndex;
