@@ -183,7 +183,7 @@ namespace Sage.Windows.Forms.AOF.Design
 		private void GetComponentSettings(BinderEngine engine, DataRow dataRow, out string name, out Type type)
 		{
 			//Determine whether we are generating a list
-			if(dataRow["ListData"] != null)
+			if(dataRow["ListData"] != null && !(dataRow["ListData"] is System.DBNull))
 			{
 				DataSet ds = (DataSet)dataRow["ListData"];
 				if(ds.Tables.Count > 0 && ds.Tables[0].Rows.Count > 0)
