@@ -334,6 +334,45 @@ namespace Sage.Windows.Forms.AOF.Tests
             }
         }
 
+        // Job 18 with a field whose validation throws on what was typed (the amount does not
+        // parse): the click on the button in another container is dropped as for a failed check.
+        [Test]
+        public void ValidationThatThrowsStopsTheClick()
+        {
+            Form form = new Form { ClientSize = new Size(300, 120), StartPosition = FormStartPosition.Manual, Location = new Point(20, 20) };
+            UserControl fields = new UserControl { Bounds = new Rectangle(0, 0, 300, 60) };
+            TextBox amount = new TextBox { Bounds = new Rectangle(10, 10, 200, 22) };
+            fields.Controls.Add(amount);
+            amount.Validating += (sender, e) => decimal.Parse(amount.Text, System.Globalization.CultureInfo.InvariantCulture);
+            Panel buttons = new Panel { Bounds = new Rectangle(0, 60, 300, 60) };
+            Button save = new Button { Bounds = new Rectangle(10, 10, 80, 24), Text = "Save" };
+            buttons.Controls.Add(save);
+            int saved = 0;
+            save.Click += delegate { saved++; };
+            form.Controls.AddRange(new Control[] { fields, buttons });
+            ValidationControlAgent validation = new ValidationControlAgent { TargetForm = form };
+            try
+            {
+                form.Show();
+                validation.Activate(new WorkingSet());
+                X11.Activate(form);
+                X11.Pump(() => Form.ActiveForm == form);
+                amount.Focus();
+                X11.Type(form, "12a");
+                X11.Pump(() => false, 0.3);
+                save.PerformClick();
+                Assert.That(saved, Is.EqualTo(0), "12a stops the click");
+                amount.Text = "12";
+                save.PerformClick();
+                Assert.That(saved, Is.EqualTo(1));
+            }
+            finally
+            {
+                validation.Dispose();
+                form.Dispose();
+            }
+        }
+
         // Job 19: a NumericEdit cell drops letters as they are typed and shows the number in its format.
         [Test]
         public void Job19_NumericEditCell()
@@ -355,6 +394,28 @@ namespace Sage.Windows.Forms.AOF.Tests
             _form.Type("12x.5\r");
             Assert.That(table.Rows[1]["Price"], Is.EqualTo(12.5m));
             Assert.That(Grid.Model[2, Col("Price")].FormattedText, Is.EqualTo("12.50"));
+        }
+
+        // A NumericEdit cell with format N2 takes a pasted number with more decimals: it is
+        // checked as rounded to the format (1234.567 as 1,234.57, without the group separator).
+        [Test]
+        public void NumericEditCellTakesANumberRoundedToItsFormat()
+        {
+            DataTable table = Items();
+            table.Columns.Add("Price", typeof(decimal));
+            table.AcceptChanges();
+            _form = new TestGridForm(table, new IAgent[] { new GridFacilitiesAgent(), new GridCutCopyPasteAgent() }, new[] { "Id" });
+            Grid.Model.CellModels.Add("NumericEdit", new NumericEditCellModel(Grid.Model));
+            GridBoundColumn price = Grid.GridBoundColumns.Cast<GridBoundColumn>().First(c => c.MappingName == "Price");
+            price.StyleInfo.CellType = "NumericEdit";
+            price.StyleInfo.Format = "N2";
+            _form.Show();
+
+            Clipboard.SetText("1234.567");
+            Grid.CurrentCell.MoveTo(1, Col("Price"));
+            TestGridForm.Answering(box => box.Close(), () => _form.Press(Keys.Control | Keys.V));
+            Assert.That(table.Rows[0]["Price"], Is.EqualTo(1234.567m));
+            Assert.That(Grid.Model[1, Col("Price")].FormattedText, Is.EqualTo("1,234.57"));
         }
 
         // Job 20: every command's UpdateUI message answers with its CommandState, and a command
@@ -444,6 +505,31 @@ namespace Sage.Windows.Forms.AOF.Tests
             }
         }
 
+        // MenuExtractor run a second time for the same agents and manager adds no second bar item
+        // for a command whose item the first run made.
+        [Test]
+        public void MenuExtractorRunTwiceAddsEachCommandOnce()
+        {
+            GridCutCopyPasteAgent copy = new GridCutCopyPasteAgent();
+            Show(copy);
+            System.ComponentModel.Container container = new System.ComponentModel.Container();
+            container.Add(_form.Organizer, "gridAgentOrganizer1");
+            container.Add(copy, "gridCutCopyPasteAgent1");
+            Syncfusion.Windows.Forms.Tools.XPMenus.BarManager bar = new Syncfusion.Windows.Forms.Tools.XPMenus.BarManager();
+            container.Add(bar, "barManager1");
+            for (int run = 0; run < 2; run++)
+            {
+                using (Design.MenuExtractor extractor = new Design.MenuExtractor(_form.Organizer))
+                {
+                    extractor.Show();
+                    ((ComboBox)extractor.Controls["MenuManagers"]).SelectedIndex = 0;
+                    ((ComboBox)extractor.Controls["Categories"]).Text = "Grid";
+                    ((Button)extractor.Controls["OK_Button"]).PerformClick();
+                }
+            }
+            Assert.That(bar.Items.Cast<Syncfusion.Windows.Forms.Tools.XPMenus.BarItem>().Count(i => i.ID == "gridCutCopyPasteAgent1_GridCopy"), Is.EqualTo(1));
+        }
+
         // The organizer's designer on Mono's designer host (DesignSurface): Configure Grid's dialog,
         // answered as a developer does, gives the organizer its grid, working set, bucket and
         // pipeline (the agents checked, in the list's order) and each of those agents the grid's name.
@@ -513,6 +599,28 @@ namespace Sage.Windows.Forms.AOF.Tests
                 dialog.Show();
                 dialog.Controls.Find("GridHelpName", true).Single().Text = name;
                 ((Button)dialog.Controls.Find("OK_Button", true).Single()).PerformClick();
+            }
+        }
+
+        // An organizer with no bucket yet is offered its own name as the bucket, and keeps it.
+        [Test]
+        public void OrganizerDesignerOffersTheOrganizersNameAsTheBucket()
+        {
+            using (DesignSurface surface = new DesignSurface())
+            {
+                surface.BeginLoad(typeof(Form));
+                IDesignerHost host = (IDesignerHost)surface.GetService(typeof(IDesignerHost));
+                host.CreateComponent(typeof(GridDataBoundGrid), "itemsGrid");
+                Design.GridAgentOrganizer organizer = (Design.GridAgentOrganizer)host.CreateComponent(typeof(Design.GridAgentOrganizer), "organizer");
+                DesignerVerb configure = host.GetDesigner(organizer).Verbs.Cast<DesignerVerb>().Single(verb => verb.Text == "Configure Grid...");
+                string offered = null;
+                TestGridForm.Answering(dialog =>
+                {
+                    offered = dialog.Controls.Find("BucketName", true).Single().Text;
+                    ((ComboBox)dialog.Controls.Find("GridCombo", true).Single()).SelectedItem = "itemsGrid";
+                    ((Button)dialog.Controls.Find("OK_Button", true).Single()).PerformClick();
+                }, configure.Invoke);
+                Assert.That(new object[] { offered, organizer.BucketName }, Is.EqualTo(new object[] { "organizer", "organizer" }));
             }
         }
 

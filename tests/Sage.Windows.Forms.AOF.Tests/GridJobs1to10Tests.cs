@@ -196,6 +196,29 @@ namespace Sage.Windows.Forms.AOF.Tests
             Assert.That(Column("City"), Is.EqualTo(new[] { "Ripon", "York", "Ripon", "Hull" }));
         }
 
+        // Replace without Match case changes the found cell whatever its case, in part of the
+        // field and in the whole field.
+        [Test]
+        public void ReplaceWithoutMatchCaseChangesTheFoundCell()
+        {
+            Show(new GridFindReplaceAgent());
+            int city = Grid.NameToColIndex("City");
+            Grid.CurrentCell.MoveTo(1, city);
+            Form dialog = null;
+            TestGridForm.Answering(open => dialog = dialog ?? (open.GetType().Name == "FindReplaceDialog" ? open : null), () => _form.Send("GridReplace"));
+            Control panel = dialog.Controls.OfType<TabControl>().Single().SelectedTab.Controls[0];
+            Field<TextBox>(panel, "FindTextBox").Text = "leeds";
+            Field<TextBox>(panel, "ReplaceText").Text = "Ripon";
+            TestGridForm.Answering(done => done.Close(), () => Button(panel, "ReplaceOnce").PerformClick());
+            Assert.That(Column("City"), Is.EqualTo(new[] { "Ripon", "York", "Leeds", "Hull" }));
+            Assert.That(Grid.CurrentCell.RowIndex, Is.EqualTo(3), "found next");
+
+            Field<ComboBox>(panel, "MatchCombo").Text = "Whole field";
+            TestGridForm.Answering(done => done.Close(), () => Button(panel, "ReplaceOnce").PerformClick());
+            dialog.Close();
+            Assert.That(Column("City"), Is.EqualTo(new[] { "Ripon", "York", "Ripon", "Hull" }));
+        }
+
         // Job 6: Ctrl+D copies the first selected cell of a column down the selection.
         [Test]
         public void Job06_FillDown()

@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.ComponentModel;
 using System.Drawing;
 using System.IO;
@@ -25,12 +26,13 @@ namespace Sage.Windows.Forms.Controls.WizardComponent.Tests
 		private WizardConfigurationComponent _wizard;
 		private string _configFolder;
 
-		private void Open(bool preview, string configFolder)
+		private void Open(bool preview, string configFolder, bool buttons = true)
 		{
 			_form = new Form();
 			_form.ClientSize = new Size(800, 520);
 			FrameLayoutControl layout = new FrameLayoutControl();
 			layout.Dock = DockStyle.Fill;
+			layout.ShowFrameControlArea = buttons;
 			_form.Controls.Add(layout);
 			_wizard = new WizardConfigurationComponent();
 			((ISupportInitialize)_wizard).BeginInit();
@@ -203,6 +205,47 @@ namespace Sage.Windows.Forms.Controls.WizardComponent.Tests
 		}
 
 		[Test]
+		public void BackWithNoEnabledPageBeforeStaysOnThePage()
+		{
+			Open(false, null);
+			Element<NamePage>(1).Text = "Acme";
+			Click(_wizard.FrameControls.NextButton);
+			Click(_wizard.FrameControls.NextButton);
+			_wizard.ElementPropertyCollection[0].ActiveElement = ActiveElementEnum.Inactive;
+			_wizard.ElementPropertyCollection[1].ActiveElement = ActiveElementEnum.Inactive;
+			Click(_wizard.FrameControls.BackButton);
+			Assert.AreEqual(new object[] { "Detail A", 2, true }, new object[] { Title, _wizard.CurrentElementIndex, _wizard.FrameControls.BackButtonContainer.Enabled });
+		}
+
+		[Test]
+		public void AHostWithoutTheButtonFrameFollowsLinksAndCloses()
+		{
+			Open(false, null, false);
+			ClickLink("Name");
+			Assert.AreEqual(new object[] { "Name", 1 }, new object[] { Title, _wizard.CurrentElementIndex });
+			Assert.IsTrue(_wizard.CanClose());
+		}
+
+		[Test]
+		public void ElementsAreEnumeratedAndCopied()
+		{
+			WizardElementPropertiesCollection elements = new WizardElementPropertiesCollection();
+			WizardElementProperties start = new WizardElementProperties();
+			WizardElementProperties done = new WizardElementProperties();
+			elements.Add(start);
+			elements.Add(done);
+			ArrayList seen = new ArrayList();
+			foreach (WizardElementProperties element in elements)
+			{
+				seen.Add(element);
+			}
+			WizardElementProperties[] copy = new WizardElementProperties[2];
+			elements.CopyTo(copy, 0);
+			Assert.AreEqual(new object[] { start, done }, seen.ToArray());
+			Assert.AreEqual(new object[] { start, done }, copy);
+		}
+
+		[Test]
 		public void LastPageIsKeptForTheUserUnlessPreviewing()
 		{
 			_configFolder = Path.Combine(Path.GetTempPath(), "wizard-" + Guid.NewGuid().ToString("N"));
@@ -223,6 +266,19 @@ namespace Sage.Windows.Forms.Controls.WizardComponent.Tests
 			WizardCommandButtonsFrame buttons = _wizard.FrameControls;
 			Assert.AreEqual(new object[] { true, false, false, false }, new object[] { buttons.CloseButtonContainer.Visible,
 				buttons.CancelButtonContainer.Visible, buttons.FinishButtonContainer.Enabled, Element<StartPage>(0).Enabled });
+		}
+
+		[Test]
+		public void NextWithNoEnabledPageAfterStaysOnThePage()
+		{
+			Open(false, null);
+			Element<NamePage>(1).Text = "Acme";
+			Click(_wizard.FrameControls.NextButton);
+			Click(_wizard.FrameControls.NextButton);
+			_wizard.ElementPropertyCollection[3].ActiveElement = ActiveElementEnum.Inactive;
+			_wizard.ElementPropertyCollection[6].ActiveElement = ActiveElementEnum.Inactive;
+			Click(_wizard.FrameControls.NextButton);
+			Assert.AreEqual(new object[] { "Detail A", 2 }, new object[] { Title, _wizard.CurrentElementIndex });
 		}
 	}
 

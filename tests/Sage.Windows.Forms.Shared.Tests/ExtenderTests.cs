@@ -87,6 +87,50 @@ namespace Sage.Windows.Forms.Shared.Tests
 		}
 
 		[Test]
+		public void AnotherButtonsAccessKeyLeavesTheSuperTargetButtonAlone()
+		{
+			Form form = new Form();
+			TextBox job = new TextBox();
+			SuperTargetButton close = new SuperTargetButton();
+			close.Text = "&Close";
+			close.Top = 40;
+			Button save = new Button();
+			save.Text = "&Save";
+			save.Top = 80;
+			form.Controls.AddRange(new Control[] { job, close, save });
+			int saved = 0;
+			save.Click += delegate { saved++; };
+			form.Show();
+			try
+			{
+				job.Focus();
+				Message altS = Message.Create(job.Handle, 0x0106 /* WM_SYSCHAR */, (IntPtr)'s', IntPtr.Zero);
+				job.PreProcessMessage(ref altS);
+				Assert.AreEqual(new object[] { 1, false }, new object[] { saved, close.Focused });
+			}
+			finally
+			{
+				form.Dispose();
+			}
+		}
+
+		[Test]
+		public void AnEmptyRequiredFieldFailsEveryCheckAndLosesItsTintOnceNotRequired()
+		{
+			Form form = new Form();
+			TextBox job = new TextBox();
+			form.Controls.Add(job);
+			Color untinted = job.BackColor;
+			RequiredControlEntryExtender required = new RequiredControlEntryExtender();
+			required.SetRequired(job, true);
+			Assert.IsFalse(required.ValidateAllControls());
+			Assert.IsFalse(required.ValidateAllControls(), "the job is still empty");
+			required.SetRequired(job, false);
+			Assert.AreEqual(untinted, job.BackColor);
+			form.Dispose();
+		}
+
+		[Test]
 		public void APanelFollowsItsParentsWidthUpToItsMaxWidth()
 		{
 			Panel host = new Panel();

@@ -123,6 +123,31 @@ namespace weldeVik
         }
 
         [Test]
+        public void ValidationWithNoConfigurationIsRefused()
+        {
+            ActivationGridControl empty = new ActivationGridControl { Bounds = new Rectangle(10, 10, 460, 160) };
+            _form.Controls.Add(empty);
+            string message = null;
+            using (System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer { Interval = 50 })
+            {
+                answer.Tick += delegate
+                {
+                    foreach (Form open in new ArrayList(Application.OpenForms))
+                    {
+                        if (open.GetType().Name == "MessageBoxForm")
+                        {
+                            message = (string)open.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(open);
+                            open.Close();
+                        }
+                    }
+                };
+                answer.Start();
+                Assert.That(empty.ValidateActivationInfo(null), Is.False);
+            }
+            Assert.That(message, Is.EqualTo("There is nothing to validate!"));
+        }
+
+        [Test]
         public void PreActivatedOdApplicationLosesItsCode()
         {
             string xmlFile = Path.Combine(Path.GetTempPath(), "weldeVik-od.xml");
