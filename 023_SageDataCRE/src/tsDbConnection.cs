@@ -125,9 +125,7 @@ namespace Sage.Data.CRE
 			// parse the connection string.
 			foreach (string s in _connectionString.Split(';'))
 			{
-				// Split on '=' keeps only the text before a second '=', so a value that contains
-				// '=' is cut short.
-				string[] pair = s.Split('=');
+				string[] pair = s.Split(new char[] { '=' }, 2);
 				// Keys are lower-cased before matching, so the constants they are compared with
 				// must be lower case.
 				string key = pair[0].Trim().ToLower();
