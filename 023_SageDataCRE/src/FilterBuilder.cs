@@ -764,7 +764,7 @@ namespace Sage.Data.CRE
 		public static string ReplaceTableParameter(string fieldname, Hashtable parameterHash) 
 		{
 			string[] splitName = fieldname.Split('.');
-			if( splitName.Length < 2 || parameterHash[splitName[0]] == null )
+			if( splitName.Length < 2 || parameterHash == null || parameterHash[splitName[0]] == null )
 			{
 				return fieldname;
 			}
