@@ -272,9 +272,9 @@ namespace Sage.Data.CRE
 					rawProc.WhereClause = rawProc.WhereClause.Replace(tempName, param.Name);
 				}
 
-				// Escapes quotes, since the clause is later placed inside a double-quoted string
-				// literal.
-				rawProc.WhereClause = rawProc.WhereClause.Replace("\"", "\\\"");
+				// Escapes backslashes and quotes, since the clause is later placed inside a
+				// double-quoted string literal.
+				rawProc.WhereClause = rawProc.WhereClause.Replace(@"\", @"\\").Replace("\"", "\\\"");
 			}
 		}
 
