@@ -327,7 +327,7 @@ namespace Sage.Windows.Forms.AOF
 
 			try 
 			{
-				if (results.Errors.Count > 0)
+				if (results.Errors.HasErrors)
 				{
 					string errors = "";
 					foreach (CompilerError error in results.Errors)
