@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using NUnit.Framework;
+using Sage.AOF;
 using Sage.Data.AOF;
 
 namespace Sage.Data.CRE
@@ -45,6 +46,35 @@ namespace Sage.Data.CRE
 			finally
 			{
 				provider.RefreshData -= onRefresh;
+				provider.RemoveConnections(info.ConnectionString);
+				TestDataFolder.Remove(root);
+			}
+		}
+
+		[Test]
+		public void StoredProcedureAdapterWithUpdateCommandsKeepsTheSelectParameters()
+		{
+			string root = TestDataFolder.Make();
+			AccountingConnectionInfo info = new AccountingConnectionInfo(root);
+			PervasiveAccessProvider provider = (PervasiveAccessProvider)new DataAccessor(info).Provider;
+			IDbConnection connection = provider.GetConnection();
+			try
+			{
+				WorkingSet parameters = new WorkingSet();
+				parameters.AddValue("@fieldCode", (ushort)7);
+				IDbCommand select = connection.CreateCommand();
+				provider.ApplyCommandInfo(select, new Sage.Data.CRE.Shared.CommandProvider().Command("GetFieldCodeSections"), parameters);
+				IDbDataAdapter adapter = provider.GetDataAdapter(select, true);
+				new tsDbCommandBuilder().DataAdapter = (tsDbDataAdapter)adapter;
+				Assert.AreEqual(1, select.Parameters.Count);
+
+				DataSet sections = new DataSet();
+				adapter.Fill(sections);
+				Assert.AreEqual(new object[] { "Division", "Account" }, Array.ConvertAll(sections.Tables[0].Select(), r => r["CNDESC"]));
+			}
+			finally
+			{
+				provider.ReleaseConnection(connection);
 				provider.RemoveConnections(info.ConnectionString);
 				TestDataFolder.Remove(root);
 			}

@@ -23,6 +23,14 @@ namespace Sage.Data.CRE
 			Assert.AreEqual("dbq=/data/sm;", new SMConnectionInfo("/data/sm").ConnectionString);
 		}
 
+		[Test]
+		public void ConnectionStringValuesKeepTheirEqualsSignsAndTheDatabaseKeyIsUnescapedInAnyCase()
+		{
+			tsDbConnectionString parsed = new tsDbConnectionString("provider=Accounting Data;DBQ=/data/a<semi-colon>b<equal>c;uid=ann;pwd=p=w");
+			Assert.AreEqual("/data/a;b=c", parsed.Database);
+			Assert.AreEqual("p=w", parsed[tsDbConnectionString.PWD]);
+		}
+
 		private static object Scalar(IDbConnection connection, string select)
 		{
 			IDbCommand command = connection.CreateCommand();

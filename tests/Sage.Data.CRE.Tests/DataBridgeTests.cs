@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Collections.Specialized;
 using System.Data;
 using NUnit.Framework;
 
@@ -81,6 +82,36 @@ namespace Sage.Data.CRE
 			Assert.AreEqual(conflict.Message, copy.Message);
 			Assert.AreEqual(200.0, copy.NewValues["AMOUNT"]);
 			Assert.AreEqual("100", copy.PrimaryKeyValues["CODE"]);
+		}
+
+		[Test]
+		public void ScansSelectAllColumnsWithAStarAndJoinAliasedTablesWithoutParameters()
+		{
+			string root = TestDataFolder.Make();
+			tsDbConnection connection = TestDataFolder.Connect(root);
+			DataBridge bridge = (DataBridge)connection.DataBridge;
+			try
+			{
+				StringCollection star = new StringCollection();
+				star.Add("*");
+				DataTable all = bridge.ExecuteScan(TestDataFolder.CostCodes, "", null, null, star, null, LockAction.NONE);
+				Assert.AreEqual(new object[] { 7, 3 }, new object[] { all.Columns.Count, all.Rows.Count });
+
+				Hashtable aliases = new Hashtable();
+				aliases["C"] = TestDataFolder.CostCodes;
+				aliases["S"] = "CTL_TS_SECTIONS";
+				StringCollection fields = new StringCollection();
+				fields.Add("C.CODE");
+				fields.Add("S.CNDESC");
+				DataTable named = bridge.ExecuteScan("C,S", "C.PHASE = S.SECTION", null, aliases, fields, null, LockAction.NONE);
+				Assert.AreEqual(new string[] { "100:Division", "200:Account", "300:Account" },
+					Array.ConvertAll(named.Select("", "C.CODE"), r => r["C.CODE"] + ":" + r["S.CNDESC"]));
+			}
+			finally
+			{
+				connection.Close();
+				TestDataFolder.Remove(root);
+			}
 		}
 	}
 }

@@ -1,6 +1,9 @@
 using System;
+using System.Collections;
 using System.Data;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using NUnit.Framework;
 
 namespace Sage.Data.CRE.Transactional
@@ -70,6 +73,55 @@ namespace Sage.Data.CRE.Transactional
 			Assert.AreEqual(new object[] { (int)CorruptionStatus.NoDataDictionary, (int)CorruptionStatus.NoPVData, (int)CorruptionStatus.NoGateway },
 				Array.ConvertAll(rows, r => r["STATUS"]));
 			Assert.AreEqual("Gateway file is missing", rows[2]["STATUS_STRING"]);
+		}
+
+		[Test]
+		public void AFileWithoutExtensionIsRejectedForItsMissingDictionary()
+		{
+			Directory.CreateDirectory(At("PVData/README"));
+			System.IO.File.WriteAllText(At("README"), "");
+			CorruptDataFilesTable corrupt = new CorruptDataFilesTable("ZZ_FILE_SCAN_CORRUPT_DATA");
+			DataFileFilter filter = new DataFileFilter(_root);
+			filter.ExcludedFound = new DataFileFilter.ExcludedFileFoundHandler(corrupt.AddRow);
+			Assert.IsFalse(filter.UseThisFile(At("README")));
+			Assert.AreEqual((int)CorruptionStatus.NoDataDictionary, corrupt.Table.Rows[0]["STATUS"]);
+		}
+
+		[Test]
+		public void TableCursorsFilterNumbersAndDatesWhateverTheCulture()
+		{
+			DataTable costs = new DataTable("COSTS");
+			costs.Columns.Add("ID", typeof(int));
+			costs.Columns.Add("AMOUNT", typeof(double));
+			costs.Columns.Add("STARTED", typeof(DateTime));
+			costs.PrimaryKey = new DataColumn[] { costs.Columns["ID"] };
+			costs.Rows.Add(1, 1500.5, new DateTime(2024, 3, 1));
+			costs.Rows.Add(2, 980.25, new DateTime(2024, 3, 13));
+			DataTableCursor cursor = new DataTableCursor(null, costs);
+			ValueFilter amount = new ValueFilter();
+			amount._fieldNumber = cursor.FieldSchema.GetFieldNum("AMOUNT");
+			amount._compareOperator = FilterCompareOperator.GreaterThan;
+			amount._value = 1000.5;
+			ValueFilter started = new ValueFilter();
+			started._fieldNumber = cursor.FieldSchema.GetFieldNum("STARTED");
+			started._compareOperator = FilterCompareOperator.GreaterThan;
+			started._value = new DateTime(2024, 3, 5);
+
+			CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+			Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+			try
+			{
+				cursor.SetFilter(new ArrayList(new ValueFilter[] { amount }), false);
+				Assert.IsTrue(cursor.FetchFirst());
+				Assert.AreEqual(new object[] { 1, 1 }, new object[] { cursor.RecordCount, cursor.RecordBuffer["ID"] });
+				cursor.SetFilter(new ArrayList(new ValueFilter[] { started }), false);
+				Assert.IsTrue(cursor.FetchFirst());
+				Assert.AreEqual(new object[] { 1, 2 }, new object[] { cursor.RecordCount, cursor.RecordBuffer["ID"] });
+			}
+			finally
+			{
+				Thread.CurrentThread.CurrentCulture = culture;
+			}
 		}
 
 		[Test]

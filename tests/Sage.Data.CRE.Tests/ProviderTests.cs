@@ -46,6 +46,37 @@ namespace Sage.Data.CRE
 		}
 
 		[Test]
+		public void SelectsParseTheirTablesAndParametersAndACommandRunsItsOwnTextAgain()
+		{
+			tsDbCommand command = _connection.CreateCommand();
+			command.CommandText = "SELECT CODE FROM " + TestDataFolder.CostCodes + " WHERE STATUS <> 'Closed' ORDER BY CODE";
+			List<object> codes = new List<object>();
+			using (IDataReader reader = command.ExecuteReader())
+			{
+				while (reader.Read())
+				{
+					codes.Add(reader.GetValue(0));
+				}
+			}
+			Assert.AreEqual(new object[] { "100", "200" }, codes);
+
+			command.CommandText = "SELECT COUNT(CODE) AS N FROM " + TestDataFolder.CostCodes + " WHERE STATUS = @status";
+			command.Parameters.Add(new tsDbDataParameter("@status", "Open"));
+			Assert.AreEqual(2, command.ExecuteScalar());
+
+			// The same text after a stored procedure call runs the select again.
+			command.Parameters.Clear();
+			command.CommandText = "SELECT COUNT(*) FROM " + TestDataFolder.CostCodes;
+			Assert.AreEqual(3, command.ExecuteScalar());
+			command.CommandType = CommandType.StoredProcedure;
+			command.CommandText = "sp_FlushCache";
+			command.ExecuteNonQuery();
+			command.CommandType = CommandType.Text;
+			command.CommandText = "SELECT COUNT(*) FROM " + TestDataFolder.CostCodes;
+			Assert.AreEqual(3, command.ExecuteScalar());
+		}
+
+		[Test]
 		public void UpdatesAreRefusedWithoutTheDeveloperKeyAndTransactionsEnd()
 		{
 			// The info's write licence puts its devid in the string, which the key check refuses.
@@ -75,6 +106,14 @@ namespace Sage.Data.CRE
 			tsDbCommand amount = _connection.CreateCommand();
 			amount.CommandText = "SELECT AMOUNT FROM " + TestDataFolder.CostCodes + " WHERE CODE = '100'";
 			Assert.AreEqual(1500.5, amount.ExecuteScalar());
+		}
+
+		[Test]
+		public void WhereLiteralsKeepTheirBackslashes()
+		{
+			tsDbCommand command = _connection.CreateCommand();
+			command.CommandText = "SELECT COUNT(*) FROM " + TestDataFolder.CostCodes + " WHERE DESCRIPTION <> 'Site\\work'";
+			Assert.AreEqual(3, command.ExecuteScalar());
 		}
 	}
 }

@@ -86,5 +86,25 @@ namespace Sage.Data.CRE
 				TestDataFolder.Remove(root);
 			}
 		}
+
+		[Test]
+		public void ARebuildListsOnlyTheFilesStillCorrupt()
+		{
+			string root = TestDataFolder.Make();
+			File.WriteAllText(Path.Combine(root, "BROKEN.JCM"), "");
+			tsDbConnection connection = TestDataFolder.Connect(root);
+			try
+			{
+				Assert.AreEqual(1, Select(connection, "SELECT * FROM ZZ_FILE_SCAN_CORRUPT_DATA").Rows.Count);
+				File.Delete(Path.Combine(root, "BROKEN.JCM"));
+				connection.DataBridge.CreateFile("BETA", "JCM", 2);
+				Assert.AreEqual(0, Select(connection, "SELECT * FROM ZZ_FILE_SCAN_CORRUPT_DATA").Rows.Count);
+			}
+			finally
+			{
+				connection.Close();
+				TestDataFolder.Remove(root);
+			}
+		}
 	}
 }

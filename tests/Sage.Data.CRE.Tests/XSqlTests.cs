@@ -57,6 +57,28 @@ namespace Sage.Data.CRE
 		}
 
 		[Test]
+		public void ParameterTypesAnyCaseAndLiteralsWithBackslashesAndQuotesCompile()
+		{
+			xSQLController controller = new xSQLController();
+			controller.Initialize(_connection.DataBridge);
+			ArrayList procedures = controller.Parse(
+				"CREATE PROCEDURE spByStatus (@status string) AS SELECT CODE FROM JCM_ACME_COST_CODE WHERE STATUS = @status\n\n" +
+				"CREATE PROCEDURE spAdd (@code String) AS INSERT INTO JCM_ACME_COST_CODE (CODE, DESCRIPTION) VALUES (@code, 'Roof\\Gutter \"A\"')");
+			controller.GenerateCode(procedures);
+			controller.Compile(procedures, "tmp", "Literals", "", "", "");
+			IDataBridge bridge = _connection.DataBridge;
+
+			Assert.AreEqual(2, ((DataSet)((StoredProcedure)procedures[0]).Execute(new object[] { "Open", bridge, 0 })).Tables[0].Rows.Count);
+			StoredProcedure add = (StoredProcedure)procedures[1];
+			TargetInvocationException refused = Assert.Throws<TargetInvocationException>(delegate { add.Execute(new object[] { "400", bridge, 0 }); });
+			Assert.AreEqual("You do not have write permission.", refused.InnerException.Message);
+
+			tsDbDataParameter binary = new tsDbDataParameter("@data", new byte[] { 1, 2 });
+			binary.DbType = DbType.Binary;
+			Assert.AreEqual(new byte[] { 1, 2 }, binary.GetConvertedValue());
+		}
+
+		[Test]
 		public void StoredProcedureDllsAreCalledThroughTheAccessor()
 		{
 			AccountingConnectionInfo info = new AccountingConnectionInfo(_root);
