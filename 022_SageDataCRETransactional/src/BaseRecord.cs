@@ -66,12 +66,12 @@ namespace Sage.Data.CRE.Transactional
 
 		public void Insert()
 		{
-			Module.hr(Module.xio_insert((short)m_fileNum, (short)m_recNum), 0, true, "Insert", "");
+			Module.CheckStatus(Module.xio_insert((short)m_fileNum, (short)m_recNum), 0, true, "Insert", "");
 		}
 
 		public void Update()
 		{
-			Module.hr(Module.xio_update((short)m_fileNum, (short)m_recNum), 0, true, "Update", "");
+			Module.CheckStatus(Module.xio_update((short)m_fileNum, (short)m_recNum), 0, true, "Update", "");
 		}
 	}
 }

@@ -11,14 +11,14 @@ namespace Sage.Data.CRE.Transactional
 		/// </summary>
 		public unsafe void Create(string filename, string dictname, int languageID, int fileCode, int transactionGroup, CursorMode mode)
 		{
-			Module.hr(Module.xio_create_file(this.DataFolder, filename, dictname, languageID, fileCode), 0, false, "Create", filename);
+			Module.CheckStatus(Module.xio_create_file(this.DataFolder, filename, dictname, languageID, fileCode), 0, false, "Create", filename);
 			Open(filename, transactionGroup, mode, true);
 		}
 
 		public unsafe void Open(string filename, int tranGroup, CursorMode mode, bool open_incompatible)
 		{
 			short fileNum;
-			Module.hr(Module.xio_open_file(this.DataFolder, filename, (short)tranGroup, out fileNum), 0, false, "Open", filename);
+			Module.CheckStatus(Module.xio_open_file(this.DataFolder, filename, (short)tranGroup, out fileNum), 0, false, "Open", filename);
 			this.m_filename = filename;
 			this.m_mode = mode;
 			this.m_tgn = tranGroup;
@@ -37,7 +37,7 @@ namespace Sage.Data.CRE.Transactional
 		/// </summary>
 		public void CopyDataFile(string source, string filename, bool overwrite)
 		{
-			Module.hr(Module.xio_copy_file(source, filename, overwrite), 0, false, "Copy", filename);
+			Module.CheckStatus(Module.xio_copy_file(source, filename, overwrite), 0, false, "Copy", filename);
 		}
 	}
 
@@ -45,14 +45,14 @@ namespace Sage.Data.CRE.Transactional
 	{
 		public void Create(string filename, string dictname, int languageID, int fileCode, int transactionGroup, CursorMode mode)
 		{
-			unsafe { Module.hs(Module.xio_create_file(null, filename, dictname, languageID, fileCode), 0, false, "Create", filename); }
+			unsafe { Module.CheckShortStatus(Module.xio_create_file(null, filename, dictname, languageID, fileCode), 0, false, "Create", filename); }
 			Open(filename, transactionGroup, mode, true);
 		}
 
 		public void Open(string filename, int tranGroup, CursorMode mode, bool open_incompatible)
 		{
 			short fileNum;
-			Module.hs(Module.tsio_opn_file(filename, (short)tranGroup, out fileNum), 0, false, "Open", filename);
+			Module.CheckShortStatus(Module.tsio_opn_file(filename, (short)tranGroup, out fileNum), 0, false, "Open", filename);
 			this.m_filename = filename;
 			this.m_mode = mode;
 			this.m_tgn = tranGroup;
@@ -67,7 +67,7 @@ namespace Sage.Data.CRE.Transactional
 		public unsafe void Open(string filename, CursorMode mode)
 		{
 			short fileNum;
-			Module.hr(Module.xio_open_file(this.DataFolder, filename, 0, out fileNum), 0, false, "Open", filename);
+			Module.CheckStatus(Module.xio_open_file(this.DataFolder, filename, 0, out fileNum), 0, false, "Open", filename);
 			this.m_filename = filename;
 			this.m_mode = mode;
 			this.m_fileNum = fileNum;
@@ -89,7 +89,7 @@ namespace Sage.Data.CRE.Transactional
 				tables[table].Add(DictionaryBase.Row(def));
 			}
 			foreach (KeyValuePair<string, List<IDictionary<string, object>>> t in tables)
-				Module.hr(Module.xio_put_defs(filename, t.Key, t.Value), 0, false, "Create", filename);
+				Module.CheckStatus(Module.xio_put_defs(filename, t.Key, t.Value), 0, false, "Create", filename);
 			Open(filename, mode);
 		}
 	}
@@ -99,7 +99,7 @@ namespace Sage.Data.CRE.Transactional
 		public void Open(string filename, CursorMode mode)
 		{
 			short fileNum;
-			Module.hs(Module.tsio_opn_file(filename, 0, out fileNum), 0, false, "Open", filename);
+			Module.CheckShortStatus(Module.tsio_opn_file(filename, 0, out fileNum), 0, false, "Open", filename);
 			this.m_filename = filename;
 			this.m_mode = mode;
 			this.m_fileNum = fileNum;

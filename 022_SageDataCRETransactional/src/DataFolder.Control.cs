@@ -20,7 +20,7 @@ namespace Sage.Data.CRE.Transactional
 		{
 			this.m_folder = folder;
 			this.m_exclusive = (mode & CursorMode.DenyAll) != 0;
-			Module.hr(Module.xio_open_folder(folder, out this.m_handle), 0, false, "Open", folder);
+			Module.CheckStatus(Module.xio_open_folder(folder, out this.m_handle), 0, false, "Open", folder);
 		}
 
 		/// <summary>
@@ -134,7 +134,7 @@ namespace Sage.Data.CRE.Transactional
 			file.Open(Gateway(abbr, filename), 0, CursorMode.ReadWrite, true);
 			try
 			{
-				Module.hr(file.ActivateKey(keyNumber, activate), 0, true, "ActivateKey", filename);
+				Module.CheckStatus(file.ActivateKey(keyNumber, activate), 0, true, "ActivateKey", filename);
 			}
 			finally
 			{
@@ -149,7 +149,7 @@ namespace Sage.Data.CRE.Transactional
 			file.Open(Gateway(abbr, filename), 0, CursorMode.ReadOnly, true);
 			try
 			{
-				Module.hr(file.IsKeyActive(keyNumber, out active), 0, true, "IsKeyActive", filename);
+				Module.CheckStatus(file.IsKeyActive(keyNumber, out active), 0, true, "IsKeyActive", filename);
 			}
 			finally
 			{

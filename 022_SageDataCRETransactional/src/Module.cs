@@ -14,7 +14,7 @@ namespace Sage.Data.CRE.Transactional
 		/// True for status 0.
 		/// </summary>
 		[return: MarshalAs(UnmanagedType.U1)]
-		public static bool ja(int status)
+		public static bool Succeeded(int status)
 		{
 			return status == OK;
 		}
@@ -24,7 +24,7 @@ namespace Sage.Data.CRE.Transactional
 		/// unless throwExceptionOnInvalidKey; any other status throws.
 		/// </summary>
 		[return: MarshalAs(UnmanagedType.U1)]
-		public static bool hr(int status, short dupKey, [MarshalAs(UnmanagedType.U1)] bool throwExceptionOnInvalidKey, string operation, string description)
+		public static bool CheckStatus(int status, short dupKey, [MarshalAs(UnmanagedType.U1)] bool throwExceptionOnInvalidKey, string operation, string description)
 		{
 			if (status == OK)
 				return true;
@@ -37,9 +37,9 @@ namespace Sage.Data.CRE.Transactional
 		}
 
 		[return: MarshalAs(UnmanagedType.U1)]
-		public static bool hs(int status, short dupKey, [MarshalAs(UnmanagedType.U1)] bool throwExceptionOnInvalidKey, string operation, string description)
+		public static bool CheckShortStatus(int status, short dupKey, [MarshalAs(UnmanagedType.U1)] bool throwExceptionOnInvalidKey, string operation, string description)
 		{
-			return hr((short)status, dupKey, throwExceptionOnInvalidKey, operation, description);
+			return CheckStatus((short)status, dupKey, throwExceptionOnInvalidKey, operation, description);
 		}
 	}
 }

@@ -61,7 +61,7 @@ namespace Sage.Data.CRE.Transactional
 					this.m_fileNum = 0;
 				}
 				short dupKey = 0;
-				Module.hs(status, dupKey, false, "", "");
+				Module.CheckShortStatus(status, dupKey, false, "", "");
 			}
 		}
 

@@ -62,13 +62,13 @@ namespace Sage.Data.CRE.Transactional
         {
             string headerDescription = this.GetHeaderDescription();
             short dupKey = 0;
-            return Module.hs(status, dupKey, false, operation, headerDescription);
+            return Module.CheckShortStatus(status, dupKey, false, operation, headerDescription);
         }
 
         private bool HandleError(short status)
         {
             short dupKey = 0;
-            return Module.hs(status, dupKey, false, "", "");
+            return Module.CheckShortStatus(status, dupKey, false, "", "");
         }
 
         /// <summary>

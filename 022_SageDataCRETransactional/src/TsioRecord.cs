@@ -66,7 +66,7 @@ namespace Sage.Data.CRE.Transactional
         /// </summary>
         private bool HandleError(short status, short dupKey, bool throwExceptionOnInvalidKey, string operation)
         {
-            return Module.hs(status, dupKey, throwExceptionOnInvalidKey, operation, this.GetRecordDescription());
+            return Module.CheckShortStatus(status, dupKey, throwExceptionOnInvalidKey, operation, this.GetRecordDescription());
         }
 
         private bool HandleError(short status, bool throwExceptionOnInvalidKey, string opearation)
@@ -74,7 +74,7 @@ namespace Sage.Data.CRE.Transactional
             string recordDescription = this.GetRecordDescription();
             short dupKey = 0;
 
-            return Module.hs(status, dupKey, throwExceptionOnInvalidKey, opearation, recordDescription);
+            return Module.CheckShortStatus(status, dupKey, throwExceptionOnInvalidKey, opearation, recordDescription);
         }
 
         /// <summary>
@@ -83,7 +83,7 @@ namespace Sage.Data.CRE.Transactional
         private bool HandleError(short status, bool throwExceptionOnInvalidKey)
         {
             short dupKey = 0;
-            return Module.hs(status, dupKey, throwExceptionOnInvalidKey, "", "");
+            return Module.CheckShortStatus(status, dupKey, throwExceptionOnInvalidKey, "", "");
         }
 
         private string GetRecordDescription()
@@ -199,7 +199,7 @@ namespace Sage.Data.CRE.Transactional
 
         public bool UnlockAllRecords()
         {
-            int status = Module.ln((short)m_fileNum, (short)m_recNum, 1);
+            int status = Module.xio_unlock_records((short)m_fileNum, (short)m_recNum, 1);
             return HandleError((short)status, true, "UnlockAllRecords");
         }
 

@@ -21,8 +21,8 @@ namespace Sage.Data.CRE.Transactional
 			short group = (short)this.m_con.TransactionGroup;
 			status = Module.tsio_start_transaction(false, group);
 			message = "Error starting transaction";
-			// Mode becomes open only after the start status has gone to hs.
-			Module.hs((int)status, 0, false, message, "");
+			// Mode becomes open only after the start status has gone to CheckShortStatus.
+			Module.CheckShortStatus((int)status, 0, false, message, "");
 			this.m_mode = TransactionMode.tmOpen;
 		}
 		public IDataConnection Connection
@@ -54,7 +54,7 @@ namespace Sage.Data.CRE.Transactional
 				string message;
 				short status = Module.tsio_commit_transaction(false, group);
 				message = "Error committing transaction";
-				Module.hs((int)status, 0, false, message, "");
+				Module.CheckShortStatus((int)status, 0, false, message, "");
 				this.m_mode = TransactionMode.tmCommitted;
 				return;
 			}
@@ -73,7 +73,7 @@ namespace Sage.Data.CRE.Transactional
 				string message;
 				short status = Module.tsio_rollback_transaction(false, group);
 				message = "Error rolling back transaction";
-				Module.hs((int)status, 0, false, message, "");
+				Module.CheckShortStatus((int)status, 0, false, message, "");
 				this.m_mode = TransactionMode.tmRolledBack;
 				return;
 			}

@@ -67,7 +67,7 @@ namespace Sage.Data.CRE.Transactional
         }
 
         /// <summary>
-        /// Returns the raw status without passing it to Module.hr, so the caller must check it.
+        /// Returns the raw status without passing it to Module.CheckStatus, so the caller must check it.
         /// </summary>
         public unsafe int ActivateKey(int keyNumber, bool activate)
         {
@@ -75,11 +75,11 @@ namespace Sage.Data.CRE.Transactional
             int status;
             if (activate)
             {
-                status = Module.ko(this.DataFolder, (short)this.m_fileNum, (short)keyNumber);
+                status = Module.xio_activate_key(this.DataFolder, (short)this.m_fileNum, (short)keyNumber);
             }
             else
             {
-                status = Module.kn(this.DataFolder, (short)this.m_fileNum, (short)keyNumber);
+                status = Module.xio_deactivate_key(this.DataFolder, (short)this.m_fileNum, (short)keyNumber);
             }
             return status;
         }
@@ -94,10 +94,10 @@ namespace Sage.Data.CRE.Transactional
             // With no file open nothing happens, so a second Close makes no native call.
             if (m_fileNum != 0)
             {
-                int status = Module.kq(this.DataFolder, (short)m_fileNum);
-                // Fields reset only when Module.ja(status) is true. Otherwise m_fileNum stays set
+                int status = Module.xio_close_file(this.DataFolder, (short)m_fileNum);
+                // Fields reset only when Module.Succeeded(status) is true. Otherwise m_fileNum stays set
                 // and a later Close tries again.
-                if (Module.ja(status))
+                if (Module.Succeeded(status))
                 {
                     m_dict = null;
                     m_data = null;
@@ -107,7 +107,7 @@ namespace Sage.Data.CRE.Transactional
                     m_fileNum = 0;
                 }
                 short dupKey = 0;
-                Module.hr(status, dupKey, false, "", "");
+                Module.CheckStatus(status, dupKey, false, "", "");
             }
         }
 

@@ -55,10 +55,10 @@ namespace Sage.Data.CRE.Transactional
         {
             if (m_fileNum != 0)
             {
-                int status = Module.kq(this.DataFolder, (short)m_fileNum);
-                // State resets only when Module.ja(status) is true. Otherwise m_fileNum stays set,
+                int status = Module.xio_close_file(this.DataFolder, (short)m_fileNum);
+                // State resets only when Module.Succeeded(status) is true. Otherwise m_fileNum stays set,
                 // so a later Close retries.
-                if (Module.ja(status))
+                if (Module.Succeeded(status))
                 {
                     m_dict = null;
                     m_filename = String.Empty;
@@ -66,7 +66,7 @@ namespace Sage.Data.CRE.Transactional
                     m_fileNum = 0;
                 }
                 short dupKey = 0;
-                Module.hr(status, dupKey, false, "", "");
+                Module.CheckStatus(status, dupKey, false, "", "");
             }
         }
 

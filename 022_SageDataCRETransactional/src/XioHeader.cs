@@ -70,13 +70,13 @@ namespace Sage.Data.CRE.Transactional
         {
             string headerDescription = this.GetHeaderDescription();
             short dupKey = 0;
-            return Module.hr(status, dupKey, false, operation, headerDescription);
+            return Module.CheckStatus(status, dupKey, false, operation, headerDescription);
         }
 
         private bool HandleError(int status)
         {
             short dupKey = 0;
-            return Module.hr(status, dupKey, false, "", "");
+            return Module.CheckStatus(status, dupKey, false, "", "");
         }
 
         /// <summary>
@@ -113,7 +113,7 @@ namespace Sage.Data.CRE.Transactional
         {
             // The filter runs after the fetch, so it judges the freshly read buffer, and a
             // rejected header returns false.
-            int status = Module.lk(this.DataFolder, (short)m_fileNum, (short)m_recNum, doLock);
+            int status = Module.xio_rd_header(this.DataFolder, (short)m_fileNum, (short)m_recNum, doLock);
             bool result = HandleError(status, "FetchCurrent");
             if (result && m_filterManager.InUse())
             {
@@ -125,14 +125,14 @@ namespace Sage.Data.CRE.Transactional
 
         public unsafe void ReleaseCurrent()
         {
-            int status = Module.ll(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_free_header(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             HandleError(status, "ReleaseCurrent");
         }
 
         public void Update()
         {
             // Unlike the other calls, this one takes no data folder handle.
-            int status = Module.lm((short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_wr_header((short)m_fileNum, (short)m_recNum);
             HandleError(status, "Update");
         }
     }

@@ -76,14 +76,14 @@ namespace Sage.Data.CRE.Transactional
 
         private bool HandleError(int status, short dupKey, bool throwExceptionOnInvalidKey, string operation)
         {
-            return Module.hr(status, dupKey, throwExceptionOnInvalidKey, operation, this.GetRecordDescription());
+            return Module.CheckStatus(status, dupKey, throwExceptionOnInvalidKey, operation, this.GetRecordDescription());
         }
 
         private bool HandleError(int status, bool throwExceptionOnInvalidKey, string operation)
         {
             string recordDescription = this.GetRecordDescription();
             short dupKey = 0;
-            return Module.hr(status, dupKey, throwExceptionOnInvalidKey, operation, recordDescription);
+            return Module.CheckStatus(status, dupKey, throwExceptionOnInvalidKey, operation, recordDescription);
         }
 
         /// <summary>
@@ -93,7 +93,7 @@ namespace Sage.Data.CRE.Transactional
         private bool HandleError(int status, bool throwExceptionOnInvalidKey)
         {
             short dupKey = 0;
-            return Module.hr(status, dupKey, throwExceptionOnInvalidKey, "", "");
+            return Module.CheckStatus(status, dupKey, throwExceptionOnInvalidKey, "", "");
         }
 
         /// <summary>
@@ -125,7 +125,7 @@ namespace Sage.Data.CRE.Transactional
             // Casting to short keeps only the low 16 bits, so key numbers above 32767 arrive as
             // different or negative keys.
             short sKeyNum = (short)keyNum;
-            int status = Module.kv(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
+            int status = Module.xio_rd_next(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
             
             // With a filter active, step on in the same direction until a record passes or a fetch
             // returns a nonzero status. HandleError sees that final status, so reaching the end of
@@ -134,7 +134,7 @@ namespace Sage.Data.CRE.Transactional
             {
                 while (!m_filterManager.EvaluateRecord(this))  
                 {
-                    status = Module.kv(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
+                    status = Module.xio_rd_next(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
                     if (status != 0)
                         break;
                 }
@@ -146,13 +146,13 @@ namespace Sage.Data.CRE.Transactional
         public unsafe bool FetchPrevious(int keyNum, bool doLock)
         {
             short sKeyNum = (short)keyNum;
-            int status = Module.kw(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
+            int status = Module.xio_rd_previous(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
 
             if (m_filterManager.InUse())
             {
                 while (!m_filterManager.EvaluateRecord(this))
                 {
-                    status = Module.kw(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
+                    status = Module.xio_rd_previous(this.DataFolder, (short)m_fileNum, (short)m_recNum, sKeyNum, doLock);
                     if (status != 0)
                         break;
                 }
@@ -163,69 +163,69 @@ namespace Sage.Data.CRE.Transactional
 
         public unsafe bool FetchFirst(int keyNum, bool doLock)
         {
-            int status = Module.kx(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
+            int status = Module.xio_rd_first(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
             return HandleError(status, true, "FetchFirst");
         }
 
         public unsafe bool FetchLast(int keyNum, bool doLock)
         {
-            int status = Module.ky(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
+            int status = Module.xio_rd_last(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
             return HandleError(status, true, "FetchLast");
         }
 
         public unsafe bool FetchEQ(int keyNum, bool doLock)
         {
-            int status = Module.kz(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
+            int status = Module.xio_rd_equal(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
             // Passes false for throwExceptionOnInvalidKey, unlike the other fetches.
             return HandleError(status, false, "FetchEQ");
         }
 
         public unsafe bool FetchCurrent(int keyNum, bool doLock)
         {
-            int status = Module.lf(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
+            int status = Module.xio_rd_current(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
             return HandleError(status, true, "FetchCurrent");
         }
 
         public unsafe bool FetchGT(int keyNum, bool doLock)
         {
-            int status = Module.la(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
+            int status = Module.xio_rd_gt(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
             return HandleError(status, true, "FetchGT");
         }
 
         public unsafe bool FetchGE(int keyNum, bool doLock)
         {
-            int status = Module.lb(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
+            int status = Module.xio_rd_ge(this.DataFolder, (short)m_fileNum, (short)m_recNum, (short)keyNum, doLock);
             return HandleError(status, true, "FetchGE");
         }
 
         public unsafe bool FetchDefaults()
         {
-            int status = Module.lc(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_init_record(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             return HandleError(status, true, "FetchDefaults");
         }
 
         public unsafe bool LockRecord()
         {
-            int status = Module.ld(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_lock_record(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             return HandleError(status, true, "LockRecord");
         }
 
         public unsafe bool UnlockAllRecords()
         {
-            int status = Module.le(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_unlock_all(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             return HandleError(status, true, "UnlockAllRecords");
         }
 
         public unsafe void Clear()
         {
             // Same native call as FetchDefaults, but the result is not returned.
-            int status = Module.lc(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_init_record(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             HandleError(status, true, "Clear");
         }
 
         public unsafe void Delete()
         {
-            int status = Module.li(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            int status = Module.xio_del_record(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             HandleError(status, true, "Delete");
         }
 
@@ -248,7 +248,7 @@ namespace Sage.Data.CRE.Transactional
 
             if (list == null)
             {
-                Module.ks(this.DataFolder, (short) this.m_fileNum, policy);
+                Module.xio_set_file_rls(this.DataFolder, (short) this.m_fileNum, policy);
             }
             else
             {
@@ -262,7 +262,7 @@ namespace Sage.Data.CRE.Transactional
                     // one fails.
                     int authorizationNumber = (int)list[index];
 
-                    short authStatus = (short)Module.kt(this.DataFolder, (short) this.m_fileNum,
+                    short authStatus = (short)Module.xio_set_auth_rls(this.DataFolder, (short) this.m_fileNum,
                         (short) authorizationNumber, policy);
 
                     // Throw exception if there is an error.
@@ -274,7 +274,7 @@ namespace Sage.Data.CRE.Transactional
         public override unsafe void ClearFilter()
         {
             // The native filter state is cleared before the base class state.
-            Module.iu(this.DataFolder, (short)m_fileNum, (short)m_recNum);
+            Module.xio_clear_filter(this.DataFolder, (short)m_fileNum, (short)m_recNum);
             base.ClearFilter();
         }
 

@@ -24,10 +24,10 @@ namespace Sage.Data.CRE.Transactional
 			{
 				// The cast is unchecked, so a group number of 40000 is passed as -25536.
 				short group = (short)this.m_con.TransactionGroup;
-				int status = Module.lo(this.DataFolder, group);
+				int status = Module.xio_start_transaction(this.DataFolder, group);
 				string message = "Error starting transaction";
-				// Mode becomes open only after the start status has gone to hr.
-				Module.hr(status, 0, false, message, "");
+				// Mode becomes open only after the start status has gone to CheckStatus.
+				Module.CheckStatus(status, 0, false, message, "");
 				this.m_mode = TransactionMode.tmOpen;
 				return;
 			}
@@ -60,9 +60,9 @@ namespace Sage.Data.CRE.Transactional
 			// commit is checked the same way.
 			if (Module.tsio_is_in_transaction(group))
 			{
-				int status = Module.lp(this.DataFolder, group);
+				int status = Module.xio_commit_transaction(this.DataFolder, group);
 				string message = "Error committing transaction";
-				Module.hr(status, 0, false, message, "");
+				Module.CheckStatus(status, 0, false, message, "");
 				this.m_mode = TransactionMode.tmCommitted;
 				return;
 			}
@@ -78,9 +78,9 @@ namespace Sage.Data.CRE.Transactional
 			short group = (short)this.m_con.TransactionGroup;
 			if (Module.tsio_is_in_transaction(group))
 			{
-				int status = Module.lq(this.DataFolder, group);
+				int status = Module.xio_rollback_transaction(this.DataFolder, group);
 				string message = "Error rolling back transaction";
-				Module.hr(status, 0, false, message, "");
+				Module.CheckStatus(status, 0, false, message, "");
 				this.m_mode = TransactionMode.tmRolledBack;
 				return;
 			}

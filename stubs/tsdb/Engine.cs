@@ -105,7 +105,7 @@ namespace tsdb
             return OK;
         }
 
-        public static unsafe int kq(void* folder, short fileNum) { return tsio_cls_file(fileNum); }
+        public static unsafe int xio_close_file(void* folder, short fileNum) { return tsio_cls_file(fileNum); }
 
         /// <summary>
         /// Copies the dictionary into a new store for the gateway name, stamps the file code and
@@ -168,9 +168,9 @@ namespace tsdb
 
         public static short tsio_commit_transaction(bool exclusive, short group) { return EndTransaction(group, "COMMIT"); }
         public static short tsio_rollback_transaction(bool exclusive, short group) { return EndTransaction(group, "ROLLBACK"); }
-        public static unsafe int lo(void* folder, short group) { return tsio_start_transaction(false, group); }
-        public static unsafe int lp(void* folder, short group) { return tsio_commit_transaction(false, group); }
-        public static unsafe int lq(void* folder, short group) { return tsio_rollback_transaction(false, group); }
+        public static unsafe int xio_start_transaction(void* folder, short group) { return tsio_start_transaction(false, group); }
+        public static unsafe int xio_commit_transaction(void* folder, short group) { return tsio_commit_transaction(false, group); }
+        public static unsafe int xio_rollback_transaction(void* folder, short group) { return tsio_rollback_transaction(false, group); }
 
         private static short EndTransaction(short group, string end)
         {
@@ -279,7 +279,7 @@ namespace tsdb
             return OK;
         }
 
-        public static unsafe int iu(void* folder, short fileNum, short recNum) { return xio_set_filter(fileNum, recNum, null); }
+        public static unsafe int xio_clear_filter(void* folder, short fileNum, short recNum) { return xio_set_filter(fileNum, recNum, null); }
         public static short tsio_clear_filter(short fileNum, short recNum) { return (short)xio_set_filter(fileNum, recNum, null); }
 
         private static Buffer Buf(OpenFile f, char kind, short num)
@@ -319,14 +319,14 @@ namespace tsdb
 
         private enum Op { First, Last, Next, Previous, EQ, GE, GT, Current }
 
-        public static unsafe int kx(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.First, doLock); }
-        public static unsafe int ky(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Last, doLock); }
-        public static unsafe int kv(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Next, doLock); }
-        public static unsafe int kw(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Previous, doLock); }
-        public static unsafe int kz(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.EQ, doLock); }
-        public static unsafe int lb(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.GE, doLock); }
-        public static unsafe int la(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.GT, doLock); }
-        public static unsafe int lf(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Current, doLock); }
+        public static unsafe int xio_rd_first(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.First, doLock); }
+        public static unsafe int xio_rd_last(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Last, doLock); }
+        public static unsafe int xio_rd_next(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Next, doLock); }
+        public static unsafe int xio_rd_previous(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Previous, doLock); }
+        public static unsafe int xio_rd_equal(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.EQ, doLock); }
+        public static unsafe int xio_rd_ge(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.GE, doLock); }
+        public static unsafe int xio_rd_gt(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.GT, doLock); }
+        public static unsafe int xio_rd_current(void* folder, short f, short r, short key, bool doLock) { return Fetch(f, r, key, Op.Current, doLock); }
         public static short tsio_rd_first(short f, short r, short key, short doLock) { return (short)Fetch(f, r, key, Op.First, doLock != 0); }
         public static short tsio_rd_next(short f, short r, short key, short doLock) { return (short)Fetch(f, r, key, Op.Next, doLock != 0); }
         public static short tsio_rd_previous(short f, short r, short key, short doLock) { return (short)Fetch(f, r, key, Op.Previous, doLock != 0); }
@@ -417,7 +417,7 @@ namespace tsdb
             return Enumerable.Range(1, Convert.ToInt32(k["NUM_FIELDS"])).Select(i => Convert.ToInt32(k["FIELD_NUM_" + i])).ToArray();
         }
 
-        public static unsafe int lc(void* folder, short f, short r) { return tsio_init_record(f, r); }
+        public static unsafe int xio_init_record(void* folder, short f, short r) { return tsio_init_record(f, r); }
 
         /// <summary>Fills the buffer with each field's default and leaves no current record.</summary>
         public static short tsio_init_record(short fileNum, short recNum)
@@ -465,7 +465,7 @@ namespace tsdb
             return OK;
         }
 
-        public static unsafe int li(void* folder, short f, short r) { return tsio_del_record(f, r); }
+        public static unsafe int xio_del_record(void* folder, short f, short r) { return tsio_del_record(f, r); }
 
         /// <summary>Deletes the current record; the position stays, so Next and Previous go on from it.</summary>
         public static short tsio_del_record(short fileNum, short recNum)
@@ -492,7 +492,7 @@ namespace tsdb
             return locks.TryGetValue(f.Store.Path + "|" + table + "|" + pos, out holder) && holder != fileNum;
         }
 
-        public static unsafe int ld(void* folder, short f, short r) { return tsio_lock_record(f, r); }
+        public static unsafe int xio_lock_record(void* folder, short f, short r) { return tsio_lock_record(f, r); }
 
         public static short tsio_lock_record(short fileNum, short recNum)
         {
@@ -505,10 +505,10 @@ namespace tsdb
             return OK;
         }
 
-        public static unsafe int le(void* folder, short f, short r) { return ln(f, r, 1); }
+        public static unsafe int xio_unlock_all(void* folder, short f, short r) { return xio_unlock_records(f, r, 1); }
 
         /// <summary>Releases the locks this file handle holds on the record type's records.</summary>
-        public static int ln(short fileNum, short recNum, int all)
+        public static int xio_unlock_records(short fileNum, short recNum, int all)
         {
             OpenFile f;
             if (!files.TryGetValue(fileNum, out f)) return FILE_NOT_OPEN;
@@ -517,10 +517,10 @@ namespace tsdb
             return OK;
         }
 
-        /// <summary>Record-level security policy for the whole file (ks) or one authorization (kt), kept per file handle; the stand-in holds no user authorizations, so no record is hidden by it.</summary>
-        public static unsafe int ks(void* folder, short fileNum, int policy) { return kt(folder, fileNum, 0, policy); }
+        /// <summary>Record-level security policy for the whole file (xio_set_file_rls) or one authorization (xio_set_auth_rls), kept per file handle; the stand-in holds no user authorizations, so no record is hidden by it.</summary>
+        public static unsafe int xio_set_file_rls(void* folder, short fileNum, int policy) { return xio_set_auth_rls(folder, fileNum, 0, policy); }
 
-        public static unsafe int kt(void* folder, short fileNum, short auth, int policy)
+        public static unsafe int xio_set_auth_rls(void* folder, short fileNum, short auth, int policy)
         {
             OpenFile f;
             if (!files.TryGetValue(fileNum, out f)) return FILE_NOT_OPEN;
@@ -533,9 +533,9 @@ namespace tsdb
 
         #region headers
 
-        public static unsafe int lk(void* folder, short f, short h, bool doLock) { return tsio_rd_header(f, h, (short)(doLock ? 1 : 0)); }
-        public static unsafe int ll(void* folder, short f, short h) { return tsio_free_header(f, h); }
-        public static int lm(short f, short h) { return tsio_wr_header(f, h); }
+        public static unsafe int xio_rd_header(void* folder, short f, short h, bool doLock) { return tsio_rd_header(f, h, (short)(doLock ? 1 : 0)); }
+        public static unsafe int xio_free_header(void* folder, short f, short h) { return tsio_free_header(f, h); }
+        public static int xio_wr_header(short f, short h) { return tsio_wr_header(f, h); }
 
         /// <summary>Reads the header row into its buffer; a header never written reads as defaults.</summary>
         public static short tsio_rd_header(short fileNum, short headNum, short doLock)
@@ -577,8 +577,8 @@ namespace tsdb
 
         #region keys
 
-        public static unsafe int ko(void* folder, short fileNum, short key) { return SetKey(fileNum, key, true); }
-        public static unsafe int kn(void* folder, short fileNum, short key) { return SetKey(fileNum, key, false); }
+        public static unsafe int xio_activate_key(void* folder, short fileNum, short key) { return SetKey(fileNum, key, true); }
+        public static unsafe int xio_deactivate_key(void* folder, short fileNum, short key) { return SetKey(fileNum, key, false); }
 
         private static int SetKey(short fileNum, short key, bool activate)
         {
