@@ -29,7 +29,7 @@ namespace Sage.Windows.Forms.AOF
 			FilterRows = new ArrayList();
 			foreach (FilterRow row in filter.FilterRows)
 			{
-					FilterRows.Add((FilterRow)new FilterRow(row));
+					FilterRows.Add(new FilterRow(row));
 			}
 		}
 

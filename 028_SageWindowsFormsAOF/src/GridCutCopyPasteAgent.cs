@@ -312,7 +312,7 @@ namespace Sage.Windows.Forms.AOF
                 // finishes the paste.
                 if (_newRowsPasted > 0)
                 {
-                    ((GridDataBoundGrid)_grid).Binder.EndEdit();
+                    _grid.Binder.EndEdit();
                 }
             }
             finally

@@ -472,7 +472,7 @@ namespace Sage.Windows.Forms.AOF
 			// The word is replaced at the character position recorded when it was found, so the
 			// cell text must not have changed since the check.
 			this._spellChecker.ReplaceStringWord(this._sid, ref text, 
-				(int)this._grid.Model[word.Row, word.Col].Text.Length, (int)word.Cursor, newWord);
+				this._grid.Model[word.Row, word.Col].Text.Length, word.Cursor, newWord);
 
 			this._grid.Model[word.Row, word.Col].Text = (string)text;
 

@@ -119,7 +119,7 @@ namespace Sage.Windows.Forms.AOF
 				if(watermarkFormattedCodeString.Length!=0)
 				{  //we need this condition because margin is being set even if the watermark isn't included in the user defined style set
 					watermarkInsert +=  String.Format("int margin = 0;\r\n\t\t");
-					watermarkInsert += String.Format("{0}.BackgroundImage = ImageBuilder.BuildImage({1}, {3}.GetCellRenderer({4}, {5}).GetCellClientRectangle({4}, {5}, {0}, true), {0}.Font.GdipFont, {0}.Interior.ForeColor, {0}.Interior.BackColor, StringAlignment.{2}, {6}, ref margin);", StyleInfo, watermarkFormattedCodeString, ((StringAlignment)((StyleFilter)_criteria[x]).WatermarkAlignment).ToString(), Grid, RowIndex, ColIndex,WaterMarks);
+					watermarkInsert += String.Format("{0}.BackgroundImage = ImageBuilder.BuildImage({1}, {3}.GetCellRenderer({4}, {5}).GetCellClientRectangle({4}, {5}, {0}, true), {0}.Font.GdipFont, {0}.Interior.ForeColor, {0}.Interior.BackColor, StringAlignment.{2}, {6}, ref margin);", StyleInfo, watermarkFormattedCodeString, ((StyleFilter)_criteria[x]).WatermarkAlignment.ToString(), Grid, RowIndex, ColIndex,WaterMarks);
 					if(((StyleFilter)_criteria[x]).WatermarkAlignment == StringAlignment.Far)
 					{
 						watermarkInsert += String.Format("\r\n\t\t{0}.TextMargins.Right = margin;", StyleInfo);

@@ -409,7 +409,7 @@ namespace Sage.Presentation.CRE
                 // Only bits below classNames.Length are counted.
                 for (short bit = 0; bit < classNames.Length; bit++)
                 {
-                    if ((code_in & (1 << (short)bit)) != 0)
+                    if ((code_in & (1 << bit)) != 0)
                         numDerivedCodes++;
                 }
 
@@ -449,7 +449,7 @@ namespace Sage.Presentation.CRE
 
 				string fullFileName = (string)dr["FULLNAME"];
 				string message = string.Format("{0} {1} {2} may be corrupt.{3}{3}Use File Doctor.{3}{3}{4}", fileExtensionHack, fileDescription, 
-					"data file", Environment.NewLine, (string)fullFileName);
+					"data file", Environment.NewLine, fullFileName);
 				throw new ResolveGeneralException(this, message);
 			}
 		}

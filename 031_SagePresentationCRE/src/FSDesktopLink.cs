@@ -231,7 +231,7 @@ namespace Sage.Presentation.CRE
                 {}
                 CurrentConnectionInfo.SetAccountingInfo(new AccountingConnectionInfo(dpath, userid, password));
             }
-            return (IFormattingService)new FormattingService();            
+            return new FormattingService();            
         }
 
         private void FSDesktopLink_DocumentComplete(object sender, AxSHDocVw.DWebBrowserEvents2_DocumentCompleteEvent e)

@@ -434,7 +434,7 @@ namespace Sage.Windows.Forms.AOF.Design
 			{
 				if (AgentList.GetItemChecked(i))
 				{
-					IComponent component = (IComponent) _sourceComponent.Container.Components[(string) AgentList.Items[i]];
+					IComponent component = _sourceComponent.Container.Components[(string) AgentList.Items[i]];
 					
 					// Properties are set by name through reflection, so agents lacking a Grid,
 					// SettingsCoordinator or ControlColumns property are simply skipped.
@@ -459,7 +459,7 @@ namespace Sage.Windows.Forms.AOF.Design
 						controlProp.SetValue(component,_sourceComponent.ControlColumnsName,null);
 					}
 	  	
-					_sourceComponent.ActivationPipeline.Add((IComponent) _sourceComponent.Container.Components[(string) AgentList.Items[i]]);
+					_sourceComponent.ActivationPipeline.Add(_sourceComponent.Container.Components[(string) AgentList.Items[i]]);
 				}
 			}
 			

@@ -375,7 +375,7 @@ namespace Sage.Windows.Forms.AOF.Design
 				((GridBinder) _sourceComponent).GridControl=(GridDataBoundGrid) _sourceComponent.Site.Container.Components[GridCombo.Text];
 			}
 
-			IDesignerHost host = (IDesignerHost)((IServiceProvider)_sourceComponent.Site).GetService(typeof(IDesignerHost));
+			IDesignerHost host = (IDesignerHost)_sourceComponent.Site.GetService(typeof(IDesignerHost));
 			_sourceComponent.Site.Container.Add(_sourceComponent);
 
 			BinderEngine.ConnectionType ct=BinderEngine.ConnectionType.System;

@@ -143,12 +143,12 @@ namespace Sage.Windows.Forms.AOF.Design
 				extender.SetColumnName(control, dataRow["BaseColumnName"]);
 				extender.SetMappingName(control, dataRow["ColumnName"]);
 				extender.SetTableName(control, table.TableName);
-				extender.SetSourceTableName(control, (object)table.TableName);
+				extender.SetSourceTableName(control, table.TableName);
 
 				extender.SetColumnName(label, dataRow["BaseColumnName"]);
 				extender.SetMappingName(label, dataRow["ColumnName"]);
 				extender.SetTableName(label, table.TableName);
-				extender.SetSourceTableName(label, (object)table.TableName);
+				extender.SetSourceTableName(label, table.TableName);
 				
 			}
 		}
@@ -293,7 +293,7 @@ namespace Sage.Windows.Forms.AOF.Design
 
 			if(control is TextBox)
 			{
-				((TextBoxBase)(TextBox)control).MaxLength = (int)dataRow["ColumnSize"];
+				((TextBox)control).MaxLength = (int)dataRow["ColumnSize"];
 			}
 				
 
