@@ -100,8 +100,7 @@ namespace Sage.Windows.Forms.AOF
                     FormattingService service = new FormattingService();
                     foreach (GridBoundColumn column in _grid.GridBoundColumns)
                     {
-                        string head = service.ReplaceRawDescriptions(column.HeaderText);
-                        column.HeaderText = head;
+                        column.HeaderText = service.ReplaceRawDescriptions(column.HeaderText);
                     }
                 }
                 catch { }

@@ -45,8 +45,7 @@ namespace Sage.Windows.Forms.AOF
 		public Assembly Compile()
 		{
 			GenerateStatements();
-			CodeNamespace nms = GenerateCode();
-			return CompileCode(nms);
+			return CompileCode(GenerateCode());
 		}
 		
 		#region Control Functions
@@ -350,9 +349,7 @@ namespace Sage.Windows.Forms.AOF
 		{			
 			Stream helperStream = this.GetType().Assembly.GetManifestResourceStream("Sage.Windows.Forms.AOF.StringComparer.cs");
 			TextReader reader = new StreamReader(helperStream);
-			string helperCode = reader.ReadToEnd();
-		
-			return helperCode;
+			return reader.ReadToEnd();
 		}
 		
 		#endregion		

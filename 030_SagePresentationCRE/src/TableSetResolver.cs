@@ -193,8 +193,7 @@ namespace Sage.Presentation.CRE
 
 						// the user may not create this file
 						e.Cancel = true;
-						string mess = ex.Message;
-						MessageBox.Show(askName,mess,"", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+						MessageBox.Show(askName,ex.Message,"", MessageBoxButtons.OK, MessageBoxIcon.Warning);
 					}
 
 					// Prompt
