@@ -250,7 +250,7 @@ namespace Sage.Windows.Forms.AOF
 				{
 					exitloop = true;
 				}
-				else if((result & 0x40) == 0x40)
+				else if((result & COMPLETE) == COMPLETE)
 				{
 					exitloop = true;
 				

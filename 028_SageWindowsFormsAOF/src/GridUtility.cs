@@ -157,7 +157,7 @@ namespace Sage.Windows.Forms.AOF
 				}
 			}
 
-			int singleColumnIndex = -1;
+			int singleColumnIndex = UndefinedRowCol;
 
 			foreach (GridRangeInfo range in modelSelections.Ranges)
 			{
@@ -192,7 +192,7 @@ namespace Sage.Windows.Forms.AOF
 						// Only the first one-cell range becomes SingleCell; a later one-cell range
 						// falls through to CellsInColumn, and becomes GridSection if it lies in a
 						// different column.
-						if (range.Left == range.Right && range.Top == range.Bottom && singleColumnIndex == -1)
+						if (range.Left == range.Right && range.Top == range.Bottom && singleColumnIndex == UndefinedRowCol)
 						{
 							selectionState = GridSelectionState.SingleCell;
 							singleColumnIndex = range.Left;
@@ -200,7 +200,7 @@ namespace Sage.Windows.Forms.AOF
 						else if (range.Left == range.Right)
 						{
 							selectionState = GridSelectionState.CellsInColumn;
-							if (singleColumnIndex == -1)
+							if (singleColumnIndex == UndefinedRowCol)
 							{
 								singleColumnIndex = range.Left;
 							}

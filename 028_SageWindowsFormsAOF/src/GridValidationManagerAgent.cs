@@ -814,8 +814,8 @@ namespace Sage.Windows.Forms.AOF
 					_grid.CurrentCell.Exception = null;
 
 					_grid.CurrentCell.RejectChanges();
-					SendMessage(_grid.Handle, WM_KEYDOWN, (IntPtr)27, IntPtr.Zero);
-					SendMessage(_grid.Handle, WM_KEYUP, (IntPtr)27, IntPtr.Zero);
+					SendMessage(_grid.Handle, WM_KEYDOWN, (IntPtr)ESC, IntPtr.Zero);
+					SendMessage(_grid.Handle, WM_KEYUP, (IntPtr)ESC, IntPtr.Zero);
 				}
 			}
 			// Normal validation takes place, cancel is false and the control loses focus
