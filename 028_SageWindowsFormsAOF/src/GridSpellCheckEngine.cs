@@ -277,13 +277,13 @@ namespace Sage.Windows.Forms.AOF
 							this._grid.Model[misWord.Row, misWord.Col], true);
 
 						// Need to get all of the text needed to compute the cell rectangle points
-						string text2 = this._grid.Model[misWord.Row, misWord.Col].Text;
+						string cellText = this._grid.Model[misWord.Row, misWord.Col].Text;
 
 						string fontName = this._grid.Model[misWord.Row, misWord.Col].Font.Facename;
 						float fontSize = this._grid.Model[misWord.Row, misWord.Col].Font.Size;
 
 						// Compute the morse points for the rectangle. This works for both 1 and 2 line grids.
-						misWord.CalculatePoints(this._grid.CreateGraphics(), rect, text2, fontName, fontSize);
+						misWord.CalculatePoints(this._grid.CreateGraphics(), rect, cellText, fontName, fontSize);
 						
 						// Get and add suggestions
 						GetSuggestions(misWord);

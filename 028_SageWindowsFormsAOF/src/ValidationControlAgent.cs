@@ -606,8 +606,8 @@ namespace Sage.Windows.Forms.AOF
 				{
 					// OnValidating is looked up on Control so it resolves for any container type
 					// without a derived override.
-					Control tempPP = new Control();
-					mi = tempPP.GetType().GetMethod("OnValidating", BindingFlags.Instance | BindingFlags.NonPublic);
+					Control plainControl = new Control();
+					mi = plainControl.GetType().GetMethod("OnValidating", BindingFlags.Instance | BindingFlags.NonPublic);
 					mi.Invoke(nextControl, new object[] {cea});
 				}
 			}
