@@ -164,15 +164,15 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
         /// <summary>
         /// Indicates whether wizard went through all its elements or not
         /// </summary>
-        private bool _bWizardComeplete = false;
+        private bool _bWizardComplete = false;
         /// <summary>
         /// Indicates whether wizard went through all its elements or not
         /// </summary>
         [Browsable(false)]
         public bool WizardCompleted
         {
-            get { return _bWizardComeplete; }
-            set { _bWizardComeplete = value; }
+            get { return _bWizardComplete; }
+            set { _bWizardComplete = value; }
         }
 
 		/// <summary>

@@ -23,11 +23,11 @@ namespace Sage.Windows.Forms.CRE
 
         protected override void CreateThread(object Object)
         {
-            ReviewPageUIElement reviewUIElment;
+            ReviewPageUIElement reviewUIElement;
 
             // The argument must be a ReviewPageUIElement or this cast throws InvalidCastException.
-            reviewUIElment = (ReviewPageUIElement)Object;
-            _thread = new Thread(new ThreadStart(reviewUIElment.GetCount));
+            reviewUIElement = (ReviewPageUIElement)Object;
+            _thread = new Thread(new ThreadStart(reviewUIElement.GetCount));
             _thread.Name = "Count";
             _thread.IsBackground = false;
         }

@@ -303,13 +303,13 @@ namespace Sage.Windows.Forms.Shared
 				{
 					// Only reached after an initializing pass has stored a minimum; unboxing a
 					// missing entry would throw.
-					int nMinumumWidth = (int)_minimumDropdownWidths[combo];
-					if (nDropDownWidth > nMinumumWidth)
+					int nMinimumWidth = (int)_minimumDropdownWidths[combo];
+					if (nDropDownWidth > nMinimumWidth)
 					{
 						// The result is negative, so the width shrinks toward the larger of the
 						// stored minimum and the combo width. AdjustLastColumnWidth may shrink it
 						// by less, and the real change is what gets added back.
-						int nChange = Math.Max(nMinumumWidth, combo.Width) - nDropDownWidth;
+						int nChange = Math.Max(nMinimumWidth, combo.Width) - nDropDownWidth;
 						// shrink the columns
 						nChange = AdjustLastColumnWidth(columnWidths, nChange, nDefaultColWidth);
 						nDropDownWidth += nChange;

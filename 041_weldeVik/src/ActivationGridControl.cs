@@ -583,8 +583,8 @@ namespace weldeVik
 							if(_baseDataBoundGrid.CurrentCell.RowIndex != nRow)
 								_baseDataBoundGrid.CurrentCell.EndEdit();
 
-							GridRangeInfo nRangInfo = GridRangeInfo.Cell(nRow, nCol);
-							_cellRect = this._baseDataBoundGrid.ViewLayout.RangeInfoToRectangle(nRangInfo, true, GridCellSizeKind.ActualSize);
+							GridRangeInfo rangeInfo = GridRangeInfo.Cell(nRow, nCol);
+							_cellRect = this._baseDataBoundGrid.ViewLayout.RangeInfoToRectangle(rangeInfo, true, GridCellSizeKind.ActualSize);
 							SizeF sizingText;
 							using (Graphics g = CreateGraphics())
 							{

@@ -373,8 +373,8 @@ namespace Sage.Data.File {
             {
                 // Example: {"\", "a", "b"} combines to "\a\b\", which is the inverse of the
                 // getter.
-                string concatinatedDirectories = CombineDirectories(value);
-                FullName = MakePath(_vol, concatinatedDirectories, _bn, _ext);
+                string concatenatedDirectories = CombineDirectories(value);
+                FullName = MakePath(_vol, concatenatedDirectories, _bn, _ext);
 
             }
             // Example: "\a\b\" splits to {"\", "a", "b"}.

@@ -24,7 +24,7 @@ namespace Sage.UI.Help
         private const int DROP_SHADOW_ALPHA_LEVEL     =      8;
         private const int FINAL_SIZE_ADJUSTMENT       =      2;
         private const int SIZE_ADJUSTMENTS_COMPLETE   =      3;
-        private const int OFF_SCREEN_COORDINANT       =  -3000;
+        private const int OFF_SCREEN_COORDINATE       =  -3000;
         private const int MAX_WINDOW_WIDTH            =    300;
 
         private Point _position = new Point();
@@ -120,7 +120,7 @@ namespace Sage.UI.Help
         {
             // BLAG:  In Windows XP, the window remains visible when the window
             // is positioned off-visible area.
-            Location = new Point(OFF_SCREEN_COORDINANT, OFF_SCREEN_COORDINANT);
+            Location = new Point(OFF_SCREEN_COORDINATE, OFF_SCREEN_COORDINATE);
             // Sizing and final placement happen only after the document completes, and until then
             // the form stays parked off screen.
             _browser.DocumentComplete += new DWebBrowserEvents2_DocumentCompleteEventHandler(OnDocumentComplete);
