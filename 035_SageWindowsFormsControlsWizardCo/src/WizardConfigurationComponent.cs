@@ -493,7 +493,7 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
         /// </summary>
 		public void UpdateAreaText(WizardElementProperties wizProp)
 		{
-            IElement objIElement = (IElement)wizProp.GetIElementObject();
+            IElement objIElement = wizProp.GetIElementObject();
             if (objIElement is IElementTitle)
             {
                 this.ContentDescription.ContentTitle = ((IElementTitle)objIElement).Title;

@@ -99,7 +99,7 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 			for (int iPos = 0; iPos < nSize; ++iPos)
 			{
 				navLink
-					= ( NavigationLink )this.NavigationLinks[ iPos ]; 
+					= this.NavigationLinks[ iPos ]; 
 				// A new root is made when we are not inside a group, the link is top-level, or the
 				// parent text changes. Sub-links that follow an already-grouped run with the same
 				// parent text add nothing here.
@@ -186,7 +186,7 @@ namespace Sage.Windows.Forms.Controls.WizardComponent
 			for (int ix = 0; ix < nSize; ++ix)
 			{
 				navLink
-						= ( NavigationLink )this.NavigationLinks[ ix ];   
+						= this.NavigationLinks[ ix ];   
                         
 				if (navLink.ParentLinkText == (sParentLink)
 					&& (true == navLink.SubLevelElement))

@@ -41,7 +41,7 @@ namespace Sage.Data.File
 
       public bool VisitDirectory_Begin(FileContext context)
       {
-        DirectoryNode dir = (DirectoryNode)context.Directory;
+        DirectoryNode dir = context.Directory;
         string basename = dir.ID;
         // A "**" segment can match any depth, so the parent is searched recursively and nothing
         // below is visited.

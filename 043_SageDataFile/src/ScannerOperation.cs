@@ -103,7 +103,7 @@ namespace Sage.Data.File
         protected void JournalizeNodes(IFileSystemNode[] nodes)
         {
             Journal.IncrementLevel(JournalLevel.Verbose);
-            if (((object)nodes == null) || (nodes.Length == 0))
+            if ((nodes == null) || (nodes.Length == 0))
             {
                 Journal.Message("None", JournalLevel.Verbose);
             }

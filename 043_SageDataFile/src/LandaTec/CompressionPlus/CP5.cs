@@ -213,11 +213,11 @@ namespace LandaTec.CompressionPlus {
 			/// handling.
 			/// </summary>
 			internal short OnError (CPRINTDATA data) {
-				return (short)ETCP_YOU_DO_IT;
+				return ETCP_YOU_DO_IT;
 			}
 
 			internal short OnQuery (CPRINTDATA data) {
-				return (short)ETCP_YOU_DO_IT;
+				return ETCP_YOU_DO_IT;
 			}
 
 			/// <summary>
@@ -241,7 +241,7 @@ namespace LandaTec.CompressionPlus {
 						return ETCP_I_DID_IT;
 				}
 
-				return (short)ETCP_YOU_DO_IT;
+				return ETCP_YOU_DO_IT;
 			}
 
 			public void Dispose () {
