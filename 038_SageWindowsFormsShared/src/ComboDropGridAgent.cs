@@ -335,8 +335,7 @@ namespace Sage.Windows.Forms.Shared
 
 		private static int GetMaxRequiredColumnWidth(GridListControl gridList, IComboDropGridDataProvider provider, int nCol, Graphics g)
 		{
-			int nWideCharWidth = ComboDropGridAgent.GetColumnWidthForChar('W', gridList, provider.GetMaxColumnWidth(gridList.Grid.Model[0, nCol].Text), g);
-			return nWideCharWidth;
+			return ComboDropGridAgent.GetColumnWidthForChar('W', gridList, provider.GetMaxColumnWidth(gridList.Grid.Model[0, nCol].Text), g);
 		}
 
 		private static int GetDefaultColumnWidth(GridListControl gridList, IComboDropGridDataProvider provider, int nCol, Graphics g)

@@ -48,8 +48,7 @@ namespace Sage.Data.File
                 if( index != -1 && index + 1 < dirs.Length )
                 {
                     string tmpPath = Path.Combine( dirs[index], dirs[index + 1] );
-                    FileSystemName tmpName = FileSystemName.CreateDirectoryName( tmpPath );
-                    return tmpName;
+                    return FileSystemName.CreateDirectoryName( tmpPath );
                 }
             }
             return null;

@@ -410,8 +410,7 @@ namespace Sage.Data.File {
 		{
 			// The cast picks the two-argument overload. The Path setter adds a trailing separator,
 			// so "C:\a" becomes the folder "C:\a\".
-			FileSystemName dirName = new FileSystemName(name, (string) null);
-			return dirName;
+			return new FileSystemName(name, (string) null);
 		}
 
 		/// <summary>

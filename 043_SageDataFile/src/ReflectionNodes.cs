@@ -55,14 +55,12 @@ namespace Sage.Data.File
 			// Sets to true in attribute table contains the key, false does not.
 			private bool ShouldSkip(IFileSystemNode node)
 			{
-				bool val = node.FlagAttribute("SKIP");
-				return val;
+				return node.FlagAttribute("SKIP");
 			}
 			
 			private bool IsVirtual(IFileSystemNode node)
 			{
-				bool val = node.FlagAttribute("VIRTUAL");
-				return val;
+				return node.FlagAttribute("VIRTUAL");
 			}
 			
 			private bool HasNonVirtualChildren(DirectoryNode node)
