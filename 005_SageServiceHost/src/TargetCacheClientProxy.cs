@@ -117,8 +117,8 @@ namespace Sage.ServiceHost
 
 				// Adding the same object again yields the same key, so its stored entry is
 				// replaced.
-				string targtHashKey = BuildTargetHashKey( realTarget );
-				string uri = _urlBuilder.GetTargetUri( msgId, targtHashKey );
+				string targetHashKey = BuildTargetHashKey( realTarget );
+				string uri = _urlBuilder.GetTargetUri( msgId, targetHashKey );
 
 				InfoTrace.WriteLine( this, "Marshalling target;  uri={0}", uri );
 				// The object is published under its URI before the host is sent its URL.
@@ -131,9 +131,9 @@ namespace Sage.ServiceHost
 				else if( realTarget is IMessageTarget )
 					qualifiedTypeName = "Sage.Messaging.IMessageTarget";
 
-				SendMessage( "__ServiceHost.ParamValue.OperationType.AddRunningTarget", msgId, targtHashKey, qualifiedTypeName );
+				SendMessage( "__ServiceHost.ParamValue.OperationType.AddRunningTarget", msgId, targetHashKey, qualifiedTypeName );
 
-				targetDictionary[ targtHashKey ] = realTarget;
+				targetDictionary[ targetHashKey ] = realTarget;
 			}
 
 			public void Remove( string msgId, System.MarshalByRefObject realTarget )
@@ -144,20 +144,20 @@ namespace Sage.ServiceHost
 
 				if( targets != null )
 				{
-					string targtHashKey = BuildTargetHashKey( realTarget );
+					string targetHashKey = BuildTargetHashKey( realTarget );
 
 					if( realTarget != null )
 					{
-						string uri = _urlBuilder.GetTargetUri( msgId, targtHashKey );
+						string uri = _urlBuilder.GetTargetUri( msgId, targetHashKey );
 
 						InfoTrace.WriteLine( this, "Disconnecting target;  uri={0}", uri );
 
 						// The host is told before the object is disconnected and dropped from the
 						// cache.
-						SendMessage( "__ServiceHost.ParamValue.OperationType.RemoveRunningTarget", msgId, targtHashKey );
+						SendMessage( "__ServiceHost.ParamValue.OperationType.RemoveRunningTarget", msgId, targetHashKey );
 
 						RemotingServices.Disconnect( realTarget );
-						targets.Remove( targtHashKey );
+						targets.Remove( targetHashKey );
 
 						// Empty per-message dictionaries are removed, so _msgDictionary only keeps
 						// message ids that still have targets.
