@@ -146,9 +146,9 @@ namespace Sage.AOF
 
 		private bool OnBeforeActivate()
 		{
-			// Despite its name, true here means activation should go ahead, and that is also the
-			// result when nobody subscribes.
-			bool wasCanceled = true;
+			// True means activation should go ahead, and that is also the result when nobody
+			// subscribes.
+			bool proceed = true;
 
 			// fire the "Before" event
 			if ( Activating != null )
@@ -156,10 +156,10 @@ namespace Sage.AOF
 				ActivatingAgentEventArgs before = new ActivatingAgentEventArgs( this.workingSet );
 				Activating( this, before );
 
-				wasCanceled = !before.CancelActivate;
+				proceed = !before.CancelActivate;
 			}
 
-			return wasCanceled;
+			return proceed;
 		}
 
 		private void OnAfterActivate()

@@ -24,7 +24,7 @@ public class SortableDataView :
     private IBindingList _bindingListView = null;
     private IList _listView = null;
     private ITypedList _typedListView = null;
-    private ListChangedEventHandler versionChangedEvent = null;
+    private ListChangedEventHandler _listChanged = null;
     private ListSortDirection _listSortDirection;
 
     private bool _sorted = false;
@@ -151,9 +151,9 @@ public class SortableDataView :
         }
 
         // A Reset event tells bound controls to reread every row.
-        if(versionChangedEvent != null)
+        if(_listChanged != null)
         {
-            versionChangedEvent(
+            _listChanged(
                 this,
                 new ListChangedEventArgs(
                 ListChangedType.Reset, 0));                
@@ -218,9 +218,9 @@ public class SortableDataView :
         _sortProperty = null;
         _sortColumn = "";
         _sorted = false;
-        if(versionChangedEvent != null)
+        if(_listChanged != null)
         {
-            versionChangedEvent(
+            _listChanged(
                 this,
                 new ListChangedEventArgs(
                 ListChangedType.Reset, 0));                
@@ -309,12 +309,12 @@ public class SortableDataView :
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
         add
         {
-            versionChangedEvent += value;
+            _listChanged += value;
         }
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
         remove
         {
-            versionChangedEvent -= value;
+            _listChanged -= value;
         }
     }
 
@@ -519,9 +519,9 @@ public class SortableDataView :
             }
         }
 
-        if(versionChangedEvent != null)
+        if(_listChanged != null)
         {
-            versionChangedEvent(this, e);
+            _listChanged(this, e);
         }
     }
     #endregion
