@@ -108,22 +108,22 @@ namespace Sage.Business.CRE
 
 		private string GetDataTableName()
 		{
-			string dsName = this.DataTableName;
+			string dtName = this.DataTableName;
 			if(WorkingSetDataTableNameKey.Length > 0 && workingSet.Contains(WorkingSetDataTableNameKey))
 			{
-				dsName = (string)workingSet.GetValue(WorkingSetDataTableNameKey);
+				dtName = (string)workingSet.GetValue(WorkingSetDataTableNameKey);
 			}//name set in the working set
-			return dsName;
+			return dtName;
 		}//GetDataTableName
 
 		private string GetSourceTableName()
 		{
-			string dsName = this.SourceTableName;
+			string sourceName = this.SourceTableName;
 			if(WorkingSetSourceTableNameKey.Length > 0 && workingSet.Contains(WorkingSetSourceTableNameKey))
 			{
-				dsName = (string)workingSet.GetValue(WorkingSetSourceTableNameKey);
+				sourceName = (string)workingSet.GetValue(WorkingSetSourceTableNameKey);
 			}//name set in the working set
-			return dsName;
+			return sourceName;
 		}//GetSourceTableName
 
 		private StringCollection GetColumns()
