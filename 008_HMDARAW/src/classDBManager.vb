@@ -683,14 +683,11 @@ Public Class classDBManager
 
     End Function
 
-    ''' <summary>
-    ''' The local is named dtStateListForDisk but holds the institution list DataSet.
-    ''' </summary>
     Public Shared Function RetrieveInstitutionList() As DataSet
         'obtain an instance of the classDBOperations object
         Dim objDBOperations As New classDBOperations
 
-        Dim dtStateListForDisk As Data.DataSet
+        Dim dsInstitutionList As Data.DataSet
 
         Try
 
@@ -706,9 +703,9 @@ Public Class classDBManager
             '2.  attempt to establish a connection with the db
             classDBOperations.OpenDatabaseConnection()
 
-            dtStateListForDisk = objDBOperations.RetrieveInstitutionList()
+            dsInstitutionList = objDBOperations.RetrieveInstitutionList()
 
-            Return dtStateListForDisk
+            Return dsInstitutionList
 
         Catch ex As Exception
             Throw ex

@@ -52,7 +52,7 @@ Public Class frmInformation
                 Select Case intSelectedPageIndex
 
                     Case 0
-                        Call DisplayIntitutionRecordFormat()
+                        Call DisplayInstitutionRecordFormat()
                     Case 1
                         Call DisplayLARRecordFormat()
                     Case 2
@@ -131,7 +131,7 @@ Public Class frmInformation
 
     End Sub
 
-    Private Sub DisplayIntitutionRecordFormat()
+    Private Sub DisplayInstitutionRecordFormat()
 
         ' Any application name other than "HMDA" gets the PMIC layout.
         If strAppName = "HMDA" Then

@@ -291,16 +291,16 @@ Public Class frmLarSearch
     Public Function ResetLarRecords() As Boolean
         'Reset grid, reset labels, blank the following dataGrid,dataSet, labels
         '        lblStatus.Text and the Max Error label
-        Dim blnContinue As Integer
+        Dim intReply As Integer
 
         ' With an empty grid there is nothing to lose, so no prompt is shown and True is returned.
         If GetDataGridRecordCount() > 0 Then
 
-            blnContinue = MessageBox.Show("You are about to lose the LAR records retrieved with the previous selection. " _
+            intReply = MessageBox.Show("You are about to lose the LAR records retrieved with the previous selection. " _
                     & Chr(13) & vbCrLf & "Do you want to continue?", "Reset the LAR Records?", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             ' MessageBox.Show returns a DialogResult, stored here as an Integer; DialogResult.No
             ' and vbNo are both 7, so the comparison holds.
-            If blnContinue = vbNo Then
+            If intReply = vbNo Then
                 Return False
             Else
                 Call ClearLARRecords()

@@ -52,8 +52,8 @@ Partial Public Class ucAdvancedSearch
         Dim i As Integer
         Dim YLocation As Integer
         Dim XLocation As Integer
-        Dim x2Location As Integer
-        Dim y2Location As Integer
+        Dim BracketHeight As Integer
+        Dim BracketWidth As Integer
         Dim Pen As New System.Drawing.Pen(System.Drawing.Color.Black, 1)
         Dim FirstLine As System.Drawing.Point
         Dim SecondLine As System.Drawing.Point
@@ -62,34 +62,32 @@ Partial Public Class ucAdvancedSearch
         ' co-applicant race labels.
         XLocation = lblApplicantRace1.Location.X - 25
         YLocation = lblApplicantRace1.Location.Y + 10
-        ' Despite the names, y2Location is the horizontal arm length (20 px) and x2Location is the
-        ' vertical span.
-        y2Location = 20
+        BracketWidth = 20
         ' The span runs from the race 1 label to the race 5 label plus 5 px. Example: Y values 100
         ' and 200 give a span of 105.
-        x2Location = lblApplicantRace5.Location.Y - lblApplicantRace1.Location.Y + 5
+        BracketHeight = lblApplicantRace5.Location.Y - lblApplicantRace1.Location.Y + 5
 
         FirstLine = New Point(XLocation, YLocation)
-        SecondLine = New Point(XLocation + y2Location, YLocation)
+        SecondLine = New Point(XLocation + BracketWidth, YLocation)
         Try
 
             For i = 1 To 2
                 FirstLine.X = XLocation
                 FirstLine.Y = YLocation
-                SecondLine.X = XLocation + y2Location 'Length of Horizental Line
+                SecondLine.X = XLocation + BracketWidth 'Length of Horizental Line
                 SecondLine.Y = YLocation
                 e.Graphics.DrawLine(Pen, FirstLine, SecondLine)
 
                 FirstLine.X = XLocation 'Cross Line Point
                 FirstLine.Y = YLocation
                 SecondLine.X = XLocation
-                SecondLine.Y = YLocation + x2Location
+                SecondLine.Y = YLocation + BracketHeight
                 e.Graphics.DrawLine(Pen, FirstLine, SecondLine)
 
                 FirstLine.X = XLocation 'Horizontal Line Point
-                FirstLine.Y = YLocation + x2Location 'Vertical Line Point
-                SecondLine.X = XLocation + y2Location 'Length of Horizental Line
-                SecondLine.Y = YLocation + x2Location 'Vertical Line Point
+                FirstLine.Y = YLocation + BracketHeight 'Vertical Line Point
+                SecondLine.X = XLocation + BracketWidth 'Length of Horizental Line
+                SecondLine.Y = YLocation + BracketHeight 'Vertical Line Point
                 e.Graphics.DrawLine(Pen, FirstLine, SecondLine)
 
                 ' The second pass reuses the applicant span, so the co-applicant race labels must

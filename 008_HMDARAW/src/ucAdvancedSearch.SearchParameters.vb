@@ -275,10 +275,10 @@ Partial Public Class ucAdvancedSearch
     ''' Builds search parameters from the current controls, keyed by control name.
     ''' </summary>
     Public Function CreateAdvancedLARSearchParameters() As classAdvancedLARSearchParameters
-        Dim objAdvancedLarSerachParams As classAdvancedLARSearchParameters
+        Dim objAdvancedLarSearchParams As classAdvancedLARSearchParameters
         Dim ctrControl As Control
 
-        objAdvancedLarSerachParams = New classAdvancedLARSearchParameters
+        objAdvancedLarSearchParams = New classAdvancedLARSearchParameters
 
         ' Only direct children are scanned, and the name prefix decides handling. Every child name
         ' needs at least 3 characters or Substring throws.
@@ -290,31 +290,31 @@ Partial Public Class ucAdvancedSearch
                 ' send their bound SelectedValue. No selection becomes "" through
                 ' Convert.ToString.
                 If cbxTemp.Name.IndexOf("Operator") > -1 Then
-                    objAdvancedLarSerachParams.SetAdvancedCriteriaValue(ctrControl.Name, Convert.ToString(cbxTemp.SelectedItem))
+                    objAdvancedLarSearchParams.SetAdvancedCriteriaValue(ctrControl.Name, Convert.ToString(cbxTemp.SelectedItem))
                 Else
-                    objAdvancedLarSerachParams.SetAdvancedCriteriaValue(ctrControl.Name, Convert.ToString(cbxTemp.SelectedValue))
+                    objAdvancedLarSearchParams.SetAdvancedCriteriaValue(ctrControl.Name, Convert.ToString(cbxTemp.SelectedValue))
                 End If
             ElseIf ctrControl.Name.Substring(0, 3) = "txt" Then
                 ' The tract list is sent only under "List...", and txtTract is left out in that
                 ' case.
                 If ctrControl.Name = "txtTractList" Then
                     If Convert.ToString(cbxTractOperator.SelectedItem) = "List..." Then
-                        objAdvancedLarSerachParams.SetAdvancedCriteriaValue(ctrControl.Name, ctrControl.Text)
+                        objAdvancedLarSearchParams.SetAdvancedCriteriaValue(ctrControl.Name, ctrControl.Text)
                     End If
                 ElseIf ctrControl.Name = "txtTract" Then
                     If Convert.ToString(cbxTractOperator.SelectedItem) = "List..." Then
                         'don't populate advanced search value txtTract in sql criteria
                         'advanced search txtTract is sql query will be populated in the search class updatesql criteria method
                     Else
-                        objAdvancedLarSerachParams.SetAdvancedCriteriaValue(ctrControl.Name, ctrControl.Text)
+                        objAdvancedLarSearchParams.SetAdvancedCriteriaValue(ctrControl.Name, ctrControl.Text)
                     End If
                 Else
-                    objAdvancedLarSerachParams.SetAdvancedCriteriaValue(ctrControl.Name, ctrControl.Text)
+                    objAdvancedLarSearchParams.SetAdvancedCriteriaValue(ctrControl.Name, ctrControl.Text)
                 End If
             End If
         Next
 
-        Return objAdvancedLarSerachParams
+        Return objAdvancedLarSearchParams
 
     End Function
 

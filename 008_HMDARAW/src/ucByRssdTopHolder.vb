@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class ucByRssdTopHolder
 
-    Private Sub ucByInstName_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ucByRssdTopHolder_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 

@@ -35,8 +35,8 @@ Public Class ucSplashScreen
         End If
     End Sub
     Private Function RetrieveImageFromResourceManager(ByVal strImageName As String) As System.Drawing.Image
-        Dim immagine As System.Resources.ResourceManager
-        immagine = New System.Resources.ResourceManager("HMDARAW.splashimages", Me.GetType.Assembly)
-        Return DirectCast(immagine.GetObject(strImageName), System.Drawing.Image)
+        Dim resourceManager As System.Resources.ResourceManager
+        resourceManager = New System.Resources.ResourceManager("HMDARAW.splashimages", Me.GetType.Assembly)
+        Return DirectCast(resourceManager.GetObject(strImageName), System.Drawing.Image)
     End Function
 End Class
