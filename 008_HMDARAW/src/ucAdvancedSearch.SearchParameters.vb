@@ -433,7 +433,7 @@ Partial Public Class ucAdvancedSearch
         ' Empty or Nothing leaves the text box as it is and does not show the panel.
         If strValue <> "" And Not strValue Is Nothing Then
             MakeAdvancedCriteriaPanelVisible()
-            If CType(txtTemp, Control).Name = "txtTract" Then
+            If txtTemp.Name = "txtTract" Then
                 ' Under "List..." the value goes into txtTractList, and txtTract keeps its current
                 ' text.
                 If txtOperator = "List..." Then

@@ -188,9 +188,9 @@ namespace Sage.Business.CRE
 
 			AccountingConnectionInfo data = (AccountingConnectionInfo)CurrentConnectionInfo.GetAccountingInfo();
 
-			if ((data != null) && (((CREPervasiveConnectionInfo)data).UserId != null) && (((CREPervasiveConnectionInfo)data).UserId.Length > 0))
+			if ((data != null) && (data.UserId != null) && (data.UserId.Length > 0))
 			{
-				log.AppendFormat(" by {0}", ((CREPervasiveConnectionInfo)data).UserId);
+				log.AppendFormat(" by {0}", data.UserId);
 			}
 			log.Append("\n");
 
