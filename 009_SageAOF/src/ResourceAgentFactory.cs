@@ -115,12 +115,10 @@ namespace Sage.AOF
         /// <returns>IAgent Object.</returns>
         public IAgent GetAgent(string agentId)
         {
-            IAgent rtn = null;
             // GetString returns null for an unknown key and throws when the resource file cannot
             // be found in the assembly.
             string s = Resources.GetString(agentId);
-            rtn = AgentSerializer.DeSerialize(s);
-            return rtn;
+            return AgentSerializer.DeSerialize(s);
         }
 
         /// <summary>
