@@ -103,13 +103,11 @@ Public Class classSnapShot
             ' this reset.
             Call Initialize()
 
-            '05/14/06 code changed for C#3787
             'Reset the main select criteria
             'Get the advanced criteria (Extension search)
             strMainSearchCriteria = _classLARUtility._classLARSearchParameters.GetMainCriteriaString()
             strExtSearchCriteria = _classLARUtility._classAdvancedLARSearchParameters.GetAdvancedCriteriaString()
 
-            '3-29-05 code changed, C#3433
             If HMDARawData.dsSnapshot1.SnapShotHistory.Rows.Count > 0 Then
                 dv = New DataView(HMDARawData.dsSnapshot1.Tables(0))
                 ' Matches only when both stored criteria strings are exactly equal to the current
@@ -224,7 +222,6 @@ Public Class classSnapShot
 
             End If
 
-            '3-29-05 code changed, C#3433
             'Save over any existing snapshots with the same title
             If File.Exists(strSnapShotTitle) Then
                 ' An existing file at the chosen path is overwritten. If it cannot be removed, the
