@@ -194,7 +194,7 @@ namespace Sage.Data.AOF
             else
             {
                 command.CommandType = CommandType.Text;
-                command.CommandText = BindParmetersToCommandText(commandText, parameters);
+                command.CommandText = BindParametersToCommandText(commandText, parameters);
             }
 
             ApplyTransactionToCommand(command);
@@ -407,7 +407,7 @@ namespace Sage.Data.AOF
             }
         }
 
-        private string BindParmetersToCommandText(
+        private string BindParametersToCommandText(
             string     commandText,
             WorkingSet parameters)
         {

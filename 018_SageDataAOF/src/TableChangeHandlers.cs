@@ -285,8 +285,8 @@ namespace Sage.Data.AOF
             if (handlers.Contains(args.Column.ColumnName))
             {
                 object[] theArgs = new object[] { sender, args };
-                ArrayList handlerls = (ArrayList) handlers[args.Column.ColumnName];
-                foreach (DataColumnChangeEventHandler handler in handlerls)
+                ArrayList handlerList = (ArrayList) handlers[args.Column.ColumnName];
+                foreach (DataColumnChangeEventHandler handler in handlerList)
                 {
                     handler.DynamicInvoke(theArgs);
                     if (args.Row.HasErrors)

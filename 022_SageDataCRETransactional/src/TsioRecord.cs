@@ -69,12 +69,12 @@ namespace Sage.Data.CRE.Transactional
             return Module.CheckShortStatus(status, dupKey, throwExceptionOnInvalidKey, operation, this.GetRecordDescription());
         }
 
-        private bool HandleError(short status, bool throwExceptionOnInvalidKey, string opearation)
+        private bool HandleError(short status, bool throwExceptionOnInvalidKey, string operation)
         {
             string recordDescription = this.GetRecordDescription();
             short dupKey = 0;
 
-            return Module.CheckShortStatus(status, dupKey, throwExceptionOnInvalidKey, opearation, recordDescription);
+            return Module.CheckShortStatus(status, dupKey, throwExceptionOnInvalidKey, operation, recordDescription);
         }
 
         /// <summary>

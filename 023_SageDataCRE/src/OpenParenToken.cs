@@ -21,12 +21,12 @@ namespace Sage.Data.CRE
 
         public string Parse(string expression)
         {
-            string trimmedExpresssion = expression.TrimStart(new char[] { ' ' });
+            string trimmedExpression = expression.TrimStart(new char[] { ' ' });
 
             // An empty or all-space expression makes this index throw.
-            if (trimmedExpresssion[0] == '(')
+            if (trimmedExpression[0] == '(')
             {
-                expression = trimmedExpresssion;
+                expression = trimmedExpression;
                 expression = expression.Substring(1, expression.Length - 1);
             }
 
@@ -57,11 +57,11 @@ namespace Sage.Data.CRE
 
         public string Parse(string expression)
         {
-            string trimmedExpresssion = expression.TrimStart(new char[] { ' ' });
+            string trimmedExpression = expression.TrimStart(new char[] { ' ' });
 
-            if (trimmedExpresssion[0] == ')')
+            if (trimmedExpression[0] == ')')
             {
-                expression = trimmedExpresssion;
+                expression = trimmedExpression;
                 expression = expression.Substring(1, expression.Length - 1);
             }
 

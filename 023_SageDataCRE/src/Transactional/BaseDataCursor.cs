@@ -394,14 +394,14 @@ namespace Sage.Data.CRE.Transactional
 				if (vf._connector == FilterConnector.And)
 				{
 					// Evaluate current
-					bool conjuct = EvaluateFilter(vf,nav);
+					bool conjunct = EvaluateFilter(vf,nav);
 					// Evaluate subsequent on-and-on.
 					while (vf._connector == FilterConnector.And && ++i < _filterList.Count)
 					{
 						vf = (ValueFilter)_filterList[i];
-						conjuct &= EvaluateFilter(vf,nav);
+						conjunct &= EvaluateFilter(vf,nav);
 					}
-					passed |= conjuct;
+					passed |= conjunct;
 					// Didn't pass anything, conjucted falses, keep going through filters.
 					if (!passed)
 						continue;
