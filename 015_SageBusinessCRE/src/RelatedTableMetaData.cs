@@ -325,8 +325,8 @@ namespace Sage.Business.CRE
 				{
 					// Created on first use; a missing DescriptionAgent node yields null and the
 					// lookup repeats on each access.
-					XmlNode transformAgentNode = _tableNode.SelectSingleNode("DescriptionAgent");
-					_descriptor = CreateAgent( transformAgentNode );
+					XmlNode descriptionAgentNode = _tableNode.SelectSingleNode("DescriptionAgent");
+					_descriptor = CreateAgent( descriptionAgentNode );
 				}
 				return _descriptor;
 			}

@@ -96,19 +96,19 @@ namespace Sage.Business.Shared
 
 			StringCollection inputParamNames = new StringCollection() ;
 
-			foreach( XmlNode returnParam in commandParams )
+			foreach( XmlNode inputParam in commandParams )
 			{
 				// Every InputParam must carry a Name attribute. The name is listed even when no
 				// value is added below.
-				inputParamNames.Add( returnParam.Attributes[ "Name" ].Value ) ;
-				XmlAttribute valueAttrib = returnParam.Attributes[ "Value" ] ;
+				inputParamNames.Add( inputParam.Attributes[ "Name" ].Value ) ;
+				XmlAttribute valueAttrib = inputParam.Attributes[ "Value" ] ;
 				if( valueAttrib != null )
 				{
 					// An empty Value counts as absent: the name still goes into _InputParams but
 					// no value entry is made for it.
 					if( valueAttrib.Value.Length > 0 )
 					{
-						inputParams.Add( returnParam.Attributes[ "Name" ].Value, valueAttrib.Value ) ;
+						inputParams.Add( inputParam.Attributes[ "Name" ].Value, valueAttrib.Value ) ;
 					}
 				}
 			}

@@ -219,8 +219,8 @@ namespace Sage.Data.CRE
 						string fieldName = m.Groups[FIELDNAME].Value;
 						string fieldValue = m.Groups[FIELDVALUE].Value;
 						string Operation = m.Groups[OPERATION].Value.ToUpper();
-						string leftvalue = m.Groups[LEFTQUOTE].Value;
-						string rightvalue = m.Groups[RIGHTQUOTE].Value;
+						string leftQuote = m.Groups[LEFTQUOTE].Value;
+						string rightQuote = m.Groups[RIGHTQUOTE].Value;
 
 						string fieldnameTablePart = "";
 						string newFieldName = "";
@@ -231,13 +231,13 @@ namespace Sage.Data.CRE
 						string fieldvalueTablePart = "";
 
 						// had to wrap this in a check for leftquote length to resolve a problem with comparing one side or one field to another in a filter
-						if( leftvalue.Length == 0 && rightvalue.Length == 0 ) 
+						if( leftQuote.Length == 0 && rightQuote.Length == 0 ) 
 						{
 							GetOriginalFieldName(fieldValue, ref fieldvalueTablePart, ref newValue, fieldAliasHash);
 						}
 						
 						// finally...
-						token.Text = String.Format("{0}{1} {2} {5}{3}{4}{6}", fieldnameTablePart, newFieldName, Operation, fieldvalueTablePart, newValue, leftvalue, rightvalue);
+						token.Text = String.Format("{0}{1} {2} {5}{3}{4}{6}", fieldnameTablePart, newFieldName, Operation, fieldvalueTablePart, newValue, leftQuote, rightQuote);
 					}
 				}
 				arr.Add(token.Text);

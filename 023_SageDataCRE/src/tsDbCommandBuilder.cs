@@ -375,12 +375,12 @@ namespace Sage.Data.CRE
 			
 			// The query runs on the command's own connection, not _connection. The null check
 			// above only guards the shared state.
-			tsDbCommand connection = command.Connection.CreateCommand();
-			connection.CommandText = "sp_getStoredProcedureParameters";
-			connection.CommandType = CommandType.StoredProcedure;
-			connection.Parameters.Add( new tsDbDataParameter("@StoredProcedureName", command.CommandText) );
+			tsDbCommand cmd = command.Connection.CreateCommand();
+			cmd.CommandText = "sp_getStoredProcedureParameters";
+			cmd.CommandType = CommandType.StoredProcedure;
+			cmd.Parameters.Add( new tsDbDataParameter("@StoredProcedureName", command.CommandText) );
 			int nCount = 0;
-			DataSet ds = (DataSet) connection.Execute(out nCount);
+			DataSet ds = (DataSet) cmd.Execute(out nCount);
 			foreach (DataRow row in ds.Tables[0].Rows)
 			{
 				string paramName = (string) row["ParameterName"];

@@ -71,10 +71,10 @@ namespace Sage.Data.CRE.Transactional
 
                 // TrimStart drops the dot; a file with no extension gives an empty name, so its
                 // dictionary is not found and the file is rejected.
-                string cut = Path.GetExtension(fileName).TrimStart('.');
+                string extension = Path.GetExtension(fileName).TrimStart('.');
                 // The dictionary is named after the extension, so a\X.AR needs
                 // a\PVData\X_AR\AR.dct.
-                string dictionary = Path.Combine(pvData, string.Format("{0}.dct", cut));
+                string dictionary = Path.Combine(pvData, string.Format("{0}.dct", extension));
 
                 if (!_dictionaries.Contains(dictionary) && !File.Exists(dictionary))
                 {

@@ -20,30 +20,30 @@ namespace Sage.Data.CRE.Transactional
 			_keys = new ArrayList();
 			// We are going to simulate the primary key. By convention, it will always exist and
 			// will have an ID of 0
-			KeyDef pkew = new KeyDef();
-			pkew.KeyID = 0;
-			pkew.KeyDescription = "PrimaryKey";
+			KeyDef primaryKey = new KeyDef();
+			primaryKey.KeyID = 0;
+			primaryKey.KeyDescription = "PrimaryKey";
 			RecordDef recDef = _dct.GetRecordDef(num);
 			// The primary key is taken to be the leading NumKeyFields fields of the record. All
 			// fifteen slots are filled in sequence, but only the first NumFields are read back.
-			pkew.NumFields = recDef.NumKeyFields;
+			primaryKey.NumFields = recDef.NumKeyFields;
 			int i = 0;
-			pkew.FieldNum1 = recDef.StartField + i++;
-			pkew.FieldNum2 = recDef.StartField + i++;
-			pkew.FieldNum3 = recDef.StartField + i++;
-			pkew.FieldNum4 = recDef.StartField + i++;
-			pkew.FieldNum5 = recDef.StartField + i++;
-			pkew.FieldNum6 = recDef.StartField + i++;
-			pkew.FieldNum7 = recDef.StartField + i++;
-			pkew.FieldNum8 = recDef.StartField + i++;
-			pkew.FieldNum9 = recDef.StartField + i++;
-			pkew.FieldNum10 = recDef.StartField + i++;
-			pkew.FieldNum11 = recDef.StartField + i++;
-			pkew.FieldNum12 = recDef.StartField + i++;
-			pkew.FieldNum13 = recDef.StartField + i++;
-			pkew.FieldNum14 = recDef.StartField + i++;
-			pkew.FieldNum15 = recDef.StartField + i++;
-			_keys.Add(pkew);
+			primaryKey.FieldNum1 = recDef.StartField + i++;
+			primaryKey.FieldNum2 = recDef.StartField + i++;
+			primaryKey.FieldNum3 = recDef.StartField + i++;
+			primaryKey.FieldNum4 = recDef.StartField + i++;
+			primaryKey.FieldNum5 = recDef.StartField + i++;
+			primaryKey.FieldNum6 = recDef.StartField + i++;
+			primaryKey.FieldNum7 = recDef.StartField + i++;
+			primaryKey.FieldNum8 = recDef.StartField + i++;
+			primaryKey.FieldNum9 = recDef.StartField + i++;
+			primaryKey.FieldNum10 = recDef.StartField + i++;
+			primaryKey.FieldNum11 = recDef.StartField + i++;
+			primaryKey.FieldNum12 = recDef.StartField + i++;
+			primaryKey.FieldNum13 = recDef.StartField + i++;
+			primaryKey.FieldNum14 = recDef.StartField + i++;
+			primaryKey.FieldNum15 = recDef.StartField + i++;
+			_keys.Add(primaryKey);
 			// Get alternate keys assuming record is in file
 			FileDef fileDef = _dct.GetFileDef();
 			// Alternate key IDs run from 1 to NumAltKeys and are stamped on the KeyDef here, so

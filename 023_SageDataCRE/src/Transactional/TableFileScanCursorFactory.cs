@@ -79,15 +79,15 @@ namespace Sage.Data.CRE.Transactional
 		/// </summary>
 		public TableSchemaInfo[] GetTables()
 		{
-			TableSchemaInfo[] i = new TableSchemaInfo[_scanners.Count];
+			TableSchemaInfo[] info = new TableSchemaInfo[_scanners.Count];
 			int index = 0;
 			foreach (String tableName in _scanners.Keys)
 			{
-				i[index].TableName = tableName;
-				i[index].TableType = TableFileScanCursorFactory.TableType;
+				info[index].TableName = tableName;
+				info[index].TableType = TableFileScanCursorFactory.TableType;
 				index++;
 			}
-			return i;
+			return info;
 		}
 
 		/// <summary>
