@@ -105,7 +105,7 @@ namespace Sage.Data.AOF
 			{
 				if (args.WorkingSet.Contains(this.TransactionName))
 				{
-					Diagnostics.ArgumentValidator.ValidateNonNullReference((object)this.workingSet.GetValue(this.TransactionName),
+					Diagnostics.ArgumentValidator.ValidateNonNullReference(this.workingSet.GetValue(this.TransactionName),
 						"TransactionName", this.GetType().Name);
 
 					// A direct (int) cast is used here, so the stored ID must be a boxed int. The

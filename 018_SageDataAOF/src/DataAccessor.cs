@@ -477,7 +477,7 @@ namespace Sage.Data.AOF
                 // get and hook up the update/insert/delete commands if there is one....
                 IDbDataAdapter da;
 
-                da = (IDbDataAdapter) this.Provider.GetDataAdapter(command, false);
+                da = this.Provider.GetDataAdapter(command, false);
                 if (updateCmdSet.Contains("InsertCmd"))
                 {
                     // Each modification command gets its own command object on the same

@@ -214,7 +214,7 @@ namespace Sage.Data.AOF
                 int  iDeleted = 0;
                 for (int i=0; i<row.Table.Rows.Count; i++)
                 {
-                    if (((DataRow)row.Table.Rows[i]) == _row)
+                    if (row.Table.Rows[i] == _row)
                     {
                         _rowInError = i;
                         bFoundIt = true;

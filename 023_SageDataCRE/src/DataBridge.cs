@@ -244,7 +244,7 @@ namespace Sage.Data.CRE
 			// disabled.
 			if (options != OpenOptions.NONE)
 			{
-				OpenOptions openOptions = (OpenOptions)options;
+				OpenOptions openOptions = options;
 				_rlsOn = (openOptions & OpenOptions.RLS_ON) == OpenOptions.RLS_ON;
 				_open_compatible = (openOptions & OpenOptions.OPEN_COMPATIBLE) == OpenOptions.OPEN_COMPATIBLE;
 				_can_write = (openOptions & OpenOptions.CAN_WRITE) == OpenOptions.CAN_WRITE;

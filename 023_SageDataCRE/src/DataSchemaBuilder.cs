@@ -388,7 +388,7 @@ namespace Sage.Data.CRE
                     row["DataType"] = DataSchemaBuilder.GetDataType(fieldRow);
                     row["ProviderType"] = dbType;
                     row["IsLong"] = false;
-                    row["AllowDBNull"] = (bool)!((bool)fieldRow["REQUIRED"]);
+                    row["AllowDBNull"] = !((bool)fieldRow["REQUIRED"]);
                     row["IsReadOnly"] = false;
                     row["IsRowVersion"] = false;
                     row["IsAutoIncrement"] = false;

@@ -310,7 +310,7 @@ namespace Sage.Data.CRE.Transactional
 			if (len > values.Length)
 				len = values.Length;
 			for (int i=0;i<len;i++)
-				values[i] = GetFieldByOrdinal((int)i).Info.GetValue(_buffer);
+				values[i] = GetFieldByOrdinal(i).Info.GetValue(_buffer);
 			return len;
 		}
 
@@ -324,7 +324,7 @@ namespace Sage.Data.CRE.Transactional
 			if (len > values.Length)
 				len = values.Length;
 			for (int i=0;i<len;i++)
-				GetFieldByOrdinal((int)i).Info.SetValue(_buffer,values[i]);
+				GetFieldByOrdinal(i).Info.SetValue(_buffer,values[i]);
 			return len;
 		}
 
