@@ -136,7 +136,7 @@ namespace Sage.Business.CRE
 				String filter     = baseFilter;
 				if (section != 0)
 				{
-					if (fieldCode == 9)
+					if (fieldCode == GL.GL_Field)
 					{
 						String gl9SectionFilter = GL9SectionFilter(section);
 						// A section number with no field 9 filter applies no section filter at

@@ -1559,7 +1559,7 @@ namespace Sage.Data.CRE
 				// place, so the source table is changed too.
 				DataColumn newColumn;
 
-				if (column.ColumnName.IndexOf(".") == -1 )
+				if (column.ColumnName.IndexOf(".") == NOTFOUND )
 					newColumn = new DataColumn(string.Format("{0}.{1}", rightTable.TableName, column.ColumnName), column.DataType);
 				else
 					newColumn = new DataColumn(column.ColumnName, column.DataType);
@@ -1731,7 +1731,7 @@ namespace Sage.Data.CRE
 				// Keeps only fields written as tablename.field and strips that prefix. The join
 				// fields in otherFields are added only when at least one field was selected, since
 				// an empty list already selects every column.
-				if (field.Length > tablename.Length && field.IndexOf(".") != -1 && 
+				if (field.Length > tablename.Length && field.IndexOf(".") != NOTFOUND && 
 					field.Substring(0, field.IndexOf(".")) == tablename)
 				{
 					simpleField = field.Substring(tablename.Length + 1);

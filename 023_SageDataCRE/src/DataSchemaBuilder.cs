@@ -254,7 +254,7 @@ namespace Sage.Data.CRE
 
             if (!DataSchemaBuilder._metaDataTables.Contains(key))
             {
-                DataTable table = connection.ExecuteScan(DataSchemaBuilder.CTL_TS_SECTIONS, "", null, null, null, null, (LockAction)0);
+                DataTable table = connection.ExecuteScan(DataSchemaBuilder.CTL_TS_SECTIONS, "", null, null, null, null, LockAction.NONE);
                 DataSchemaBuilder._metaDataTables.Add(key, table);
                 DataSchemaBuilder.AddToReloadTableList(DataSchemaBuilder.CTL_TS_SECTIONS);
             }
@@ -460,8 +460,8 @@ namespace Sage.Data.CRE
                 Hashtable h = new Hashtable();
 
                 //System since the standard fields tables are system tables.
-                DataTable fldStandardFields = systemConnection.ExecuteScan(DataSchemaBuilder.FLD_STANDARD_FIELDS, "", null, null, null, null, (LockAction)0);
-                DataTable fldSections = connection.ExecuteScan(fldSectionsTableName, "", null, null, null, null, (LockAction)0);
+                DataTable fldStandardFields = systemConnection.ExecuteScan(DataSchemaBuilder.FLD_STANDARD_FIELDS, "", null, null, null, null, LockAction.NONE);
+                DataTable fldSections = connection.ExecuteScan(fldSectionsTableName, "", null, null, null, null, LockAction.NONE);
 
                 foreach (DataRow row in fldStandardFields.Rows)
                     h.Add(string.Format("%{0}", row["FIELD_CODE"].ToString()), row["DESCRIPTION"]);
@@ -475,7 +475,7 @@ namespace Sage.Data.CRE
                 //new company
                 if (fldSectionsTableName != systemSectionsTableName)
                 {
-                    DataTable fldSystemSections = systemConnection.ExecuteScan(systemSectionsTableName, "", null, null, null, null, (LockAction)0);
+                    DataTable fldSystemSections = systemConnection.ExecuteScan(systemSectionsTableName, "", null, null, null, null, LockAction.NONE);
 
                     foreach (DataRow row in fldSystemSections.Rows)
                         h[string.Format("%{0}.{1}", row["FLDCODE"], row["SECTION"])] = row["CNDESC"];
@@ -743,7 +743,7 @@ namespace Sage.Data.CRE
                 if (dbConnection.ValidTableName(tableName))
                 {
                     string filter = fileId != 0 ? string.Format("{0}={1}", DataSchemaBuilder.FILE_ID, fileId) : "";
-                    table = dbConnection.ExecuteScan(tableName, filter, null, null, null, null, (LockAction)0);
+                    table = dbConnection.ExecuteScan(tableName, filter, null, null, null, null, LockAction.NONE);
                     _metaDataTables.Add(key, table);
                 }
             }
@@ -789,7 +789,7 @@ namespace Sage.Data.CRE
             if (fileTable == null)
             {
                 string fileTableName = string.Format("{0}_DCT_FILE_DEFS", type.ToUpper());
-                fileTable = dbConnection.ExecuteScan(fileTableName, "", null, null, null, null, (LockAction)0);
+                fileTable = dbConnection.ExecuteScan(fileTableName, "", null, null, null, null, LockAction.NONE);
                 DataSchemaBuilder.ProcessFileTable(dbConnection, fileTable);
                 _metaDataTables.Add(fileKey, fileTable);
                 DataSchemaBuilder.AddToReloadTableList(fileTableName);

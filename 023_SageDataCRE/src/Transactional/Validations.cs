@@ -56,7 +56,7 @@ namespace Sage.Data.CRE.Transactional
 		public static void NoKeyNotAllowed(int indexNum)
 		{
 			// -1 identifies the NoKey index.
-			if (indexNum == -1) throw new InvalidOperationException("Operation is not valid with NoKey index.");
+			if (indexNum == StandardConsts.Indexes.NoKey_Num) throw new InvalidOperationException("Operation is not valid with NoKey index.");
 		}
 	}
 }
