@@ -251,10 +251,9 @@ namespace Sage.Business.CRE
 				DataRow row = LookupFieldSection(field, section);
 				if (row != null)
 				{
-					Object oResult = row[Fields.Length];
 					// The custom length is unboxed as UInt16 and the standard one as Int32; either
 					// cast throws if the column holds another type.
-					result = (UInt16) oResult;
+					result = (UInt16) row[Fields.Length];
 				}
 				else if (!customOnly)
 				{

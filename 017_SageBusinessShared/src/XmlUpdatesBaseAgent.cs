@@ -175,10 +175,9 @@ namespace Sage.Business.Shared
 			{
 				EntityService entityService = new EntityService(
 					EntityService.GetDefaultConnection(workingSet));
-				EntityService enitityService = entityService;
 				string commandName = String.Format(@"{0}:{1}", nodeReader["Service"], nodeReader["Command"]);
 				string[] returnParamsNames = {nodeReader["ReturnParam"]};
-				Hashtable returnParams =  enitityService.ExecuteAndReturn(commandName, returnParamsNames);
+				Hashtable returnParams =  entityService.ExecuteAndReturn(commandName, returnParamsNames);
 				object resultFromService = returnParams[nodeReader["ReturnParam"]];
 				if (resultFromService != null)
 				{

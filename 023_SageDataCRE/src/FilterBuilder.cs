@@ -353,8 +353,7 @@ namespace Sage.Data.CRE
 							} 
 							catch( Exception e ) 
 							{
-								Exception ne = new FilterBuilderException(String.Format("Invalid expression: {0}.  Field name:{1} is unknown.", token.Text, fieldName), e);
-								throw ne;
+								throw new FilterBuilderException(String.Format("Invalid expression: {0}.  Field name:{1} is unknown.", token.Text, fieldName), e);
 							}
 						}
 					} 
