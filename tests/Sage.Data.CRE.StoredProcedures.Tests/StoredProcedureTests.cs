@@ -37,6 +37,14 @@ namespace Sage.Data.CRE.Shared
             return table;
         }
 
+        // The aggregate run on a copy of the table over column V; its one result.
+        static object Aggregate(Action<DataSet, string> aggregate, DataTable table)
+        {
+            DataSet set = new DataSet { Tables = { table.Copy() } };
+            aggregate(set, "V");
+            return set.Tables[0].Rows[0][0];
+        }
+
         [Test]
         public void FileExistsCountsTheScannedRows()
         {
@@ -58,16 +66,10 @@ namespace Sage.Data.CRE.Shared
             DataSet distinct = Distinct.ApplyDistinct(new DataSet { Tables = { Values(2, 9, 4, 4) } });
             Assert.AreEqual(3, distinct.Tables[0].Rows.Count);
 
-            Func<Action<DataSet, string>, object> run = aggregate =>
-            {
-                DataSet set = distinct.Copy();
-                aggregate(set, "V");
-                return set.Tables[0].Rows[0][0];
-            };
-            Assert.AreEqual(15.0, run(Aggregates.SUM));
-            Assert.AreEqual(5.0, run(Aggregates.AVG));
-            Assert.AreEqual(2, run(Aggregates.MIN));
-            Assert.AreEqual(9, run(Aggregates.MAX));
+            Assert.AreEqual(15.0, Aggregate(Aggregates.SUM, distinct.Tables[0]));
+            Assert.AreEqual(5.0, Aggregate(Aggregates.AVG, distinct.Tables[0]));
+            Assert.AreEqual(2, Aggregate(Aggregates.MIN, distinct.Tables[0]));
+            Assert.AreEqual(9, Aggregate(Aggregates.MAX, distinct.Tables[0]));
         }
 
         [Test]
@@ -75,28 +77,17 @@ namespace Sage.Data.CRE.Shared
         {
             DataTable values = Values(2, 9, 4);
             values.Rows.Add(DBNull.Value);
-            Func<Action<DataSet, string>, object> run = aggregate =>
-            {
-                DataSet set = new DataSet { Tables = { values.Copy() } };
-                aggregate(set, "V");
-                return set.Tables[0].Rows[0][0];
-            };
-            Assert.AreEqual(15.0, run(Aggregates.SUM));
-            Assert.AreEqual(5.0, run(Aggregates.AVG));
-            Assert.AreEqual(2, run(Aggregates.MIN));
-            Assert.AreEqual(9, run(Aggregates.MAX));
+            Assert.AreEqual(15.0, Aggregate(Aggregates.SUM, values));
+            Assert.AreEqual(5.0, Aggregate(Aggregates.AVG, values));
+            Assert.AreEqual(2, Aggregate(Aggregates.MIN, values));
+            Assert.AreEqual(9, Aggregate(Aggregates.MAX, values));
         }
 
         [Test]
         public void AggregatesSumAndAverageDecimalColumns()
         {
-            DataSet sum = new DataSet { Tables = { Values(2.5m, 4.5m) } };
-            Aggregates.SUM(sum, "V");
-            DataSet avg = new DataSet { Tables = { Values(2.5m, 4.5m) } };
-            Aggregates.AVG(avg, "V");
-
-            Assert.AreEqual(7.0, sum.Tables[0].Rows[0][0]);
-            Assert.AreEqual(3.5, avg.Tables[0].Rows[0][0]);
+            Assert.AreEqual(7.0, Aggregate(Aggregates.SUM, Values(2.5m, 4.5m)));
+            Assert.AreEqual(3.5, Aggregate(Aggregates.AVG, Values(2.5m, 4.5m)));
         }
 
         [Test]

@@ -453,20 +453,8 @@ namespace Sage.Windows.Forms.AOF.Tests
         [Test]
         public void DesignPartsRunTimeHalf()
         {
-            GridCutCopyPasteAgent copy = new GridCutCopyPasteAgent();
-            Show(copy);
-            System.ComponentModel.Container container = new System.ComponentModel.Container();
-            container.Add(_form.Organizer, "gridAgentOrganizer1");
-            container.Add(copy, "gridCutCopyPasteAgent1");
-            Syncfusion.Windows.Forms.Tools.XPMenus.BarManager bar = new Syncfusion.Windows.Forms.Tools.XPMenus.BarManager();
-            container.Add(bar, "barManager1");
-            using (Design.MenuExtractor extractor = new Design.MenuExtractor(_form.Organizer))
-            {
-                extractor.Show();
-                ((ComboBox)extractor.Controls["MenuManagers"]).SelectedIndex = 0;
-                ((ComboBox)extractor.Controls["Categories"]).Text = "Grid";
-                ((Button)extractor.Controls["OK_Button"]).PerformClick();
-            }
+            System.ComponentModel.Container container;
+            Syncfusion.Windows.Forms.Tools.XPMenus.BarManager bar = ExtractCopyMenus(1, out container);
             Syncfusion.Windows.Forms.Tools.XPMenus.BarItem item = bar.Items.Cast<Syncfusion.Windows.Forms.Tools.XPMenus.BarItem>().Single(i => i.ID == "gridCutCopyPasteAgent1_GridCopy");
             Assert.That(new object[] { item.Text, item.Shortcut, item.UpdateUIRequired, bar.Categories[item.CategoryIndex] }, Is.EqualTo(new object[] { "&Copy", Shortcut.CtrlC, true, "Grid" }));
             Assert.That(container.Components["gridCutCopyPasteAgent1_GridCopy"], Is.SameAs(item));
@@ -510,14 +498,23 @@ namespace Sage.Windows.Forms.AOF.Tests
         [Test]
         public void MenuExtractorRunTwiceAddsEachCommandOnce()
         {
+            System.ComponentModel.Container container;
+            Syncfusion.Windows.Forms.Tools.XPMenus.BarManager bar = ExtractCopyMenus(2, out container);
+            Assert.That(bar.Items.Cast<Syncfusion.Windows.Forms.Tools.XPMenus.BarItem>().Count(i => i.ID == "gridCutCopyPasteAgent1_GridCopy"), Is.EqualTo(1));
+        }
+
+        // A copy agent shown beside the organizer, both sited in a new container with a bar
+        // manager, and MenuExtractor run on them the given number of times into the category Grid.
+        private Syncfusion.Windows.Forms.Tools.XPMenus.BarManager ExtractCopyMenus(int runs, out System.ComponentModel.Container container)
+        {
             GridCutCopyPasteAgent copy = new GridCutCopyPasteAgent();
             Show(copy);
-            System.ComponentModel.Container container = new System.ComponentModel.Container();
+            container = new System.ComponentModel.Container();
             container.Add(_form.Organizer, "gridAgentOrganizer1");
             container.Add(copy, "gridCutCopyPasteAgent1");
             Syncfusion.Windows.Forms.Tools.XPMenus.BarManager bar = new Syncfusion.Windows.Forms.Tools.XPMenus.BarManager();
             container.Add(bar, "barManager1");
-            for (int run = 0; run < 2; run++)
+            for (int run = 0; run < runs; run++)
             {
                 using (Design.MenuExtractor extractor = new Design.MenuExtractor(_form.Organizer))
                 {
@@ -527,7 +524,7 @@ namespace Sage.Windows.Forms.AOF.Tests
                     ((Button)extractor.Controls["OK_Button"]).PerformClick();
                 }
             }
-            Assert.That(bar.Items.Cast<Syncfusion.Windows.Forms.Tools.XPMenus.BarItem>().Count(i => i.ID == "gridCutCopyPasteAgent1_GridCopy"), Is.EqualTo(1));
+            return bar;
         }
 
         // The organizer's designer on Mono's designer host (DesignSurface): Configure Grid's dialog,

@@ -98,24 +98,9 @@ namespace weldeVik
         {
             string saved = Path.Combine(Path.GetTempPath(), "weldeVik-activated.xml");
             File.Delete(saved);
-            string message = null;
-            using (System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer { Interval = 50 })
-            {
-                answer.Tick += delegate
-                {
-                    foreach (Form open in new ArrayList(Application.OpenForms))
-                    {
-                        if (open.GetType().Name == "MessageBoxForm")
-                        {
-                            // Mono's message box draws its text; it keeps it in msgbox_text.
-                            message = (string)open.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(open);
-                            open.Close();
-                        }
-                    }
-                };
-                answer.Start();
-                Assert.That(_control.ValidateActivationInfo(saved), Is.False);
-            }
+            bool valid = true;
+            string message = MessageShownDuring(() => valid = _control.ValidateActivationInfo(saved));
+            Assert.That(valid, Is.False);
             Assert.That(message, Is.EqualTo("The activation information was refused: activation codes cannot be checked here."));
             Assert.That(File.Exists(saved), Is.False);
             Assert.That(_grid.CurrentCellAddress, Is.EqualTo(new Point(2, 0)), "the first refused application's code");
@@ -127,23 +112,9 @@ namespace weldeVik
         {
             ActivationGridControl empty = new ActivationGridControl { Bounds = new Rectangle(10, 10, 460, 160) };
             _form.Controls.Add(empty);
-            string message = null;
-            using (System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer { Interval = 50 })
-            {
-                answer.Tick += delegate
-                {
-                    foreach (Form open in new ArrayList(Application.OpenForms))
-                    {
-                        if (open.GetType().Name == "MessageBoxForm")
-                        {
-                            message = (string)open.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(open);
-                            open.Close();
-                        }
-                    }
-                };
-                answer.Start();
-                Assert.That(empty.ValidateActivationInfo(null), Is.False);
-            }
+            bool valid = true;
+            string message = MessageShownDuring(() => valid = empty.ValidateActivationInfo(null));
+            Assert.That(valid, Is.False);
             Assert.That(message, Is.EqualTo("There is nothing to validate!"));
         }
 
@@ -190,6 +161,30 @@ namespace weldeVik
         }
 
         // Types on the form, made active, into the grid.
+        // Runs the action, closing each message box it shows; returns the last one's text.
+        private static string MessageShownDuring(Action action)
+        {
+            string message = null;
+            using (System.Windows.Forms.Timer answer = new System.Windows.Forms.Timer { Interval = 50 })
+            {
+                answer.Tick += delegate
+                {
+                    foreach (Form open in new ArrayList(Application.OpenForms))
+                    {
+                        if (open.GetType().Name == "MessageBoxForm")
+                        {
+                            // Mono's message box draws its text; it keeps it in msgbox_text.
+                            message = (string)open.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(open);
+                            open.Close();
+                        }
+                    }
+                };
+                answer.Start();
+                action();
+            }
+            return message;
+        }
+
         private void Type(string keys)
         {
             X11.Activate(_form);
