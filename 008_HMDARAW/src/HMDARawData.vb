@@ -410,14 +410,14 @@ Module HMDARawData
         _strCDDrive = _strAppDir & "\"
         _strCDDrive_Orig = _strAppDir & "\"
         ' Assigning through the properties rather than the fields writes these directory defaults
-        ' into the .config file through WriteConfigSetting.
-        strAppDir = _strAppDir
-        strCDDrive = _strCDDrive
-        strCDDrive_Orig = _strCDDrive_Orig
+        ' into the .config file through WriteConfigSetting when no value is stored there yet.
+        If String.IsNullOrEmpty(ConfigurationManager.AppSettings("AppDir")) Then strAppDir = _strAppDir
+        If String.IsNullOrEmpty(ConfigurationManager.AppSettings("CDDrive")) Then strCDDrive = _strCDDrive
+        If String.IsNullOrEmpty(ConfigurationManager.AppSettings("CDDrive_orig")) Then strCDDrive_Orig = _strCDDrive_Orig
         'if the drive location is stored in the configuration file, then use it  
         'as overriding the default path
-        ' These three are read from the file just written: Mono's RefreshSection does not
-        ' re-read it, and AppSettings would give the previous start's folders.
+        ' These three are read from the file, which the lines above may just have written: Mono's
+        ' RefreshSection does not re-read it, and AppSettings would give what it held at the start.
         _strCDDrive = ReadConfigSetting("CDDrive")
         _strCDDrive_Orig = ReadConfigSetting("CDDrive_orig")
         _strDBLocation = ConfigurationManager.AppSettings("DBLocation")
@@ -1105,9 +1105,12 @@ Module HMDARawData
         ' itself.
         Dim writer As New XmlTextWriter(ostream, System.Text.Encoding.Unicode)
 
-        dsSnapshot1.WriteXml(writer)
-        writer.Close()
-        ostream.Close()
+        Try
+            dsSnapshot1.WriteXml(writer)
+        Finally
+            writer.Close()
+            ostream.Close()
+        End Try
 
         Return SUCCESS
     End Function

@@ -45,9 +45,13 @@ Public Class ProgramRunner
 
     ''' <summary>
     ''' Runs Main in a new domain; onTick gets the tick count and returns False when the program
-    ''' may go on without further ticks. Returns what onTick logged.
+    ''' may go on without further ticks. Returns what onTick logged. The .config holds the
+    ''' folders storedDir gives, by default none, as after a new install.
     ''' </summary>
-    Public Shared Function Run(ByVal workDir As String, ByVal script As Type) As String
+    Public Shared Function Run(ByVal workDir As String, ByVal script As Type, Optional ByVal storedDir As String = "") As String
+        SetConfig("AppDir", storedDir)
+        SetConfig("CDDrive", If(storedDir = "", "", storedDir & "\"))
+        SetConfig("CDDrive_orig", If(storedDir = "", "", storedDir & "\"))
         Dim setup As New AppDomainSetup
         setup.ApplicationBase = BinDir
         setup.ConfigurationFile = ConfigFile

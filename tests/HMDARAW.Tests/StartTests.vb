@@ -43,8 +43,20 @@ Public Class StartTests
         StringAssert.Contains("CHILD True", log)
         StringAssert.Contains("ROWS 0", log)
         StringAssert.DoesNotContain("MESSAGE", log)
-        ' Every start writes the application folder into the .config.
+        ' A start with no folders stored writes the application folder into the .config.
         Assert.AreEqual(dir, ProgramRunner.GetConfig("AppDir"))
+    End Sub
+
+    <Test>
+    Public Sub FoldersStoredInTheConfigAreKept()
+        Dim dir As String = ProgramRunner.MakeDatabases(ProgramRunner.SampleData)
+        Dim elsewhere As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))).FullName
+        ProgramRunner.SetConfig("TIPS", "YES")
+        Dim log As String = ProgramRunner.Run(elsewhere, GetType(WatchFrame), dir)
+        StringAssert.Contains("FRAME 2012 HMDA RAW DATA", log)
+        StringAssert.DoesNotContain("MESSAGE", log)
+        Assert.AreEqual(dir, ProgramRunner.GetConfig("AppDir"))
+        Assert.AreEqual(dir & "\", ProgramRunner.GetConfig("CDDrive"))
     End Sub
 
     <Test>
