@@ -20,6 +20,11 @@ Public Class LarRuleTests
         ' A tract list with NA matches the listed numbers or an NA tract.
         Assert.AreEqual(" (( convert(numeric(10, 2), (case ltrim(rtrim(tract_code)) when 'NA' then '0' else tract_code end)) In (45.12,101.01) ) OR ( ltrim(rtrim(tract_code)) = 'NA' )) AND ", _
                         p.BuildTractListSQL("0045.12,NA,0101.01"))
+        ' A tract typed with a group separator reaches the SQL as a plain number.
+        Dim tract As New HMDARAW.classAdvancedLARSearchParameters
+        tract.SetAdvancedCriteriaValue("txtTract", "1,000.5")
+        tract.SetAdvancedCriteriaValue("cbxTractOperator", ">=")
+        StringAssert.EndsWith("else tract_code end)) >=1000.5 ", tract.BuildWhereClause())
         ' Only comparison operators reach the SQL.
         Dim bad As New HMDARAW.classAdvancedLARSearchParameters
         bad.SetAdvancedCriteriaValue("cbxLien", "1")
