@@ -20,7 +20,11 @@ Public Class classDBInit
             End If
         Else
             ' Other applications read database 0 from a folder of the same name on the CD drive.
-            strSDFFile(0) = strCDDrive & strAppName & "RAW" & Right(intProductYear.ToString, 2) & "\" & strSqlCeDB(0) & ".sdf"
+            If Right(strCDDrive, 1) = "\" Then
+                strSDFFile(0) = strCDDrive & strAppName & "RAW" & Right(intProductYear.ToString, 2) & "\" & strSqlCeDB(0) & ".sdf"
+            Else
+                strSDFFile(0) = strCDDrive & "\" & strAppName & "RAW" & Right(intProductYear.ToString, 2) & "\" & strSqlCeDB(0) & ".sdf"
+            End If
         End If
         If Right(strCDDrive, 1) = "\" Then
             For intI = 1 To intCDCount
