@@ -435,6 +435,7 @@ Public Class classDBOperations
         Catch ex As Exception
             Throw ex
         Finally
+            If Not rs Is Nothing Then rs.Dispose()
             cmdSqlCeSelect.Dispose()
             cmdSqlCeInsert.Dispose()
         End Try
@@ -1081,6 +1082,12 @@ Public Class classDBOperations
                     "( raw_data_state.state_name is not null ) AND " & _
                     "( raw_data_msa_state.msa_name is not null ) " & _
                     "AND ( raw_data_msa_state." & param.GetMSACriteria & " ) "
+
+            ElseIf param.blnAgencyCode = True Then
+                strSQL = strSQL & "FROM raw_data_state JOIN raw_data_inst_state ON ( raw_data_state.state_code = " & _
+                            "raw_data_inst_state.state_code ) WHERE ( raw_data_state.record_count > 0 ) AND  " & _
+                            "( raw_data_state.state_name is not null ) AND ( raw_data_inst_state." & _
+                            param.GetAgencyCodeCriteria & " ) "
             End If
 
             strSQL = strSQL & " ORDER BY raw_data_state.state_code"
@@ -2049,7 +2056,7 @@ Public Class classDBOperations
                 strSQL = "SELECT DISTINCT case when state_name is null then 100 else state_code end state_code, case when county_name is null then 1000 else county_code end county_code, raw_data_msa_state_county.county_name, sum(record_count) as record_count " & _
                     " FROM raw_data_msa_state_county" & _
                     " WHERE raw_data_msa_state_county.state_code = " & intState.ToString & _
-                    "GROUP BY state_code, state_name, county_code, county_name"
+                    " GROUP BY state_code, state_name, county_code, county_name"
 
         End Select
 

@@ -13,7 +13,7 @@ namespace System.Data.SqlServerCe
         Scrollable = 2
     }
 
-    public class SqlCeResultSet
+    public class SqlCeResultSet : IDisposable
     {
         readonly SqliteCommand insert;
         readonly int fieldCount;
@@ -41,6 +41,8 @@ namespace System.Data.SqlServerCe
             for (int i = 0; i < fieldCount; i++) insert.Parameters[i].Value = record.Values[i] ?? DBNull.Value;
             insert.ExecuteNonQuery();
         }
+
+        public void Dispose() => insert.Dispose();
     }
 
     public class SqlCeUpdatableRecord
