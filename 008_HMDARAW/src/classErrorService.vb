@@ -61,7 +61,7 @@ Public Class classErrorService
                 Beep()
 
 
-                MessageBox.Show(ex.Message, HMDARawData.strAppTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(ex.Message, HMDARawData.strAppTitle, MessageBoxButtons.OK, intError)
             End If
         Catch e As Exception
 
