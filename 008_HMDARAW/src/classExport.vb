@@ -73,6 +73,7 @@ Public Class classExport
         Dim intCount As Int32
         Dim intRecordsExported As Int32
         Dim intTotal As Int32
+        Dim FileHandle As StreamWriter = Nothing
 
         Try
             Initialize()
@@ -112,7 +113,7 @@ Public Class classExport
                 Exit Sub
             End If
 
-            Dim FileHandle As StreamWriter = File.CreateText(strFilePath)
+            FileHandle = File.CreateText(strFilePath)
             classReferenceManager._frmProgress.EstimateTime(0)
             For Each LarRow As classLarRow In classReferenceManager._frmLarSearch.LarRowCollection
                 ' This loop runs on the UI thread. A cancel click is processed during the DoEvents
@@ -148,6 +149,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not FileHandle Is Nothing Then FileHandle.Close()
             ' The normal path has already closed the progress form, so it is closed here only if
             ' still visible, as after an exception.
             If Not classReferenceManager._frmProgress Is Nothing Then
@@ -167,6 +169,7 @@ Public Class classExport
         Dim intCount As Int32
         Dim intState As Int32
         Dim intDisk As Int32
+        Dim FileHandle As StreamWriter = Nothing
         Dim intTotal As Int32
 
         Try
@@ -225,7 +228,7 @@ Public Class classExport
             classLARUtility.OpenProgressBar(intTotal, "EXPORT", "Exporting LAR Data")
             classReferenceManager._frmProgress.Progress(0, "Exporting record  0  of " & intTotal.ToString)
 
-            Dim FileHandle As StreamWriter = File.CreateText(strFilePath)
+            FileHandle = File.CreateText(strFilePath)
             Dim paramobj As New classParamObject
 
             paramobj.MainCriteria = _classLARUtility._classLARSearchParameters
@@ -282,6 +285,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not FileHandle Is Nothing Then FileHandle.Close()
             HMDARawData.SetCursorForMainLARScreenControls(Cursors.Default)
             If Not classReferenceManager._frmProgress Is Nothing Then
                 If classReferenceManager._frmProgress.Visible Then
@@ -298,6 +302,7 @@ Public Class classExport
         Dim strFileType As String = ""
         Dim intTotal As Int32
         Dim frm As New frmDisplayMessage
+        Dim FileHandle As StreamWriter = Nothing
 
         Try
 
@@ -347,7 +352,7 @@ Public Class classExport
             classLARUtility.OpenProgressBar(intTotal, "EXPORT", "Exporting LAR Data")
             classReferenceManager._frmProgress.Progress(0, "Exporting record  0  of " & intTotal.ToString)
 
-            Dim FileHandle As StreamWriter = File.CreateText(strFilePath)
+            FileHandle = File.CreateText(strFilePath)
             Dim paramobj As New classParamObject
 
             paramobj.MainCriteria = _classLARUtility._classLARSearchParameters
@@ -375,6 +380,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not FileHandle Is Nothing Then FileHandle.Close()
             HMDARawData.SetCursorForMainLARScreenControls(Cursors.Default)
             If Not frm Is Nothing Then
                 If frm.Visible Then
@@ -396,6 +402,7 @@ Public Class classExport
         Dim frm As New frmDisplayMessage
         Dim strRecord As String
         Dim TSrow As dsPanelTS.hmda_panel_tsRow
+        Dim FileHandle As StreamWriter = Nothing
         Dim intCount As Integer
         Dim intTotal As Integer
 
@@ -435,7 +442,7 @@ Public Class classExport
                 Exit Sub
             End If
 
-            Dim FileHandle As StreamWriter = File.CreateText(strFilePath)
+            FileHandle = File.CreateText(strFilePath)
 
             ' The message form is closed only once the data is fetched and the file created. The
             ' progress bar then takes its place.
@@ -472,6 +479,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not FileHandle Is Nothing Then FileHandle.Close()
             HMDARawData.SetCursorForMainLARScreenControls(Cursors.Default)
             If Not classReferenceManager._frmProgress Is Nothing Then
                 If classReferenceManager._frmProgress.Visible Then
@@ -493,6 +501,7 @@ Public Class classExport
         Dim StateRow As DataRow
         Dim datatb As DataTable
         Dim frmMsg As New frmDisplayMessage
+        Dim filehandler As StreamWriter = Nothing
         Dim strMsg As String
         Dim intTotal As Integer
 
@@ -536,7 +545,7 @@ Public Class classExport
                 Exit Sub
             End If
 
-            Dim filehandler As StreamWriter = File.CreateText(strFilePath)
+            filehandler = File.CreateText(strFilePath)
 
             classReferenceManager._frmLarSearch.SetControls(False)
             ' Only the HMDA build names the database number in the progress title and result
@@ -592,6 +601,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not filehandler Is Nothing Then filehandler.Close()
             classReferenceManager._frmLarSearch.SetControls(True)
             If Not classReferenceManager._frmProgress Is Nothing Then
                 If classReferenceManager._frmProgress.Visible Then
@@ -750,7 +760,7 @@ Public Class classExport
         Dim dvStates As Data.DataView
         Dim drView As Data.DataRowView
         Dim paramobj As classParamObject
-        Dim filehandler As StreamWriter
+        Dim filehandler As StreamWriter = Nothing
         Dim frm As New frmDisplayMessage
         Dim intCount As Int32
         Dim intCDNumber As Int32
@@ -873,6 +883,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not filehandler Is Nothing Then filehandler.Close()
             HMDARawData.SetCursorForMainLARScreenControls(Cursors.Default)
             classReferenceManager._frmLarSearch.SetControls(True)
             If Not classReferenceManager._frmProgress Is Nothing Then
