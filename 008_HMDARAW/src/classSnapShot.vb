@@ -112,7 +112,7 @@ Public Class classSnapShot
                 dv = New DataView(HMDARawData.dsSnapshot1.Tables(0))
                 ' Matches only when both stored criteria strings are exactly equal to the current
                 ' ones.
-                dv.RowFilter = "main_selection='" & strMainSearchCriteria & "' AND ext_selection='" & strExtSearchCriteria & "'"
+                dv.RowFilter = "main_selection='" & strMainSearchCriteria.Replace("'", "''") & "' AND ext_selection='" & strExtSearchCriteria.Replace("'", "''") & "'"
                 If dv.Count > 0 Then
                     If MessageBox.Show("The snapshot with the same selection criteria already exists." & _
                                         vbCr + vbCrLf + "Do you want to recreate it anyway?", HMDARawData.strAppTitle, _
