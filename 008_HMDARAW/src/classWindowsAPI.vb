@@ -12,7 +12,7 @@ Public Class classWindowsAPI
         "GetDiskFreeSpaceExA" (ByVal lpDirectoryName As String, _
         ByRef lpFreeBytesAvailableToCaller As Long, _
         ByRef lpTotalNumberOfBytes As Long, _
-        ByRef lpTotalNumberOfFreeBytes As Long) As Long
+        ByRef lpTotalNumberOfFreeBytes As Long) As Int32
 
     Private Const SND_SYNC As Integer = 0
     Private Const SND_ASYNC As Integer = 1
