@@ -215,6 +215,9 @@ Public Class frmFrame
 
         Catch exp As Exception
             MessageBox.Show(exp.Message, "Unable to open printer setup dialog")
+        Finally
+            frmTemp.Dispose()
+            ctlPrinter.Dispose()
         End Try
 
     End Sub
