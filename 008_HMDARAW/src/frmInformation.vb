@@ -185,6 +185,7 @@ Public Class frmInformation
         rptMSAOffice = New rptMSAOfficeFormat
         rptMSAOffice.Run()
         rptViewerMSAOffice.Document = rptMSAOffice.Document
+        rptMSAOffice.Dispose()
 
     End Sub
 
