@@ -711,12 +711,12 @@ Public Class frmLarSearch
     '''*             Handles dgLAR.KeyDown
     '''* Returns: NONE
     '''* Purpose: This routine handles trapping a Tab or Shift-Tab keypress and forces the tabbing to occur
-    '''*          to the next control.  This keeps the focus on the controls while processing is 
+    '''*          to the next control (the previous one on Shift-Tab).  This keeps the focus on the controls while processing is 
     '''*           occurring
     '''****************************************************************
     Private Sub dgLAR_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles dgLAR.KeyDown
         If e.KeyCode = Keys.Tab Then
-            Me.SelectNextControl(Me.dgLAR, True, True, True, True)
+            Me.SelectNextControl(Me.dgLAR, Not e.Shift, True, True, True)
             e.Handled = True
         End If
     End Sub
