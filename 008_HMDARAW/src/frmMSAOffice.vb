@@ -82,6 +82,7 @@ Public Class frmMSAOffice
         Dim strDrive As String = ""
         Dim strFileName As String = ""
         Dim strFormat As String = ""
+        Dim sw As IO.StreamWriter = Nothing
 
         Try
             If intTotalRowsToProcess < 1 Then
@@ -154,7 +155,7 @@ Public Class frmMSAOffice
                 Exit Sub
             End If
 
-            Dim sw As IO.StreamWriter = IO.File.CreateText(strFileName)
+            sw = IO.File.CreateText(strFileName)
             classReferenceManager._frmProgress.EstimateTime(0)
 
             For Each drv As DataRowView In dvMSAOffice
@@ -198,6 +199,9 @@ Public Class frmMSAOffice
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
 
         Finally
+            If sw IsNot Nothing Then
+                sw.Close()
+            End If
             SetControls(True)
             If classReferenceManager._frmProgress IsNot Nothing Then
                 classReferenceManager._frmProgress.Dispose()
