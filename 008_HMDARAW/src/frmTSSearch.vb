@@ -420,7 +420,7 @@ Partial Public Class frmTSSearch
     End Sub
 
     Private Sub dgInstitution_CurrentCellMoving(ByVal sender As System.Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridCurrentCellMovingEventArgs) Handles dgInstitution.CurrentCellMoving
-        DirectCast(e, Syncfusion.Windows.Forms.Grid.GridCurrentCellActivatingEventArgs).ColIndex = 0
+        e.ColIndex = 0
     End Sub
 
     Public Function GetDataGridRecordCount() As Integer
