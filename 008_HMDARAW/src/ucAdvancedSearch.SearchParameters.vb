@@ -229,7 +229,7 @@ Partial Public Class ucAdvancedSearch
     End Sub
 
     Private Sub btnBuildTractList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBuildTractList.Click
-        Dim frmTemp As frmTractList
+        Dim frmTemp As frmTractList = Nothing
         Try
 
             ' The wait cursor is put back in Finally, even if the dialog throws.
@@ -263,6 +263,7 @@ Partial Public Class ucAdvancedSearch
             _classErrorService.DisplayAndLogErrorMessage("WARNING", Ex, True)
         Finally
             HMDARawData.SetCursorForMainLARScreenControls(Cursors.Default)
+            If frmTemp IsNot Nothing Then frmTemp.Dispose()
         End Try
     End Sub
 
