@@ -87,7 +87,7 @@ Partial Class ucByRssdTopHolder
         Me.txtThName.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.txtThName.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtThName.Location = New System.Drawing.Point(128, 26)
-        Me.txtThName.MaxLength = 10
+        Me.txtThName.MaxLength = 30
         Me.txtThName.Name = "txtThName"
         Me.txtThName.Size = New System.Drawing.Size(190, 20)
         Me.txtThName.TabIndex = 3
