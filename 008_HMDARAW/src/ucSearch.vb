@@ -336,7 +336,7 @@ Public Class ucSearch
                 Return -1
             Else
                 cbxTemp.SelectedIndex = intIndex
-                CriteriaPreviousValue.SetIndex(cbxTemp.Name, intIndex)
+                CriteriaPreviousValue.SetIndex(cbxTemp.Name, cbxTemp.SelectedIndex)
 
                 ' Highlights the completed tail so the next key replaces it. Typing "Fir" that
                 ' matches "First Bank" gives start 3, length 7.
@@ -542,7 +542,11 @@ Public Class ucSearch
                     _blnSuppressSelectedIndexChanged = False
 
                     If strName = "RID" Or strName = "InstName" Then
-                        Me.SetInstitutionFields(cbxTemp)
+                        If cbxTemp.SelectedIndex > -1 Then
+                            Me.SetInstitutionFields(cbxTemp)
+                        Else
+                            ResetInstitutionFields()
+                        End If
                     End If
                 Else
                     If strName = "RID" Or strName = "InstName" Then
