@@ -51,7 +51,7 @@ Public Class ucSnapShotMainCriteria
                 ' A code not found is shown as it was given.
                 intPosition = dvState.Find(Convert.ToInt32(strCriteriaArray(3)))
                 If intPosition >= 0 Then
-                    lblState.Text = Convert.ToString(dvState.Table.Rows(intPosition)("formatted_state_name"))
+                    lblState.Text = Convert.ToString(dvState(intPosition)("formatted_state_name"))
                 Else
                     lblState.Text = strCriteriaArray(3)
                 End If
@@ -65,7 +65,7 @@ Public Class ucSnapShotMainCriteria
                 ' given.
                 intPosition = dvMSA.Find(strCriteriaArray(4))
                 If intPosition >= 0 Then
-                    lblMSA.Text = Convert.ToString(dvMSA.Table.Rows(intPosition)("formatted_msa_name"))
+                    lblMSA.Text = Convert.ToString(dvMSA(intPosition)("formatted_msa_name"))
                 Else
                     lblMSA.Text = strCriteriaArray(4)
                 End If
@@ -94,7 +94,7 @@ Public Class ucSnapShotMainCriteria
             dvCounty.Sort = "county_code"
             Dim intPosition As Integer = dvCounty.Find(intCountyCode)
             If intPosition >= 0 Then
-                Return Convert.ToString(dvCounty.Table.Rows(intPosition)("formatted_county_name"))
+                Return Convert.ToString(dvCounty(intPosition)("formatted_county_name"))
             Else
                 Return intCountyCode.ToString
             End If
