@@ -621,7 +621,7 @@ Public Class classExport
     Public Sub ExportAllMSAOffices()
         Dim strFilePath As String = ""
         Dim strFileType As String = ""
-        Dim filehandler As StreamWriter
+        Dim filehandler As StreamWriter = Nothing
         Dim paramobj As classParamObject
         Dim intTotal As Int32
 
@@ -688,6 +688,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not filehandler Is Nothing Then filehandler.Close()
             HMDARawData.SetCursorForMainLARScreenControls(Cursors.Default)
             If Not classReferenceManager._frmProgress Is Nothing Then
                 If classReferenceManager._frmProgress.Visible Then
@@ -705,7 +706,7 @@ Public Class classExport
         Dim frm As New frmDisplayMessage
         Dim strRecord As String
         Dim drows As DataRow
-        Dim filehandler As StreamWriter
+        Dim filehandler As StreamWriter = Nothing
 
         Try
             If OpenExportFile(strFilePath) = -1 Then
@@ -743,6 +744,7 @@ Public Class classExport
         Catch ex As Exception
             classReferenceManager._classErrorService.DisplayAndLogErrorMessage("WARNING", ex, True)
         Finally
+            If Not filehandler Is Nothing Then filehandler.Close()
             If Not frm Is Nothing Then
                 If frm.Visible Then
                     frm.Close()
