@@ -229,11 +229,11 @@ Public Class frmMSAOffice
     End Sub
 
     ''' <summary>
-    ''' Tab leaves the grid for the next control instead of stepping through cells.
+    ''' Tab and Shift-Tab leave the grid for the next or previous control instead of stepping through cells.
     ''' </summary>
     Private Sub dgMSAOffice_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles dgMSAOffice.KeyDown
         If e.KeyCode = Keys.Tab Then
-            Me.SelectNextControl(dgMSAOffice, True, True, True, True)
+            Me.SelectNextControl(dgMSAOffice, Not e.Shift, True, True, True)
             e.Handled = True
         End If
 

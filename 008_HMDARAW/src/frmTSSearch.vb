@@ -514,7 +514,7 @@ Partial Public Class frmTSSearch
 
     Private Sub dgInstitution_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles dgInstitution.KeyDown
         If e.KeyCode = Keys.Tab Then 'Override TAB-key function, repace grid cell navigation with winform control navigation.
-            Me.SelectNextControl(dgInstitution, True, True, True, True)
+            Me.SelectNextControl(dgInstitution, Not e.Shift, True, True, True)
             e.Handled = True
         End If
     End Sub
