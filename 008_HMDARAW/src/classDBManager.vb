@@ -50,9 +50,9 @@ Public Class classDBManager
             If strAppName = "PMIC" Then
                 'check to see what drive letter the cdrom is on
                 If CheckCDRomDrive(strSDFFile(0)) = -1 Then
-                    ' Returning -1 rather than throwing lets the form treat a missing disc as a
+                    ' Returning FAILURE rather than throwing lets the form treat a missing disc as a
                     ' quiet abort; nothing has been opened yet at this point.
-                    Return -1
+                    Return FAILURE
                 End If
 
             End If
@@ -74,22 +74,22 @@ Public Class classDBManager
                 ' stops.
                 If regcount <= 0 Then
                     MessageBox.Show("Error: Database state table is invalid.")
-                    Return -1
+                    Return FAILURE
                 ElseIf regcount > 0 And regcount <> intCDCount Then
-                    ' The new count is stored before returning -1, so the next start compares
+                    ' The new count is stored before returning FAILURE, so the next start compares
                     ' against it and passes. For example, a stored count of 3 and a region code of
                     ' 4 sets intCDCount to 4, and the next start loads normally.
                     intCDCount = regcount
                     MessageBox.Show("Resetting the CD Count and closing the application.  Please restart the application!", strAppTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
-                    Return -1
+                    Return FAILURE
                 Else
                     ' This branch is reached only when the region count equals intCDCount.
                     objDBInit.InitializeSqlCeConnectionObjectCD()
                 End If
             End If
 
-            'if everything works out right then return a 1 to the form
-            Return 1
+            'if everything works out right then return SUCCESS to the form
+            Return SUCCESS
 
         Catch ex As Exception
 
