@@ -515,7 +515,7 @@ Public Class classAdvancedLARSearchParameters
                     Case Else
                         ' Mapping 'NA' to '0' lets the convert run on every row. NA tracts then
                         ' compare as 0, so a filter such as "< 5" also returns them.
-                        strWhere = strWhere & " convert(numeric(10,2), (case ltrim(rtrim(tract_code)) when 'NA' then '0' else tract_code end)) " & SqlOperator(strTractOperator) & Decimal.Parse(strTract, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.CurrentCulture).ToString(CultureInfo.InvariantCulture) & " AND "
+                        strWhere = strWhere & " convert(numeric(10,2), (case ltrim(rtrim(tract_code)) when 'NA' then '0' else tract_code end)) " & SqlOperator(strTractOperator) & SqlNumber(strTract) & " AND "
                 End Select
             End If
             If blnApplicantEthnicity = True Then
@@ -597,7 +597,7 @@ Public Class classAdvancedLARSearchParameters
                 Else
                     ' numeric(5, 2) holds values up to 999.99. For example, a rate_spread of 'NA'
                     ' becomes 0.00 and a value of '3.5' becomes 3.50.
-                    strWhere = strWhere & " convert(numeric(5, 2), (case ltrim(rtrim(rate_spread)) when 'NA' then '0' else rate_spread end)) " & SqlOperator(strRateSpreadOperator) & Decimal.Parse(strRateSpread, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.CurrentCulture).ToString(CultureInfo.InvariantCulture) & " AND "
+                    strWhere = strWhere & " convert(numeric(5, 2), (case ltrim(rtrim(rate_spread)) when 'NA' then '0' else rate_spread end)) " & SqlOperator(strRateSpreadOperator) & SqlNumber(strRateSpread) & " AND "
                 End If
             End If
             If blnHOEPA = True Then
@@ -687,6 +687,15 @@ Public Class classAdvancedLARSearchParameters
             Throw New ArgumentException("Unsupported comparison operator: " & strOperator)
         End If
         Return strOperator
+    End Function
+
+    ''' <summary>
+    ''' Reads a typed value as the setter's Convert.ToSingle does, in the current culture with
+    ''' group separators, and writes it for the SQL with the invariant culture: "1,000.5" gives
+    ''' "1000.5".
+    ''' </summary>
+    Private Shared Function SqlNumber(ByVal strValue As String) As String
+        Return Decimal.Parse(strValue, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.CurrentCulture).ToString(CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>

@@ -49,9 +49,10 @@ Public Class ProgramRunner
     ''' folders storedDir gives, by default none, as after a new install.
     ''' </summary>
     Public Shared Function Run(ByVal workDir As String, ByVal script As Type, Optional ByVal storedDir As String = "") As String
+        Dim storedDrive As String = If(storedDir = "", "", storedDir & "\")
         SetConfig("AppDir", storedDir)
-        SetConfig("CDDrive", If(storedDir = "", "", storedDir & "\"))
-        SetConfig("CDDrive_orig", If(storedDir = "", "", storedDir & "\"))
+        SetConfig("CDDrive", storedDrive)
+        SetConfig("CDDrive_orig", storedDrive)
         Dim setup As New AppDomainSetup
         setup.ApplicationBase = BinDir
         setup.ConfigurationFile = ConfigFile
