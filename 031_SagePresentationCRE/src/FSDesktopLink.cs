@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using Microsoft.Win32;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
@@ -7,6 +8,7 @@ using AxSHDocVw;
 using mshtml;
 using Sage.Data.CRE;
 using Sage.Business.CRE;
+using Sage.Configuration;
 using Sage.UI.AppShell;
 namespace Sage.Presentation.CRE
 {
@@ -151,6 +153,9 @@ namespace Sage.Presentation.CRE
             _useRaw = useRaw;
             string[] urls = _fullURL.Split('#');
             string helpfile = GetHelpFile(URL);
+            // Only a help file in the help folder (tsPath://Accounting.Help) is read into the page.
+            if (string.Compare(Path.GetDirectoryName(Path.GetFullPath(helpfile)), Path.GetFullPath(Paths.ResolveUrl("tsPath://Accounting.Help")).TrimEnd(Path.DirectorySeparatorChar), true) != 0)
+                return;
             foreach (string subUrl in urls)
             {
                 string[] urlParams = subUrl.Split('=');
