@@ -308,6 +308,9 @@ namespace Sage.Windows.Forms.CRE
                 {
                     Cursor.Current = Cursors.WaitCursor;
                     cancelMoveBtn.Enabled = false;
+                    // Set before the wait, as the timer's tick that finds the move ended can run
+                    // inside it.
+                    _moveStatus = MoveStatus.CancelledByUser;
                     _thread.Cancel();
 
                     // Messages are pumped while waiting so that queued progress updates and
@@ -319,7 +322,6 @@ namespace Sage.Windows.Forms.CRE
                     }
 
                     Cursor.Current = Cursors.Default;
-                    _moveStatus = MoveStatus.CancelledByUser;
                 }
             }
         }
