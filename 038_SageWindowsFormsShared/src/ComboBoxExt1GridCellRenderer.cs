@@ -273,7 +273,7 @@ namespace Sage.Windows.Forms.Shared
                 _combo.SelectedValue = style.CellValue;
 
                 // Save text
-                _combo.SavedValue = (style.CellValue).ToString();
+                _combo.SavedValue = Convert.ToString(style.CellValue);
 
                 // set text box
                 this.ControlValue = _combo.SavedValue;
@@ -677,7 +677,7 @@ namespace Sage.Windows.Forms.Shared
                     if (this.CurrentCell.IsModified)
                     {
                         _combo.SelectedValue = this.Grid.Model[this.CurrentCell.RowIndex, this.CurrentCell.ColIndex].CellValue;
-                        _combo.Text = this.Grid.Model[this.CurrentCell.RowIndex, this.CurrentCell.ColIndex].CellValue.ToString();
+                        _combo.Text = Convert.ToString(this.Grid.Model[this.CurrentCell.RowIndex, this.CurrentCell.ColIndex].CellValue);
                         this.CurrentCell.RejectChanges();
                         this.CurrentCell.CancelEdit();
                         this.CurrentCell.Refresh();
@@ -806,13 +806,12 @@ namespace Sage.Windows.Forms.Shared
         /// <param name="bIsRawKeyboardKey">Flag to determine if the key is an F? key.</param>
         private static void PressKey(char keyCode, bool bIsRawKeyboardKey)
         {
-            // Letters are sent as upper case because the virtual-key code of a letter key equals
-            // its upper-case character code. Other characters are passed unchanged. A character
-            // above 255 makes Convert.ToByte throw.
-            if (!bIsRawKeyboardKey &&
-                (Char.IsLetter(keyCode)))
+            // A character is sent as the virtual-key code of the key that types it on the
+            // keyboard layout (the low byte of VkKeyScan), with the shift state as it is held. A
+            // character that no key types gives 255, which is no key.
+            if (!bIsRawKeyboardKey)
             {
-                keyCode = new String(keyCode, 1).ToUpper()[0];
+                keyCode = (char)(VkKeyScan(keyCode) & 0xFF);
             }
 
             // The two calls send a key down and then a key up. The flag values 1 and 3 differ only
@@ -824,6 +823,9 @@ namespace Sage.Windows.Forms.Shared
 
         [DllImport("user32.dll")]
         static extern void keybd_event(byte bVk, byte bScan, uint dwFlags, UIntPtr dwExtraInfo);
+
+        [DllImport("user32.dll", CharSet = CharSet.Unicode)]
+        static extern short VkKeyScan(char ch);
         #endregion
 
 

@@ -69,6 +69,11 @@ namespace Sage.Windows.Forms.Shared.Tests
 			Assert.IsTrue(_grid.CurrentCell.EndEdit());
 			Assert.AreEqual("C", _grid.Model[1, 1].CellValue);
 			Assert.IsFalse(combo.Visible);
+
+			// An empty cell is edited too.
+			_grid.Model[2, 1].CellValue = null;
+			_grid.CurrentCell.MoveTo(2, 1);
+			Assert.IsTrue(_grid.CurrentCell.BeginEdit());
 		}
 
 		[Test]
