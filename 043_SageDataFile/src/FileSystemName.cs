@@ -487,8 +487,8 @@ namespace Sage.Data.File {
 					return CombineDirectories(n1.Volume, n1Dirs, 0, i);
 			}
 
-            // All shared directories match, return the first path
-            return n1.Path;
+            // All shared directories match: the shallower path is the base
+            return n1Dirs.Length <= min ? n1.Path : n2.Path;
 		}
 		#endregion
 		#region public static utility methods
@@ -700,7 +700,7 @@ namespace Sage.Data.File {
 		public static bool operator == (FileSystemName f1, FileSystemName f2)
 		{
 			if ((object) f1 == null)
-				return false;
+				return (object) f2 == null;
 			return (f1.CompareTo(f2) == 0);
 		}
 		
@@ -713,7 +713,7 @@ namespace Sage.Data.File {
 		public static bool operator != (FileSystemName f1, FileSystemName f2)
 		{
 			if ((object) f1 == null)
-				return false;
+				return (object) f2 != null;
 			return (f1.CompareTo(f2) != 0);
 		}
 

@@ -82,6 +82,12 @@ namespace Sage.Data.File
             loaded.Execute(ref files);
 
             Assert.AreEqual(new string[] { At("src/a/one.txt"), At("src/a/two.txt"), At("src/b/three.txt") }, Names(files));
+            // A folder finds only what lies in it: src/a/ holds no src/one.txt.
+            DirectoryNode a = (DirectoryNode)files.Find(At("src/a") + "/");
+            Assert.IsNotNull(a.Find(new FileSystemName(At("src/a/one.txt"))));
+            Assert.IsNull(a.Find(new FileSystemName(At("src/one.txt"))));
+            FileSystemName none = null;
+            Assert.IsTrue(none == null && none != root);
         }
 
         [Test]
