@@ -163,8 +163,8 @@ namespace Sage.Data.File
 
         private void rename_AfterNodeOp(object sender, NodeOpEventArgs args)
         {
-            // Matches the increment made in rename_BeforeNodeOp, whether the node succeeded or
-            // went to cleanup.
+            // Matches the increment made in rename_BeforeNodeOp for a node that succeeded; a
+            // node that failed goes to rename_CleanupNodeOp instead.
             Journal.DecrementLevel(JournalLevel.Detail);
 
             if (args.Node is DataFileNode)
